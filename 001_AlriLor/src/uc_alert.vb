@@ -1,0 +1,43 @@
+Imports ZalviVo
+Imports LorvelorTools
+Imports System
+
+Partial Public Class uc_alert
+    Private double_buffer As Image
+    Public screen As cls_screen
+
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        'Add any initialization after the InitializeComponent() call
+    End Sub
+
+    Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
+        double_buffer = New Bitmap(Me.ClientSize.Width, Me.ClientSize.Height)
+        'draw screen
+        If IsNothing(screen) = False Then
+            screen.draw(Graphics.FromImage(double_buffer), e.ClipRectangle, e.ClipRectangle)
+        End If
+        'paste
+        Me.CreateGraphics.DrawImage(double_buffer, 0, 0)
+        'clear double buffer
+        GC.Collect()
+    End Sub
+
+    Private Sub uc_alert_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+        screen = cls_navigator.get_screen_by_name("dialog_alert")
+        If IsNothing(screen) = False Then
+            screen.on_resize(New Rectangle(0, 0, Me.Width, Me.Height))
+        End If
+    End Sub
+
+    Private Sub uc_alert_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Click
+        Me.Visible = False
+    End Sub
+
+    Protected Overrides Sub OnPaintBackground(ByVal pevent As System.Windows.Forms.PaintEventArgs)
+    End Sub
+End Class
