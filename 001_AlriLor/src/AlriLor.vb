@@ -1,6 +1,6 @@
 Imports ZalviVo
-Imports ZalviVo.LorvelorMethods
-Imports ZalviVo.LorvelorProperties
+Imports ZalviVo.DomotixMethods
+Imports ZalviVo.DomotixProperties
 
 Public Class cls_dialog_image_selector
     Inherits cls_dialog_base

@@ -247,7 +247,7 @@ Public MustInherit Class cls_control
             If Not IsNothing(l_template) Then
                 init_from_node(l_template.node, cls_skin_manager.current_skin.path)
             Else
-                cls_log.log(cls_log.enum_log_criticity.warning, "Impossible de charger le template " & template)
+                cls_log.log(cls_log.enum_log_criticity.error, "Impossible de charger le template " & template)
             End If
         End If
 

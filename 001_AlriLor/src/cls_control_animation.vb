@@ -67,15 +67,15 @@ Public Class cls_control_animation
     ''' </summary>
     Public Overrides Sub init_from_node(ByVal e_node As System.Xml.XmlNode, ByVal e_xml_dir As String)
         MyBase.init_from_node(e_node, e_xml_dir)
-        If Not IsNothing(e_node.Attributes.Item("speed")) Then speed = CInt(e_node.Attributes.Item("speed").Value)
+        If Not IsNothing(e_node.Attributes("speed")) Then speed = CInt(e_node.Attributes("speed").Value)
         'init image list
         For Each n1 As XmlNode In e_node.ChildNodes
             If n1.Name.ToLower = "images" Then
                 For Each n2 As XmlNode In n1.ChildNodes
                     If n2.Name.ToLower = "image_part" Then
-                        If Not IsNothing(n2.Attributes.Item("value")) Then
-                            If IO.File.Exists(e_xml_dir + "\" + n2.Attributes.Item("value").Value) Then
-                                images.add(Image.FromFile(e_xml_dir + "\" + n2.Attributes.Item("value").Value))
+                        If Not IsNothing(n2.Attributes("value")) Then
+                            If IO.File.Exists(e_xml_dir + "\" + n2.Attributes("value").Value) Then
+                                images.add(Image.FromFile(e_xml_dir + "\" + n2.Attributes("value").Value))
                             Else
                                 ' A missing file still takes a slot, so frame numbering matches
                                 ' the XML; draw skips that slot and shows nothing for that step.

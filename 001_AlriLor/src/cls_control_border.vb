@@ -68,10 +68,10 @@ Public Class cls_control_border
 
     Public Overrides Sub init_from_node(ByVal e_node As System.Xml.XmlNode, ByVal e_xml_dir As String)
         MyBase.init_from_node(e_node, e_xml_dir)
-        If Not IsNothing(e_node.Attributes.Item("image")) Then
-            Dim img As Image = cls_image.load_image(e_xml_dir + "\" + e_node.Attributes.Item("image").Value, True)
+        If Not IsNothing(e_node.Attributes("image")) Then
+            Dim img As Image = cls_image.load_image(e_xml_dir + "\" + e_node.Attributes("image").Value, True)
             ' border_size must be read before cutting; without the attribute it stays 0.
-            If Not IsNothing(e_node.Attributes.Item("border_size")) Then border_size = CInt(e_node.Attributes.Item("border_size").Value)
+            If Not IsNothing(e_node.Attributes("border_size")) Then border_size = CInt(e_node.Attributes("border_size").Value)
             ' Example: a 64x64 image with border 10 gives 10x10 corners, 44x10 top and bottom,
             ' 10x44 sides and a 44x44 centre. A border over half the image size gives a
             ' non-positive bitmap size and throws. Pieces not yet built stay Nothing and draw
@@ -123,7 +123,7 @@ Public Class cls_control_border
                 gfx = Graphics.FromImage(bd)
                 gfx.DrawImage(img, 0, 0, New Rectangle(img.Width - border_size, img.Height - border_size, border_size, border_size), GraphicsUnit.Pixel)
             Catch ex As Exception
-                cls_log.log(cls_log.enum_log_criticity.Critical, "Erreur lors de la creation du control border " & Me.name & " : " & ex.Message)
+                cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de la creation du control border " & Me.name & " : " & ex.Message)
             End Try
 
         End If

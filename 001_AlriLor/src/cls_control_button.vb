@@ -126,34 +126,34 @@ Public Class cls_control_button
     Public Overrides Sub init_from_node(ByVal e_node As System.Xml.XmlNode, ByVal e_xml_dir As String)
         MyBase.init_from_node(e_node, e_xml_dir)
 
-        If Not IsNothing(e_node.Attributes.Item("img")) Then
+        If Not IsNothing(e_node.Attributes("img")) Then
             ' An empty attribute counts as absent: the image stays Nothing and draw skips it.
-            If Not e_node.Attributes.Item("img").Value = "" Then
-                Me.img = cls_image.load_image(e_xml_dir + "\" + e_node.Attributes.Item("img").Value, True)
+            If Not e_node.Attributes("img").Value = "" Then
+                Me.img = cls_image.load_image(e_xml_dir + "\" + e_node.Attributes("img").Value, True)
             End If
         End If
 
-        If Not IsNothing(e_node.Attributes.Item("img_hover")) Then
-            If Not e_node.Attributes.Item("img_hover").Value = "" Then
-                Me.img_selected = cls_image.load_image(e_xml_dir + "\" + e_node.Attributes.Item("img_hover").Value, True)
+        If Not IsNothing(e_node.Attributes("img_hover")) Then
+            If Not e_node.Attributes("img_hover").Value = "" Then
+                Me.img_selected = cls_image.load_image(e_xml_dir + "\" + e_node.Attributes("img_hover").Value, True)
             End If
 
         End If
-        If Not IsNothing(e_node.Attributes.Item("logo")) Then
-            If Not e_node.Attributes.Item("logo").Value = "" Then
-                Me.img_logo = cls_image.load_image(e_xml_dir + "\" + e_node.Attributes.Item("logo").Value, True)
+        If Not IsNothing(e_node.Attributes("logo")) Then
+            If Not e_node.Attributes("logo").Value = "" Then
+                Me.img_logo = cls_image.load_image(e_xml_dir + "\" + e_node.Attributes("logo").Value, True)
             End If
 
         End If
 
-        If Not IsNothing(e_node.Attributes.Item("text")) Then
-            Me.text = Me.translate(e_node.Attributes.Item("text").Value)
+        If Not IsNothing(e_node.Attributes("text")) Then
+            Me.text = Me.translate(e_node.Attributes("text").Value)
         End If
 
         ' Sets only horizontal alignment, and unknown values keep center. Vertical alignment
         ' always stays center.
-        If Not IsNothing(e_node.Attributes.Item("text_align")) Then
-            Dim y As String = e_node.Attributes.Item("text_align").Value.ToLower
+        If Not IsNothing(e_node.Attributes("text_align")) Then
+            Dim y As String = e_node.Attributes("text_align").Value.ToLower
             If y = "left" Then
                 text_align_h = cls_enumeration.enum_h_text_align.left
             ElseIf y = "right" Then
@@ -164,9 +164,9 @@ Public Class cls_control_button
 
         End If
 
-        If Not IsNothing(e_node.Attributes.Item("stretch_image")) Then
+        If Not IsNothing(e_node.Attributes("stretch_image")) Then
             ' Only "1" enables stretching; any other value, even "true", disables it.
-            stretch_image = (e_node.Attributes.Item("stretch_image").Value = "1")
+            stretch_image = (e_node.Attributes("stretch_image").Value = "1")
         End If
 
         ' Later font or text_color nodes overwrite earlier ones.
@@ -175,11 +175,11 @@ Public Class cls_control_button
                 Me.font = cls_skin_tools.get_font(n)
             End If
             If n.Name.ToLower = "text_color" Then
-                If Not IsNothing(n.Attributes.Item("normal")) Then
-                    Me.color = cls_skin_tools.get_color(n.Attributes.Item("normal").Value)
+                If Not IsNothing(n.Attributes("normal")) Then
+                    Me.color = cls_skin_tools.get_color(n.Attributes("normal").Value)
                 End If
-                If Not IsNothing(n.Attributes.Item("selected")) Then
-                    Me.color_selected = cls_skin_tools.get_color(n.Attributes.Item("selected").Value)
+                If Not IsNothing(n.Attributes("selected")) Then
+                    Me.color_selected = cls_skin_tools.get_color(n.Attributes("selected").Value)
                 End If
             End If
         Next

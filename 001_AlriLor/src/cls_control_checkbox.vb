@@ -30,33 +30,33 @@ Public Class cls_control_checkbox
     Public Overrides Sub init_from_node(ByVal e_node As System.Xml.XmlNode, ByVal e_xml_dir As String)
         MyBase.init_from_node(e_node, e_xml_dir)
         Dim img_src As String
-        If Not IsNothing(e_node.Attributes.Item("img_checked")) Then
-            If Not e_node.Attributes.Item("img_checked").Value = "" Then
-                img_src = e_xml_dir + "\" + e_node.Attributes.Item("img_checked").Value
+        If Not IsNothing(e_node.Attributes("img_checked")) Then
+            If Not e_node.Attributes("img_checked").Value = "" Then
+                img_src = e_xml_dir + "\" + e_node.Attributes("img_checked").Value
                 Me.img_checked = cls_image.load_image(img_src, True)
             End If
 
         End If
-        If Not IsNothing(e_node.Attributes.Item("img_unchecked")) Then
-            If Not e_node.Attributes.Item("img_unchecked").Value = "" Then
-                img_src = e_xml_dir + "\" + e_node.Attributes.Item("img_unchecked").Value
+        If Not IsNothing(e_node.Attributes("img_unchecked")) Then
+            If Not e_node.Attributes("img_unchecked").Value = "" Then
+                img_src = e_xml_dir + "\" + e_node.Attributes("img_unchecked").Value
                 Me.img_unchecked = cls_image.load_image(img_src, True)
             End If
         End If
         ' ch_* attributes are kept as formula strings and only evaluated in on_resize. Until then
         ' the box is at offset 0 with zero size.
-        If Not IsNothing(e_node.Attributes.Item("ch_top")) Then
-            ch_formule_top = e_node.Attributes.Item("ch_top").Value
+        If Not IsNothing(e_node.Attributes("ch_top")) Then
+            ch_formule_top = e_node.Attributes("ch_top").Value
         End If
-        If Not IsNothing(e_node.Attributes.Item("ch_left")) Then
-            ch_formule_left = e_node.Attributes.Item("ch_left").Value
+        If Not IsNothing(e_node.Attributes("ch_left")) Then
+            ch_formule_left = e_node.Attributes("ch_left").Value
         End If
 
-        If Not IsNothing(e_node.Attributes.Item("ch_width")) Then
-            ch_formule_width = e_node.Attributes.Item("ch_width").Value
+        If Not IsNothing(e_node.Attributes("ch_width")) Then
+            ch_formule_width = e_node.Attributes("ch_width").Value
         End If
-        If Not IsNothing(e_node.Attributes.Item("ch_height")) Then
-            ch_formule_height = e_node.Attributes.Item("ch_height").Value
+        If Not IsNothing(e_node.Attributes("ch_height")) Then
+            ch_formule_height = e_node.Attributes("ch_height").Value
         End If
     End Sub
 

@@ -154,7 +154,7 @@ Public Class cls_control_image
                 MyBase.draw(e_g, e_area)
 
             Catch ex As Exception
-                cls_log.log(cls_log.enum_log_criticity.erreur, "Erreur sur draw du ctrl image: " & ex.Message)
+                cls_log.log(cls_log.enum_log_criticity.error, "Erreur sur draw du ctrl image: " & ex.Message)
             End Try
         End If
     End Sub
@@ -187,13 +187,13 @@ Public Class cls_control_image
     Public Overrides Sub init_from_node(ByVal e_node As System.Xml.XmlNode, ByVal e_xml_dir As String)
         MyBase.init_from_node(e_node, e_xml_dir)
 
-        If Not IsNothing(e_node.Attributes.Item("value")) Then
+        If Not IsNothing(e_node.Attributes("value")) Then
             ' Paths are relative to the XML file's directory.
-            If Not e_node.Attributes.Item("value").Value = "" Then image = cls_image.load_image(e_xml_dir & "\" & e_node.Attributes.Item("value").Value, True)
+            If Not e_node.Attributes("value").Value = "" Then image = cls_image.load_image(e_xml_dir & "\" & e_node.Attributes("value").Value, True)
         End If
 
-        If Not IsNothing(e_node.Attributes.Item("backcolor")) Then
-            If Not e_node.Attributes.Item("backcolor").Value = "" Then backcolor = cls_skin_tools.get_color(e_node.Attributes.Item("backcolor").Value)
+        If Not IsNothing(e_node.Attributes("backcolor")) Then
+            If Not e_node.Attributes("backcolor").Value = "" Then backcolor = cls_skin_tools.get_color(e_node.Attributes("backcolor").Value)
         End If
 
         ' "auto" takes the loaded picture's pixel size, so the value attribute must be loaded
@@ -201,16 +201,16 @@ Public Class cls_control_image
         If formule_height = "auto" And Not IsNothing(image) Then formule_height = image.Height.ToString
         If formule_width = "auto" And Not IsNothing(image) Then formule_width = image.Width.ToString
         ' Only "1" turns reflection on.
-        If Not IsNothing(e_node.Attributes.Item("img_reflect")) Then img_reflect = e_node.Attributes.Item("img_reflect").Value = "1"
-        If Not IsNothing(e_node.Attributes.Item("effect_3d")) Then
-            Select Case e_node.Attributes.Item("effect_3d").Value
+        If Not IsNothing(e_node.Attributes("img_reflect")) Then img_reflect = e_node.Attributes("img_reflect").Value = "1"
+        If Not IsNothing(e_node.Attributes("effect_3d")) Then
+            Select Case e_node.Attributes("effect_3d").Value
                 Case "none" : effect_3d = 0
                 Case "left" : effect_3d = -1
                 Case "right" : effect_3d = 1
             End Select
         End If
-        If Not IsNothing(e_node.Attributes.Item("transition")) Then
-            Select Case e_node.Attributes.Item("transition").Value
+        If Not IsNothing(e_node.Attributes("transition")) Then
+            Select Case e_node.Attributes("transition").Value
                 Case "center_grow" : transition = DomotixImageTransformer.enum_transition.CenterGrow
                 Case "fade" : transition = DomotixImageTransformer.enum_transition.Fade
                 Case "rotate_horizontal" : transition = DomotixImageTransformer.enum_transition.HorizontalRotate
@@ -223,14 +223,14 @@ Public Class cls_control_image
 
         End If
 
-        If Not IsNothing(e_node.Attributes.Item("overlapped_image")) Then
-            If Not e_node.Attributes.Item("overlapped_image").Value = "" Then Me.overlapped_image = cls_image.load_image(e_xml_dir & "\" & e_node.Attributes.Item("overlapped_image").Value, True)
+        If Not IsNothing(e_node.Attributes("overlapped_image")) Then
+            If Not e_node.Attributes("overlapped_image").Value = "" Then Me.overlapped_image = cls_image.load_image(e_xml_dir & "\" & e_node.Attributes("overlapped_image").Value, True)
         End If
 
 
-        If Not IsNothing(e_node.Attributes.Item("mode")) Then
+        If Not IsNothing(e_node.Attributes("mode")) Then
             ' The mode is matched case-insensitively. Unknown modes keep the zoom default.
-            Select Case e_node.Attributes.Item("mode").Value.ToLower
+            Select Case e_node.Attributes("mode").Value.ToLower
                 Case "normal" : image_size = cls_enumeration.enum_img_size.normal
                 Case "stretch" : image_size = cls_enumeration.enum_img_size.stretch
                 Case "zoom" : image_size = cls_enumeration.enum_img_size.zoom
@@ -242,22 +242,22 @@ Public Class cls_control_image
             Select Case node.Name.ToLower
                 Case "margin"
 
-                    If Not IsNothing(node.Attributes.Item("top")) Then
+                    If Not IsNothing(node.Attributes("top")) Then
                         ' Margin text is converted implicitly to Integer, so a non-numeric value
                         ' throws.
-                        If Not node.Attributes.Item("top").Value = "" Then Me.margin_top = node.Attributes.Item("top").Value
+                        If Not node.Attributes("top").Value = "" Then Me.margin_top = node.Attributes("top").Value
                     End If
               
-                    If Not IsNothing(node.Attributes.Item("left")) Then
-                        If Not node.Attributes.Item("left").Value = "" Then Me.margin_left = node.Attributes.Item("left").Value
+                    If Not IsNothing(node.Attributes("left")) Then
+                        If Not node.Attributes("left").Value = "" Then Me.margin_left = node.Attributes("left").Value
                     End If
                 
-                    If Not IsNothing(node.Attributes.Item("right")) Then
-                        If Not node.Attributes.Item("right").Value = "" Then Me.margin_right = node.Attributes.Item("right").Value
+                    If Not IsNothing(node.Attributes("right")) Then
+                        If Not node.Attributes("right").Value = "" Then Me.margin_right = node.Attributes("right").Value
                     End If
                  
-                    If Not IsNothing(node.Attributes.Item("bottom")) Then
-                        If Not node.Attributes.Item("bottom").Value = "" Then Me.margin_bottom = node.Attributes.Item("bottom").Value
+                    If Not IsNothing(node.Attributes("bottom")) Then
+                        If Not node.Attributes("bottom").Value = "" Then Me.margin_bottom = node.Attributes("bottom").Value
                     End If
             End Select
         Next
@@ -310,14 +310,14 @@ Public Class cls_control_image
                     ' A failed download clears the picture. A failed file load keeps the previous
                     ' one, and a path that does not exist changes nothing.
                     Me.image = Nothing
-                    cls_log.log(cls_log.enum_log_criticity.erreur, "Impossible d'afficher l'image a partir de cette adresse: " & chemin_image & " - " & ex.Message)
+                    cls_log.log(cls_log.enum_log_criticity.error, "Impossible d'afficher l'image a partir de cette adresse: " & chemin_image & " - " & ex.Message)
                 End Try
             ElseIf IO.File.Exists(chemin_image) Then
                 img_loaded_path = chemin_image
                 Try
                     Me.image = cls_image.load_image(chemin_image, True)
                 Catch ex As Exception
-                    cls_log.log(cls_log.enum_log_criticity.erreur, "Errreur lors du chargement de l'image: " & ex.Message)
+                    cls_log.log(cls_log.enum_log_criticity.error, "Errreur lors du chargement de l'image: " & ex.Message)
                 End Try
             End If
 

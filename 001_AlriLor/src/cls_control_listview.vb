@@ -603,7 +603,7 @@ Public Class cls_control_listview
     Public Overrides Sub do_ok()
 
         If IsNothing(displayed_data) Then
-            ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.warning, "La source n'est pas définit pour le listview " & name)
+            ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.error, "La source n'est pas définit pour le listview " & name)
             Return
         End If
 

@@ -101,14 +101,14 @@ Partial Public Class cls_navigator
             ' "include". Files with no type attribute, and include files, return Nothing without
             ' any log entry. A screen root without a "name" attribute throws, and that is logged
             ' as an invalid skin file.
-            If Not IsNothing(xml.DocumentElement.Attributes.Item("type")) AndAlso xml.DocumentElement.Attributes.Item("type").Value <> "include" Then
+            If Not IsNothing(xml.DocumentElement.Attributes("type")) AndAlso xml.DocumentElement.Attributes("type").Value <> "include" Then
                 load_one_screen = New cls_screen(e_path)
-                load_one_screen.name = xml.DocumentElement.Attributes.Item("name").Value
-                If Not IsNothing(xml.DocumentElement.Attributes.Item("public_name")) Then
-                    load_one_screen.public_name = xml.DocumentElement.Attributes.Item("public_name").Value
+                load_one_screen.name = xml.DocumentElement.Attributes("name").Value
+                If Not IsNothing(xml.DocumentElement.Attributes("public_name")) Then
+                    load_one_screen.public_name = xml.DocumentElement.Attributes("public_name").Value
                 End If
-                If Not IsNothing(xml.DocumentElement.Attributes.Item("show_loading")) Then
-                    load_one_screen.show_loading = (xml.DocumentElement.Attributes.Item("show_loading").Value = "1")
+                If Not IsNothing(xml.DocumentElement.Attributes("show_loading")) Then
+                    load_one_screen.show_loading = (xml.DocumentElement.Attributes("show_loading").Value = "1")
                 End If
             End If
         Catch ex As Exception

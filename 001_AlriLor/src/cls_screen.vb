@@ -1,6 +1,6 @@
 Option Strict On
 Imports System.Drawing.Bitmap
-Imports LorvelorTools
+Imports DomotixTools
 ''' <summary>
 ''' One screen built from an XML skin file. It owns its controls, commands and screen events. While
 ''' active, it polls a background timer that raises the "timer" and "on_idle_time" events on the UI

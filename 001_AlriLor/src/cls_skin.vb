@@ -4,7 +4,7 @@ Imports System.IO
 Imports System.Collections
 Imports System.Xml
 Imports ZalviVo
-Imports LorvelorTools
+Imports DomotixTools
 
 Public Class cls_skin
     Public name As String
@@ -86,7 +86,7 @@ Public Class cls_skin
                     t_fonts.Add(col_fonts.Families(intI).Name.ToLower, col_fonts.Families(intI))
                     intI += 1
                 Catch ex As Exception
-                    cls_log.log(cls_log.enum_log_criticity.ERR, "Erreur lors du chargement de la police " & font_file & " : " & ex.Message)
+                    cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors du chargement de la police " & font_file & " : " & ex.Message)
                 End Try
             Next font_file
         End If
@@ -128,7 +128,7 @@ Public Class cls_skin
                 Next
             End If
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.ERR, "Impossible de charger le fichier des template: " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Impossible de charger le fichier des template: " & ex.Message)
         End Try
     End Sub
 

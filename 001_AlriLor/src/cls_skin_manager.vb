@@ -76,13 +76,13 @@ Public Class cls_skin_manager
         For Each l_node As Xml.XmlNode In doc.DocumentElement.ChildNodes
             Select Case l_node.Name.ToLower
                 Case "name"
-                    l_skin.name = l_node.Attributes.Item("value").Value
+                    l_skin.name = l_node.Attributes("value").Value
                 Case "author"
-                    l_skin.author = l_node.Attributes.Item("value").Value
+                    l_skin.author = l_node.Attributes("value").Value
                 Case "screenshot"
-                    l_skin.screenshot = cls_image.load_image(l_skin.path & "\" & l_node.Attributes.Item("img").Value, True)
+                    l_skin.screenshot = cls_image.load_image(l_skin.path & "\" & l_node.Attributes("img").Value, True)
                 Case "version"
-                    l_skin.version = l_node.Attributes.Item("value").Value
+                    l_skin.version = l_node.Attributes("value").Value
             End Select
         Next
         doc = Nothing
@@ -109,7 +109,7 @@ Public Class cls_skin_manager
     ''' skins untouched.
     ''' </summary>
     Public Sub load_skins_from_internet()
-        cls_log.log(cls_log.enum_log_criticity.debug_info, "Recherche des skins dispo sur Intenret")
+        cls_log.log(cls_log.enum_log_criticity.debug, "Recherche des skins dispo sur Intenret")
         Dim ws As New ws_skin.ws_skin
         ws.Proxy = System.Net.WebProxy.GetDefaultProxy
         ws.Proxy.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
@@ -149,7 +149,7 @@ Public Class cls_skin_manager
                 skins.add(local_skin)
             End If
         Next
-        cls_log.log(cls_log.enum_log_criticity.debug_info, "Recherche de skins terminée")
+        cls_log.log(cls_log.enum_log_criticity.debug, "Recherche de skins terminée")
     End Sub
 
     ''' <summary>

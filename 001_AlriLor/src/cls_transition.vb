@@ -42,43 +42,43 @@ Public Class cls_transition
     ''' and left maps to x.
     ''' </summary>
     Public Sub load_from_node(ByVal e_node As Xml.XmlNode, ByVal e_control_name As String)
-        name = e_node.Attributes.Item("name").Value
+        name = e_node.Attributes("name").Value
         control_name = e_control_name
-        If Not IsNothing(e_node.Attributes.Item("duration")) Then
-            duration = e_node.Attributes.Item("duration").Value
+        If Not IsNothing(e_node.Attributes("duration")) Then
+            duration = e_node.Attributes("duration").Value
         Else
             duration = 1000
         End If
-        If Not IsNothing(e_node.Attributes.Item("start_top")) Then
-            formule_start_y = e_node.Attributes.Item("start_top").Value
+        If Not IsNothing(e_node.Attributes("start_top")) Then
+            formule_start_y = e_node.Attributes("start_top").Value
         End If
-        If Not IsNothing(e_node.Attributes.Item("start_left")) Then
-            formule_start_x = e_node.Attributes.Item("start_left").Value
+        If Not IsNothing(e_node.Attributes("start_left")) Then
+            formule_start_x = e_node.Attributes("start_left").Value
         End If
-        If Not IsNothing(e_node.Attributes.Item("start_width")) Then
-            formule_start_width = e_node.Attributes.Item("start_width").Value
+        If Not IsNothing(e_node.Attributes("start_width")) Then
+            formule_start_width = e_node.Attributes("start_width").Value
         End If
-        If Not IsNothing(e_node.Attributes.Item("start_height")) Then
-            formule_start_height = e_node.Attributes.Item("start_height").Value
+        If Not IsNothing(e_node.Attributes("start_height")) Then
+            formule_start_height = e_node.Attributes("start_height").Value
         End If
-        If Not IsNothing(e_node.Attributes.Item("start_zorder")) Then
-            formule_start_zorder = e_node.Attributes.Item("start_zorder").Value
+        If Not IsNothing(e_node.Attributes("start_zorder")) Then
+            formule_start_zorder = e_node.Attributes("start_zorder").Value
         End If
 
-        If Not IsNothing(e_node.Attributes.Item("end_top")) Then
-            formule_end_y = e_node.Attributes.Item("end_top").Value
+        If Not IsNothing(e_node.Attributes("end_top")) Then
+            formule_end_y = e_node.Attributes("end_top").Value
         End If
-        If Not IsNothing(e_node.Attributes.Item("end_left")) Then
-            formule_end_x = e_node.Attributes.Item("end_left").Value
+        If Not IsNothing(e_node.Attributes("end_left")) Then
+            formule_end_x = e_node.Attributes("end_left").Value
         End If
-        If Not IsNothing(e_node.Attributes.Item("end_width")) Then
-            formule_end_width = e_node.Attributes.Item("end_width").Value
+        If Not IsNothing(e_node.Attributes("end_width")) Then
+            formule_end_width = e_node.Attributes("end_width").Value
         End If
-        If Not IsNothing(e_node.Attributes.Item("end_height")) Then
-            formule_end_height = e_node.Attributes.Item("end_height").Value
+        If Not IsNothing(e_node.Attributes("end_height")) Then
+            formule_end_height = e_node.Attributes("end_height").Value
         End If
-        If Not IsNothing(e_node.Attributes.Item("end_zorder")) Then
-            formule_end_zorder = e_node.Attributes.Item("end_zorder").Value
+        If Not IsNothing(e_node.Attributes("end_zorder")) Then
+            formule_end_zorder = e_node.Attributes("end_zorder").Value
         End If
     End Sub
 

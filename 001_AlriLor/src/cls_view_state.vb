@@ -24,7 +24,7 @@ Public Class cls_view_state
 				' If reading fails, the error is logged and the dataset keeps whatever loaded.
 				ds.ReadXml(xml_path)
 			Catch ex As Exception
-				Call cls_log.log(cls_log.enum_log_criticity.erreur_grave, _
+				Call cls_log.log(cls_log.enum_log_criticity.error, _
 				"Impossible de charger le fichier " & xml_path & vbCrLf & ex.Message)
 			End Try
 		End If

@@ -122,7 +122,7 @@ Public Class col_control
                     Dim l_area As New Rectangle(l_control.position.X, l_control.position.Y, l_control.size.Width, l_control.size.Height)
                     l_control.draw(e_g, l_area)
                 Catch ex As Exception
-                    ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.Error, "Erreur lors du dessin du control " & l_control.name & " : " & ex.Message)
+                    ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.error, "Erreur lors du dessin du control " & l_control.name & " : " & ex.Message)
                 End Try
             End If
         Next

@@ -1,6 +1,6 @@
 Imports ZalviVo
 Imports PeldaVan
-Imports LorvelorTools
+Imports DomotixTools
 Imports System
 
 Partial Public Class frm_main

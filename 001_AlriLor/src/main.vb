@@ -52,7 +52,7 @@ Module main
             ' A failure here is only logged and does not stop start-up.
             cls_binder.log_connexion()
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.alerte, "Erreur lors du log de la connexion")
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors du log de la connexion")
         End Try
         v_splash.Close()
         Try
@@ -67,7 +67,7 @@ Module main
             f.ShowDialog()
             obj_param.store_form_position(f)
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.alerte, _
+            cls_log.log(cls_log.enum_log_criticity.error, _
             "=================================================================================" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace & vbCrLf & _
             "=================================================================================")
             ' dialog_manager is set in load_modules, so a wait dialog can be closed here after any
@@ -95,7 +95,7 @@ Module main
             GC.Collect()
             cls_log.log(cls_log.enum_log_criticity.info, "== FIN ==")
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.alerte, "Erreur tout à la fin: " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur tout à la fin: " & ex.Message)
         End Try
         ' Kept outside the Try so the log is always closed, after the last message is written.
         cls_log.finalize_log()

@@ -1,5 +1,5 @@
 Imports ZalviVo
-Imports LorvelorTools
+Imports DomotixTools
 Imports System
 
 Partial Public Class uc_alert

@@ -1,4 +1,4 @@
-Imports LorvelorTools
+Imports DomotixTools
 Imports System
 
 Partial Public Class uc_osd

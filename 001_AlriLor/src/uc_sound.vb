@@ -1,5 +1,5 @@
 Imports ZalviVo
-Imports LorvelorTools
+Imports DomotixTools
 
 Partial Public Class uc_sound
     Private double_buffer As Image

@@ -1,11 +1,11 @@
 Imports ZalviVo
-Imports LorvelorTools
-Imports ZalviVo.LorvelorProperties
+Imports DomotixTools
+Imports ZalviVo.DomotixProperties
 Imports Freedb
 
 
 Public Class cdaudio
-    Inherits ZalviVo.LorvelorModules.cls_module_player
+    Inherits ZalviVo.DomotixModules.cls_module_player
 
     Public list_tracks As cls_property_list
 
@@ -22,7 +22,7 @@ Public Class cdaudio
         MyBase.New("cdaudio", e_module_directory, e_pref_directory)
     End Sub
 
-    Public Overrides Sub declare_properties(ByRef e_properties As ZalviVo.LorvelorProperties.col_properties)
+    Public Overrides Sub declare_properties(ByRef e_properties As ZalviVo.DomotixProperties.col_properties)
         MyBase.declare_properties(e_properties)
 
         ' The drive letter is copied at declaration time. A later change of
@@ -33,13 +33,13 @@ Public Class cdaudio
         AddHandler audio_player.evt_info_has_change, AddressOf audio_player_evt_info_has_change
 
         
-        list_tracks = New ZalviVo.LorvelorProperties.cls_property_list("list_tracks", Me.module_name)
+        list_tracks = New ZalviVo.DomotixProperties.cls_property_list("list_tracks", Me.module_name)
         e_properties.add(list_tracks)
 
-        rip_progress = New ZalviVo.LorvelorProperties.cls_property_string("rip_progress", Me.module_name)
+        rip_progress = New ZalviVo.DomotixProperties.cls_property_string("rip_progress", Me.module_name)
         e_properties.add(rip_progress)
 
-        is_looking_for_cddb = New ZalviVo.LorvelorProperties.cls_property_boolean("is_looking_for_cddb", Me.module_name)
+        is_looking_for_cddb = New ZalviVo.DomotixProperties.cls_property_boolean("is_looking_for_cddb", Me.module_name)
         is_looking_for_cddb.value = False
         e_properties.add(is_looking_for_cddb)
 
@@ -49,7 +49,7 @@ Public Class cdaudio
         e_properties.add(cd_audio_inserted)
 
     End Sub
-    Public Overrides Sub declare_methods(ByRef e_methods As ZalviVo.LorvelorMethods.col_methods)
+    Public Overrides Sub declare_methods(ByRef e_methods As ZalviVo.DomotixMethods.col_methods)
         MyBase.declare_methods(e_methods)
 
         e_methods.add("rip_cd", AddressOf rip_cd, "Rip un CD", "Aucun")
@@ -93,7 +93,7 @@ Public Class cdaudio
                     Next
                 End If
             Catch ex As Exception
-                cls_log.log(cls_log.enum_log_criticity.LOG_ERROR, "Impossible d'accéder au lecteur CD: " & music_repository)
+                cls_log.log(cls_log.enum_log_criticity.error, "Impossible d'accéder au lecteur CD: " & music_repository)
             End Try
         End If
         list_tracks.update_your_target()
@@ -105,7 +105,7 @@ Public Class cdaudio
             t.IsBackground = True
             t.Start()
         Else
-            cls_log.log(cls_log.enum_log_criticity.LOG_DEBUG, "Une recherche cddb est déja en cours...")
+            cls_log.log(cls_log.enum_log_criticity.debug, "Une recherche cddb est déja en cours...")
         End If
 
     End Sub
@@ -173,7 +173,7 @@ Public Class cdaudio
             current_cover.value = cls_cover.get_cover(current_author.value, current_album.value, "")
             t = Nothing
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.LOG_ERROR, "Erreur lors de la recherche cddb: " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de la recherche cddb: " & ex.Message)
             ' Closes the drive in case the failure happened while it was still open.
             obj_cddb.UnloadCD()
             t = Nothing
@@ -291,7 +291,7 @@ Public Class cdaudio
             total_time.value = audio_player.total_time()
             progress.value = audio_player.progress_purcent()
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.LOG_ERROR, "Erreur dans " & _
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur dans " & _
                     "audio_player_evt_info_has_change : " & ex.Message)
         End Try
     End Sub
@@ -300,7 +300,7 @@ Public Class cdaudio
         Return True
     End Function
 
-    Public Overrides Sub declare_events(ByRef e_events As ZalviVo.LorvelorEvent.col_event)
+    Public Overrides Sub declare_events(ByRef e_events As ZalviVo.DomotixEvent.col_event)
         MyBase.declare_events(e_events)
         e_events.add(module_name, "cd_audio_start", "Lecture d'un cd audio")
         e_events.add(module_name, "cd_audio_stop", "Fin de lecture d'un cd audio")

@@ -1,5 +1,5 @@
 Imports yeti.Mmedia.Mp3
-Imports LorvelorTools.db.db_requests_audio_tags
+Imports DomotixTools.db.db_requests_audio_tags
 Imports ZalviVo
 
 ''' <summary>
@@ -17,14 +17,14 @@ Public Class cls_audio_explorer : Inherits cls_disk_explorer
         obj_cache = New cls_explorer_cache_manager
     End Sub
     Overrides Function get_file_list(ByVal e_current_path As String) As col_explorer_item
-        If obj_cache.contains_data(enum_explorer_item_type.audio_file, e_current_path) Then
-            Return obj_cache.get_data(enum_explorer_item_type.audio_file, e_current_path)
+        If obj_cache.contains_data(enum_explorer_item_type.file, e_current_path) Then
+            Return obj_cache.get_data(enum_explorer_item_type.file, e_current_path)
         End If
         Dim ar As col_explorer_item
         ar = MyBase.get_file_list(e_current_path)
         ' Listings of 30 entries or fewer are never cached and are read from disk on every
         ' call.
-        If ar.Count > 30 Then obj_cache.add(enum_explorer_item_type.audio_file, e_current_path, ar)
+        If ar.Count > 30 Then obj_cache.add(enum_explorer_item_type.file, e_current_path, ar)
         Return ar
     End Function
     Overrides Function get_folder_list(ByVal e_current_path As String) As col_explorer_item

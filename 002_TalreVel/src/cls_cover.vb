@@ -18,7 +18,7 @@ Public Class cls_cover
 
             url_search = "http://www3.fnac.com/search/quick.do?text=" & e_artist & " " & e_album & "+&category=audio"
 
-            html = LorvelorTools.cls_http.instance.get_url(url_search)
+            html = DomotixTools.cls_http.instance.get_url(url_search)
 
 
             regex_pattern = "http://multimedia.fnac.com/multimedia/images_produits/([^/]*)/(\d)/(\d)/(\d)/(\d\d\d\d\d\d\d\d\d\d\d\d\d)...."
@@ -33,7 +33,7 @@ Public Class cls_cover
                 ' Rewrites the matched thumbnail folder to ZoomPE and gif to jpg.
                 img_url = img_url.Replace("gif", "jpg").Replace("/petites/", "/ZoomPE/").Replace("/grandes/", "/ZoomPE/").Replace("/grandes110/", "/ZoomPE/")
 
-                get_cover = LorvelorTools.cls_http.instance.get_picture(img_url, False)
+                get_cover = DomotixTools.cls_http.instance.get_picture(img_url, False)
 
             End If
 
@@ -56,7 +56,7 @@ Public Class cls_cover
                     url_search = "http://images.google.fr/images?q=cd " + clean_track_title + "&svnum=10&hl=fr&lr=&sa=G&imgsz=large|xlarge"
                 End If
 
-                html = LorvelorTools.cls_http.instance.get_url(url_search)
+                html = DomotixTools.cls_http.instance.get_url(url_search)
 
 
                 regex_pattern = "http([^""]*).jpg"
@@ -74,13 +74,13 @@ Public Class cls_cover
                     last_point = img_url.IndexOf(".jpg") + 4
                     img_url = img_url.Substring(0, last_point)
 
-                    get_cover = LorvelorTools.cls_http.instance.get_picture(img_url, False)
+                    get_cover = DomotixTools.cls_http.instance.get_picture(img_url, False)
 
                 End If
             End If
 
         Catch ex As Exception
-            ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.error_, "Erreur lors de la récupération de l'image: " & ex.Message)
+            ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.error, "Erreur lors de la récupération de l'image: " & ex.Message)
         End Try
 
 

@@ -1,9 +1,9 @@
-Imports LorvelorTools
+Imports DomotixTools
 Imports System.Web
 Imports System.Text.RegularExpressions
 
 Public Class cls_lyrics
-    Public current_song_lyrics As ZalviVo.LorvelorProperties.cls_property_string
+    Public current_song_lyrics As ZalviVo.DomotixProperties.cls_property_string
     Private t As Threading.Thread
     Private qs As String
 

@@ -1,5 +1,5 @@
 Imports yeti.Mmedia.Mp3
-Imports LorvelorTools.db.db_requests_audio_tags
+Imports DomotixTools.db.db_requests_audio_tags
 Imports ZalviVo
 
 ''' <summary>
@@ -77,7 +77,7 @@ Public Class cls_main_music_explorer : Implements i_explorer
         For Each elem In ar
             ' Items are demoted to plain folders so that only the entries of root_folders here
             ' act as roots.
-            If elem.type = enum_explorer_item_type.root_folder Then elem.type = enum_explorer_item_type.folder
+            If elem.type = enum_explorer_item_type.root Then elem.type = enum_explorer_item_type.folder
             ' The source prefix makes the next call route back to the same source. For
             ' example, "Rock" under genre becomes "genre\Rock". Paths already prefixed are
             ' left as they are.
@@ -94,22 +94,22 @@ Public Class cls_main_music_explorer : Implements i_explorer
             Dim elem As ZalviVo.cls_explorer_item
             Dim ret As New col_explorer_item
             elem = New ZalviVo.cls_explorer_item
-            elem.type = enum_explorer_item_type.root_folder
+            elem.type = enum_explorer_item_type.root
             elem.text = cls_translation.get_translation("music", "explore_per_disk")
             elem.path = "disk"
             ret.add(elem)
             elem = New ZalviVo.cls_explorer_item
-            elem.type = enum_explorer_item_type.root_folder
+            elem.type = enum_explorer_item_type.root
             elem.text = cls_translation.get_translation("music", "explore_per_genre")
             elem.path = "genre"
             ret.add(elem)
             elem = New ZalviVo.cls_explorer_item
-            elem.type = enum_explorer_item_type.root_folder
+            elem.type = enum_explorer_item_type.root
             elem.text = cls_translation.get_translation("music", "explore_per_artist")
             elem.path = "artist"
             ret.add(elem)
             elem = New ZalviVo.cls_explorer_item
-            elem.type = enum_explorer_item_type.root_folder
+            elem.type = enum_explorer_item_type.root
             elem.text = cls_translation.get_translation("music", "explore_per_search")
             elem.path = "search"
             ret.add(elem)

@@ -1,15 +1,15 @@
 Imports ZalviVo
-Imports LorvelorTools
+Imports DomotixTools
 Imports WellaVik
 
 Public Class cls_playlist
     Implements IDisposable
     Private playlist_path As String 'chemin du fichier sauvegardant la playlist
-    Public list_playlist As LorvelorProperties.cls_property_list
+    Public list_playlist As DomotixProperties.cls_property_list
     Private audio_player As cls_audio_player
     Private audio_lib As cls_audio_lib
     Private playlist_directory As String 'répertoire contenant les playlist
-    Public list_saved_playlists As LorvelorProperties.cls_property_list
+    Public list_saved_playlists As DomotixProperties.cls_property_list
     Private extensions As String 'les extensions acceptées
 
     Public Sub New(ByVal e_directory As String, ByRef e_audio_player As cls_audio_player, ByRef e_audio_lib As cls_audio_lib, ByVal e_playlist_directory As String, ByVal e_extensions As String)
@@ -24,7 +24,7 @@ Public Class cls_playlist
 
     'sauvegarde de la playlist
     Public Sub save_playlist()
-        Dim t_data As LorvelorProperties.cls_listview_data
+        Dim t_data As DomotixProperties.cls_listview_data
         Dim row_playlist As ds_playlist.tbl_playlistRow
         Dim ds_playlist As New ds_playlist
 
@@ -49,7 +49,7 @@ Public Class cls_playlist
         Try
             ds_playlist.ReadXml(playlist_path)
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.log_error, "Music: impossible de charger la playlist: " & vbCrLf & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Music: impossible de charger la playlist: " & vbCrLf & ex.Message)
             ' An unreadable file is deleted so the next restore starts empty instead of failing on
             ' the same file again.
             IO.File.Delete(playlist_path)
@@ -101,7 +101,7 @@ Public Class cls_playlist
         Dim extension As String = e_path.Substring(e_path.LastIndexOf(".") + 1)
         Dim i As Integer
         Dim temp_list_track As ArrayList
-        Dim temp_t_data As LorvelorProperties.cls_listview_data
+        Dim temp_t_data As DomotixProperties.cls_listview_data
         Dim temp_oMp3Tag As cls_mp3tag
 
         Select Case extension
@@ -113,7 +113,7 @@ Public Class cls_playlist
                     For i = 0 To temp_list_track.Count - 1
                         temp_oMp3Tag = New cls_mp3tag
                         temp_oMp3Tag.init(audio_player, temp_list_track.Item(i).ToString)
-                        temp_t_data = New LorvelorProperties.cls_listview_data
+                        temp_t_data = New DomotixProperties.cls_listview_data
                         temp_t_data.add_info("list_item_path", temp_oMp3Tag.path)
                         temp_t_data.add_info("list_item_artist", temp_oMp3Tag.artist)
                         temp_t_data.add_info("list_item_title", temp_oMp3Tag.title)
@@ -122,13 +122,13 @@ Public Class cls_playlist
                         list_playlist.add_item(temp_t_data, True)
                     Next
                 Catch ex As Exception
-                    cls_log.log(cls_log.enum_log_criticity.log_error, "Erreur lors du chargement de la playlist :" & ex.Message)
+                    cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors du chargement de la playlist :" & ex.Message)
                 End Try
             Case Else
                 Dim oMp3Tag As New cls_mp3tag
                 oMp3Tag.init(audio_player, e_path)
 
-                Dim t_data As New LorvelorProperties.cls_listview_data
+                Dim t_data As New DomotixProperties.cls_listview_data
                 t_data.add_info("list_item_path", oMp3Tag.path)
                 t_data.add_info("list_item_artist", oMp3Tag.artist)
                 t_data.add_info("list_item_title", oMp3Tag.title)
@@ -155,7 +155,7 @@ Public Class cls_playlist
     End Sub
 
     Public Sub save_playlist_to_m3u(ByVal e_param As Object, ByVal e_param2 As Object)
-        Dim selected_item As LorvelorProperties.cls_listview_data
+        Dim selected_item As DomotixProperties.cls_listview_data
         Dim str_playlist_name As String
         Dim arraylist_playlist As ArrayList
         Dim str_playlist_path As String
@@ -234,7 +234,7 @@ Public Class cls_playlist
                     playlist = cls_audio_lib.get_random_mp3_from_genre(selected_genre_list)
             End Select
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.log_error, "Erreur lors de la création de la playlist: " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de la création de la playlist: " & ex.Message)
         End Try
 
         ' playlist stays Nothing when generation throws. Nothing is then added, but the wait
@@ -254,7 +254,7 @@ Public Class cls_playlist
     'remplit la liste des playlists sauvées
     Public Sub fill_list_saved_playlist()
         Dim str_playlist As String
-        Dim t_data As LorvelorProperties.cls_listview_data
+        Dim t_data As DomotixProperties.cls_listview_data
         Dim str_playlist_name As String
         list_saved_playlists.clear()
 
@@ -264,7 +264,7 @@ Public Class cls_playlist
                 ' "C:\lists\rock.m3u" gives "rock".
                 str_playlist_name = str_playlist.Substring(str_playlist.LastIndexOf("\") + 1)
                 str_playlist_name = str_playlist_name.Substring(0, str_playlist_name.LastIndexOf("."))
-                t_data = New LorvelorProperties.cls_listview_data
+                t_data = New DomotixProperties.cls_listview_data
                 t_data.add_info("list_item_name", str_playlist_name)
                 t_data.add_info("list_item_path", str_playlist)
                 list_saved_playlists.add_item(t_data, False)
@@ -317,7 +317,7 @@ Public Class cls_playlist
                 ' itself does not throw.
                 save_playlist()
             Catch ex As Exception
-                cls_log.log(cls_log.enum_log_criticity.log_error, "Erreur lors de la sauvegarde de la playlist audio")
+                cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de la sauvegarde de la playlist audio")
             End Try
         End If
         ' Set even after a failed save, so a second Dispose call does not retry.

@@ -2,7 +2,7 @@ Imports System.IO
 Imports Ripper
 Imports Yeti.MMedia
 Imports ZalviVo
-Imports LorvelorTools
+Imports DomotixTools
 
 ''' <summary>
 ''' Rips each track to a temporary WAV in the folder passed to rip, then encodes it with LAME to an

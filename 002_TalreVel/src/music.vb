@@ -1,12 +1,12 @@
 Imports ZalviVo
-Imports LorvelorTools
+Imports DomotixTools
 Imports Ripper
 
 
 Public Class music
-    Inherits LorvelorModules.cls_module_player
+    Inherits DomotixModules.cls_module_player
 
-    Public music_explorer As LorvelorProperties.cls_property_explorer
+    Public music_explorer As DomotixProperties.cls_property_explorer
 
     Const k_directory_count As Integer = 8
 
@@ -15,7 +15,7 @@ Public Class music
     Dim main_explorer As cls_main_music_explorer
 
     Dim obj_explorer As cls_audio_explorer
-    Public current_song_genre As LorvelorProperties.cls_property_string
+    Public current_song_genre As DomotixProperties.cls_property_string
 
     Dim obj_playlist As cls_playlist
     Dim obj_lyrics As cls_lyrics
@@ -28,7 +28,7 @@ Public Class music
 
     Dim playlist_directory As String
 
-    Public is_random As LorvelorProperties.cls_property_boolean
+    Public is_random As DomotixProperties.cls_property_boolean
 
     Sub New(ByVal e_module_directory As String, ByVal e_pref_directory As String)
         MyBase.New("music", e_module_directory, e_pref_directory)
@@ -61,13 +61,13 @@ Public Class music
                 ' Empty slots get a placeholder so the list always has k_directory_count entries
                 ' and the chosen index maps to a slot.
                 If name = "" Then
-                    name = LorvelorTools.cls_translation.get_translation("music", "free_directory_place")
+                    name = DomotixTools.cls_translation.get_translation("music", "free_directory_place")
                 End If
                 l_directories.Add(name)
             Next i_pref
 
             'demande la place
-            i = cls_binder.dialog_manager.show_choice(LorvelorTools.cls_translation.get_translation("music", "title_select_directory_place_to_set"), l_directories)
+            i = cls_binder.dialog_manager.show_choice(DomotixTools.cls_translation.get_translation("music", "title_select_directory_place_to_set"), l_directories)
             If i = -1 Then
                 Exit Do
 
@@ -76,11 +76,11 @@ Public Class music
             If pref.get_param("audio_dir" & i + 1) <> "" Then
                 'demande s'il faut modifier ou supprimer le répertoire
                 Dim l_actions As New ArrayList
-                l_actions.Add(LorvelorTools.cls_translation.get_translation("music", "change_directory"))
-                l_actions.Add(LorvelorTools.cls_translation.get_translation("music", "delete_directory"))
+                l_actions.Add(DomotixTools.cls_translation.get_translation("music", "change_directory"))
+                l_actions.Add(DomotixTools.cls_translation.get_translation("music", "delete_directory"))
 
                 Dim i_action As Integer
-                i_action = cls_binder.dialog_manager.show_choice(LorvelorTools.cls_translation.get_translation("music", "title_action_for_directory"), l_actions)
+                i_action = cls_binder.dialog_manager.show_choice(DomotixTools.cls_translation.get_translation("music", "title_action_for_directory"), l_actions)
                 If i_action = -1 Then
                     'sortir !
                     Exit Do
@@ -125,7 +125,7 @@ Public Class music
         If does_directories_are_set() = False Then
             ' The wait dialog is closed before the question is shown.
             cls_binder.dialog_manager.close_wait()
-            If cls_binder.dialog_manager.show_yes_no(LorvelorTools.cls_translation.get_translation("music", "alert_no_directory_set")) Then
+            If cls_binder.dialog_manager.show_yes_no(DomotixTools.cls_translation.get_translation("music", "alert_no_directory_set")) Then
                 set_directories(Nothing, Nothing)
             End If
         End If
@@ -185,24 +185,24 @@ Public Class music
     ''' Reads obj_playlist, obj_lyrics and main_explorer, so create_objects must have run first or
     ''' these lines fail with a null reference.
     ''' </summary>
-    Public Overrides Sub declare_properties(ByRef e_properties As LorvelorProperties.col_properties)
+    Public Overrides Sub declare_properties(ByRef e_properties As DomotixProperties.col_properties)
         MyBase.declare_properties(e_properties)
-        obj_playlist.list_playlist = New LorvelorProperties.cls_property_list("list_playlist", module_name)
+        obj_playlist.list_playlist = New DomotixProperties.cls_property_list("list_playlist", module_name)
         e_properties.add(obj_playlist.list_playlist)
 
-        obj_playlist.list_saved_playlists = New LorvelorProperties.cls_property_list("list_saved_playlists", module_name)
+        obj_playlist.list_saved_playlists = New DomotixProperties.cls_property_list("list_saved_playlists", module_name)
         e_properties.add(obj_playlist.list_saved_playlists)
 
-        music_explorer = New LorvelorProperties.cls_property_explorer("music_explorer", MyBase.module_name, main_explorer)
+        music_explorer = New DomotixProperties.cls_property_explorer("music_explorer", MyBase.module_name, main_explorer)
         e_properties.add(music_explorer)
 
-        current_song_genre = New LorvelorProperties.cls_property_string("current_song_genre", MyBase.module_name)
+        current_song_genre = New DomotixProperties.cls_property_string("current_song_genre", MyBase.module_name)
         e_properties.add(current_song_genre)
 
-        obj_lyrics.current_song_lyrics = New LorvelorProperties.cls_property_string("current_song_lyrics", MyBase.module_name)
+        obj_lyrics.current_song_lyrics = New DomotixProperties.cls_property_string("current_song_lyrics", MyBase.module_name)
         e_properties.add(obj_lyrics.current_song_lyrics)
 
-        is_random = New LorvelorProperties.cls_property_boolean("is_random", MyBase.module_name)
+        is_random = New DomotixProperties.cls_property_boolean("is_random", MyBase.module_name)
         e_properties.add(is_random)
 
 
@@ -218,10 +218,10 @@ Public Class music
     Public Overrides Sub create_objects()
         ' Slots must be registered before any get_param("audio_dirN") call below.
         For i_dir As Byte = 1 To k_directory_count
-            pref.add_parameter("audio_dir" & i_dir, "", LorvelorTools.cls_pref.enum_parameter_type.enum_string, "Répertoire " & i_dir, "Répertoire " & i_dir, True, "", "Tous")
+            pref.add_parameter("audio_dir" & i_dir, "", DomotixTools.cls_pref.enum_parameter_type.[string], "Répertoire " & i_dir, "Répertoire " & i_dir, True, "", "Tous")
         Next i_dir
         ' The default list has ';' on both sides of every extension.
-        pref.add_parameter("allowed_extensions", ";mp3;wma;cda;ogg;ape;flac;m3u;m4a;mp4;mpc;", LorvelorTools.cls_pref.enum_parameter_type.enum_string, "allowed_extensions", "extensions autorisées", True, "", "Tous")
+        pref.add_parameter("allowed_extensions", ";mp3;wma;cda;ogg;ape;flac;m3u;m4a;mp4;mpc;", DomotixTools.cls_pref.enum_parameter_type.[string], "allowed_extensions", "extensions autorisées", True, "", "Tous")
         pref.save()
 
         audio_player = New WellaVik.cls_audio_player(45)
@@ -239,7 +239,7 @@ Public Class music
                 file_to_copy = module_directory & "lorvelor_audio.mdb"
                 System.IO.File.Copy(file_to_copy, file_destination)
             Catch e_copy
-                cls_log.log(cls_log.enum_log_criticity.crash_or_dysfunction, "impossible de copier la base de données audio: " & e_copy.Message)
+                cls_log.log(cls_log.enum_log_criticity.error, "impossible de copier la base de données audio: " & e_copy.Message)
             End Try
 
         End If
@@ -276,7 +276,7 @@ Public Class music
         obj_explorer.remove_all_root_folder()
         For iname As Byte = 1 To k_directory_count
             If pref.get_param("audio_dir" & iname) <> "" Then
-                obj_explorer.root_folder &= pref.get_param("audio_dir" & iname)
+                obj_explorer.add_root_folder(pref.get_param("audio_dir" & iname))
             End If
         Next iname
         ' With no slot configured, the explorer falls back to partitions, desktop, removable
@@ -347,7 +347,7 @@ Public Class music
             total_time.value = audio_player.total_time()
             progress.value = CInt(audio_player.progress_purcent())
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.crash_or_dysfunction, "Erreur dans audio_player_evt_info_has_change : " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur dans audio_player_evt_info_has_change : " & ex.Message)
         End Try
     End Sub
 
@@ -373,7 +373,7 @@ Public Class music
             ' this thread would end the process.
             current_cover.value = current_mp3.get_picture()
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.crash_or_dysfunction, "Erreur lors de la recherche de l'image pour la chanson: " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de la recherche de l'image pour la chanson: " & ex.Message)
         End Try
 
     End Sub
@@ -433,7 +433,7 @@ Public Class music
 
             directory_name = pref.get_param("audio_dir" & iname)
             If directory_name <> "" AndAlso Not (IsNothing(directory_name)) Then
-                obj_indexer.root_folder &= directory_name
+                obj_indexer.add_root_folder(directory_name)
             End If
 
         Next iname
@@ -445,7 +445,7 @@ Public Class music
         Return True
     End Function
 
-    Public Overrides Sub declare_events(ByRef e_events As LorvelorEvent.col_event)
+    Public Overrides Sub declare_events(ByRef e_events As DomotixEvent.col_event)
         MyBase.declare_events(e_events)
         ' These names must match the strings passed to raise_event.
         e_events.add(module_name, "music_start", "Lecture d'un fichier audio")

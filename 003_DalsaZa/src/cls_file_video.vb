@@ -1,5 +1,5 @@
 Imports System.Text.RegularExpressions
-Imports LorvelorTools
+Imports DomotixTools
 
 ''' <summary>
 ''' Each search source implements two steps: get_propositions turns a file name into a list of
@@ -53,7 +53,7 @@ Public Class cls_film_search_es
                 Next
             End If
         Catch ex As Exception
-            ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.s_error, "Erreur lors de la récupération des infos d'un film (en es) " & ex.Message)
+            ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.error, "Erreur lors de la récupération des infos d'un film (en es) " & ex.Message)
         End Try
 
         Return result
@@ -215,7 +215,7 @@ Public Class cls_film_search_fr
                 Next
             End If
         Catch ex As Exception
-            ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.s_error, "Erreur lors de la récupération des infos d'un film: " & ex.Message)
+            ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.error, "Erreur lors de la récupération des infos d'un film: " & ex.Message)
         End Try
 
         Return result
@@ -305,7 +305,7 @@ Public Class cls_film_search_manager
     ''' <summary>
     ''' Spanish uses the Spanish site; every other language falls back to the French one.
     ''' </summary>
-    Public Sub New(ByVal e_language As LorvelorTools.cls_translation.enum_languages)
+    Public Sub New(ByVal e_language As DomotixTools.cls_translation.enum_languages)
         Select Case e_language
             Case cls_translation.enum_languages.spain
                 current_source = New cls_film_search_es

@@ -1,4 +1,4 @@
-Imports LorvelorTools
+Imports DomotixTools
 
 
 Public Class cls_film_search

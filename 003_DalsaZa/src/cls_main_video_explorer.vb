@@ -1,4 +1,4 @@
-Imports LorvelorTools
+Imports DomotixTools
 
 ''' <summary>
 ''' Dispatches virtual paths whose first segment ("disk", "genre", "year", "progress",
@@ -117,7 +117,7 @@ Public Class cls_main_video_explorer
                 If tail_path = "" Then
 
                     Dim folder_explorer As New ZalviVo.cls_explorer_item()
-                    folder_explorer.type = ZalviVo.enum_explorer_item_type.s_folder
+                    folder_explorer.type = ZalviVo.enum_explorer_item_type.folder
                     folder_explorer.text = cls_translation.get_translation("video", "progress_unseen")
                     ' The prefix loop below turns this path into "progress\progress_unseen\".
                     ' get_file_list then passes "progress_unseen\" to video_lib as the tail.
@@ -125,13 +125,13 @@ Public Class cls_main_video_explorer
                     result.add(folder_explorer)
 
                     folder_explorer = New ZalviVo.cls_explorer_item()
-                    folder_explorer.type = ZalviVo.enum_explorer_item_type.s_folder
+                    folder_explorer.type = ZalviVo.enum_explorer_item_type.folder
                     folder_explorer.text = cls_translation.get_translation("video", "progress_partial")
                     folder_explorer.path = "progress_partial\"
                     result.add(folder_explorer)
 
                     folder_explorer = New ZalviVo.cls_explorer_item()
-                    folder_explorer.type = ZalviVo.enum_explorer_item_type.s_folder
+                    folder_explorer.type = ZalviVo.enum_explorer_item_type.folder
                     folder_explorer.text = cls_translation.get_translation("video", "progress_seen")
                     folder_explorer.path = "progress_seen\"
                     result.add(folder_explorer)
@@ -156,8 +156,8 @@ Public Class cls_main_video_explorer
         Dim item_explorer As ZalviVo.cls_explorer_item
         ' Entries shown as drives are turned into folders once they are nested under a view.
         For Each item_explorer In result
-            If item_explorer.type = ZalviVo.enum_explorer_item_type.s_drive Then
-                item_explorer.type = ZalviVo.enum_explorer_item_type.s_folder
+            If item_explorer.type = ZalviVo.enum_explorer_item_type.root Then
+                item_explorer.type = ZalviVo.enum_explorer_item_type.folder
             End If
             ' Each path gets its view head in front, for example "Drama" becomes
             ' "genre\Drama". This runs on every returned item, including root_folders
@@ -176,49 +176,49 @@ Public Class cls_main_video_explorer
             Dim result As New ZalviVo.col_explorer_item
             Dim folder_explorer As ZalviVo.cls_explorer_item
             folder_explorer = New ZalviVo.cls_explorer_item()
-            folder_explorer.type = ZalviVo.enum_explorer_item_type.s_drive
+            folder_explorer.type = ZalviVo.enum_explorer_item_type.root
             folder_explorer.text = cls_translation.get_translation("video", "browse_per_disk")
             folder_explorer.path = "disk"
             result.add(folder_explorer)
 
             folder_explorer = New ZalviVo.cls_explorer_item()
-            folder_explorer.type = ZalviVo.enum_explorer_item_type.s_drive
+            folder_explorer.type = ZalviVo.enum_explorer_item_type.root
             folder_explorer.text = cls_translation.get_translation("video", "browse_per_genre")
             folder_explorer.path = "genre"
             result.add(folder_explorer)
 
             folder_explorer = New ZalviVo.cls_explorer_item()
-            folder_explorer.type = ZalviVo.enum_explorer_item_type.s_drive
+            folder_explorer.type = ZalviVo.enum_explorer_item_type.root
             folder_explorer.text = cls_translation.get_translation("video", "browse_per_year")
             folder_explorer.path = "year"
             result.add(folder_explorer)
 
             folder_explorer = New ZalviVo.cls_explorer_item()
-            folder_explorer.type = ZalviVo.enum_explorer_item_type.s_drive
+            folder_explorer.type = ZalviVo.enum_explorer_item_type.root
             folder_explorer.text = cls_translation.get_translation("video", "browse_per_progress")
             folder_explorer.path = "progress"
             result.add(folder_explorer)
 
             folder_explorer = New ZalviVo.cls_explorer_item()
-            folder_explorer.type = ZalviVo.enum_explorer_item_type.s_drive
+            folder_explorer.type = ZalviVo.enum_explorer_item_type.root
             folder_explorer.text = cls_translation.get_translation("video", "my_playlist")
             folder_explorer.path = "playlist"
             result.add(folder_explorer)
 
             folder_explorer = New ZalviVo.cls_explorer_item()
-            folder_explorer.type = ZalviVo.enum_explorer_item_type.s_drive
+            folder_explorer.type = ZalviVo.enum_explorer_item_type.root
             folder_explorer.text = cls_translation.get_translation("video", "all_movie")
             folder_explorer.path = "all"
             result.add(folder_explorer)
 
             folder_explorer = New ZalviVo.cls_explorer_item()
-            folder_explorer.type = ZalviVo.enum_explorer_item_type.s_drive
+            folder_explorer.type = ZalviVo.enum_explorer_item_type.root
             folder_explorer.text = cls_translation.get_translation("video", "search")
             folder_explorer.path = "search"
             result.add(folder_explorer)
 
             folder_explorer = New ZalviVo.cls_explorer_item()
-            folder_explorer.type = ZalviVo.enum_explorer_item_type.s_drive
+            folder_explorer.type = ZalviVo.enum_explorer_item_type.root
             folder_explorer.text = cls_translation.get_translation("video", "recent")
             folder_explorer.path = "recent"
             result.add(folder_explorer)

@@ -11,7 +11,7 @@ Public Class cls_movie_ant
         ' On a missing or unloadable file the result is Nothing, not an empty list, so callers
         ' must test for Nothing.
         If Not System.IO.File.Exists(e_path) Then
-            ZalviVo.cls_binder.dialog_manager.show_info(LorvelorTools.cls_translation.get_translation("video", "error_unable_to_find_file"))
+            ZalviVo.cls_binder.dialog_manager.show_info(DomotixTools.cls_translation.get_translation("video", "error_unable_to_find_file"))
             Return Nothing
         End If
 
@@ -20,7 +20,7 @@ Public Class cls_movie_ant
         Try
             l_xml_movie_ant.Load(e_path)
         Catch ex As Exception
-            ZalviVo.cls_binder.dialog_manager.show_info(LorvelorTools.cls_translation.get_translation("video", "error_enable_to_load_movie_ant_file"))
+            ZalviVo.cls_binder.dialog_manager.show_info(DomotixTools.cls_translation.get_translation("video", "error_enable_to_load_movie_ant_file"))
             Return Nothing
         End Try
 
@@ -69,7 +69,7 @@ Public Class cls_movie_ant
 
                                 l_result.add(l_film)
                             Catch ex As Exception
-                                ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.ERROR, "Erreur sur import movie ant: " & ex.Message)
+                                ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.error, "Erreur sur import movie ant: " & ex.Message)
                             End Try
                         Next
                     End If

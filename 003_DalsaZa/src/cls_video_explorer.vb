@@ -18,8 +18,8 @@ Public Class cls_video_explorer
     Public Overrides Function get_file_list(ByVal e_current_path As String) As ZalviVo.col_explorer_item
         ' A cache hit returns the stored collection as is, so neither the disk nor the tags
         ' are read again until the cache is reset.
-        If obj_cache.contains_data(ZalviVo.enum_explorer_item_type.s_file, e_current_path) Then
-            Return obj_cache.get_data(ZalviVo.enum_explorer_item_type.s_file, e_current_path)
+        If obj_cache.contains_data(ZalviVo.enum_explorer_item_type.file, e_current_path) Then
+            Return obj_cache.get_data(ZalviVo.enum_explorer_item_type.file, e_current_path)
         End If
         ' Files with no tags in the library are returned without extra info.
         Dim result As ZalviVo.col_explorer_item = MyBase.get_file_list(e_current_path)
@@ -46,19 +46,19 @@ Public Class cls_video_explorer
         ' Only listings of more than 30 items are cached. Smaller ones are rebuilt on every
         ' call.
         If result.Count > 30 Then
-            obj_cache.add(ZalviVo.enum_explorer_item_type.s_file, e_current_path, result)
+            obj_cache.add(ZalviVo.enum_explorer_item_type.file, e_current_path, result)
         End If
 
         Return result
     End Function
     Public Overrides Function get_folder_list(ByVal e_current_path As String) As ZalviVo.col_explorer_item
-        If obj_cache.contains_data(ZalviVo.enum_explorer_item_type.s_folder, e_current_path) Then
-            Return obj_cache.get_data(ZalviVo.enum_explorer_item_type.s_folder, e_current_path)
+        If obj_cache.contains_data(ZalviVo.enum_explorer_item_type.folder, e_current_path) Then
+            Return obj_cache.get_data(ZalviVo.enum_explorer_item_type.folder, e_current_path)
         End If
         Dim result As ZalviVo.col_explorer_item = MyBase.get_folder_list(e_current_path)
 
         If result.Count > 30 Then
-            obj_cache.add(ZalviVo.enum_explorer_item_type.s_folder, e_current_path, result)
+            obj_cache.add(ZalviVo.enum_explorer_item_type.folder, e_current_path, result)
         End If
         Return result
     End Function

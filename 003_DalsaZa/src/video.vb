@@ -517,7 +517,7 @@ Partial Public Class video
         For i = 1 To k_directory_count
             Dim tmp As String = pref.get_param("video_dir" & i.ToString)
             If tmp <> "" AndAlso Not IsNothing(tmp) Then
-                obj_indexer.root_folder += tmp
+                obj_indexer.add_root_folder(tmp)
 
             End If
 
@@ -602,10 +602,10 @@ Partial Public Class video
         For i = 1 To k_directory_count
             ' Every slot is declared with an empty default, and an empty value means the slot is
             ' free throughout this class.
-            pref.add_parameter("video_dir" & i.ToString, "", cls_pref.enum_parameter_type.normal_directory, "Répertoire " & i.ToString, "Répertoire " & i.ToString & " contenant des images ou photos", True, "", "Tous")
+            pref.add_parameter("video_dir" & i.ToString, "", cls_pref.enum_parameter_type.directory, "Répertoire " & i.ToString, "Répertoire " & i.ToString & " contenant des images ou photos", True, "", "Tous")
         Next
         ' Each extension is enclosed by semicolons, including the first and the last.
-        pref.add_parameter("allowed_extensions", ";avi;mpeg;mpg;mkv;wmv;dvix;divx;xvid;ps;ts;dvdmtx;ifo;iso;", cls_pref.enum_parameter_type.normal_directory, "allowed_extensions", "extensions autorisées", True, "", "Tous")
+        pref.add_parameter("allowed_extensions", ";avi;mpeg;mpg;mkv;wmv;dvix;divx;xvid;ps;ts;dvdmtx;ifo;iso;", cls_pref.enum_parameter_type.directory, "allowed_extensions", "extensions autorisées", True, "", "Tous")
         ' The parameters are saved before the objects below read allowed_extensions from them.
         pref.save()
 
@@ -645,7 +645,7 @@ Partial Public Class video
         For i = 1 To k_directory_count
             Dim directory As String = pref.get_param("video_dir" & i.ToString)
             If directory <> "" Then
-                Me.main_explorer.disk_explorer.root_folder += directory
+                Me.main_explorer.disk_explorer.add_root_folder(directory)
 
             End If
         Next

@@ -57,7 +57,7 @@ Public Class cls_translation
             node = doc.SelectSingleNode(str)
 
             If IsNothing(node) = False Then
-                s = node.Attributes.Item("value").Value
+                s = node.Attributes("value").Value
                 'on l'ajout dans le cache
                 Try
                     ' Add throws if the key is already cached. That exception is swallowed and the

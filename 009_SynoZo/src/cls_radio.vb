@@ -1,4 +1,4 @@
-Imports LorvelorTools
+Imports DomotixTools
 
 ''' <summary>
 ''' num is the wr_num for local stations but a 1-based list position for search results.

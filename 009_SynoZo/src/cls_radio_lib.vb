@@ -1,6 +1,6 @@
 Imports System.IO
 Imports ZalviVo
-Imports LorvelorTools
+Imports DomotixTools
 
 ''' <summary>
 ''' Explorer source over the station list. ds holds table 0 read from webradio.xml, and every edit
@@ -69,7 +69,7 @@ Public Class cls_radio_lib
 			t_webradio.text = item("wr_nom").ToString
 			t_webradio.path = item("wr_url").ToString
 			t_webradio.t_info.Add("list_item_num", item("wr_num").ToString)
-			t_webradio.type = enum_explorer_item_type.item_file
+			t_webradio.type = enum_explorer_item_type.file
 			' Logos are named after wr_num, e.g. station 1005 uses logo\1005.jpg.
 			t_webradio.image = cls_image.load_image(logo_directory & "\" & item("wr_num").ToString & ".jpg", False)
 			ret.add(t_webradio)
@@ -100,7 +100,7 @@ Public Class cls_radio_lib
 				If t_webradio.text.Length > 2 Then
 					t_webradio.text = t_webradio.text.Substring(0, 1).ToUpper + t_webradio.text.Substring(1).ToLower
 				End If
-				t_webradio.type = enum_explorer_item_type.item_folder
+				t_webradio.type = enum_explorer_item_type.folder
 				If ret.does_item_text_exist(t_webradio.text) = False Then
 					ret.add(t_webradio)
 				End If
@@ -109,7 +109,7 @@ Public Class cls_radio_lib
 			' Pseudo-folder matched by the "all" check in get_file_list.
 			t_webradio.path = "all"
 			t_webradio.text = "Toutes"
-			t_webradio.type = enum_explorer_item_type.item_folder
+			t_webradio.type = enum_explorer_item_type.folder
 			ret.add(t_webradio)
 			ret.sort()
 			Return ret

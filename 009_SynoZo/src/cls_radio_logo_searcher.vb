@@ -1,4 +1,4 @@
-Imports LorvelorTools
+Imports DomotixTools
 Imports ZalviVo
 Imports System.Text.RegularExpressions
 Public Class cls_radio_logo_searcher

@@ -1,5 +1,5 @@
 Imports System.Text.RegularExpressions
-Imports LorvelorTools
+Imports DomotixTools
 Imports ZalviVo
 Public Class cls_webradio_search
 	Private radio_db_path As String

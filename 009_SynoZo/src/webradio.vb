@@ -1,9 +1,9 @@
 Option Strict On
 Imports ZalviVo
-Imports ZalviVo.LorvelorModules
-Imports ZalviVo.LorvelorProperties
-Imports ZalviVo.LorvelorMethods
-Imports LorvelorTools
+Imports ZalviVo.DomotixModules
+Imports ZalviVo.DomotixProperties
+Imports ZalviVo.DomotixMethods
+Imports DomotixTools
 Imports WellaVik
 
 ''' <summary>
@@ -213,7 +213,7 @@ Public Class webradio : Inherits cls_module_player
 
     Public Overrides Sub create_objects()
         ' The parameter is declared and saved before radio_lib and the searcher are built.
-        MyBase.pref.add_parameter("auto_update_list", "True", cls_pref.enum_parameter_type.t_boolean, "Mettre a jour automatiquemetn al liste des radios", ":p", True, "", "Tous")
+        MyBase.pref.add_parameter("auto_update_list", "True", cls_pref.enum_parameter_type.[boolean], "Mettre a jour automatiquemetn al liste des radios", ":p", True, "", "Tous")
         MyBase.pref.save()
 
         Me.radio_lib = New cls_radio_lib(MyBase.pref_directory)
@@ -312,7 +312,7 @@ Public Class webradio : Inherits cls_module_player
             ' logged and the refresh still happens.
             System.IO.File.Copy(path, dest, True)
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.t_major, "Impossible de copier l'image pour la radio: " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Impossible de copier l'image pour la radio: " & ex.Message)
         End Try
 
         radio_explorer.update_your_target()
@@ -335,7 +335,7 @@ Public Class webradio : Inherits cls_module_player
             If System.IO.File.Exists(dest) Then System.IO.File.Delete(dest)
             img.Save(dest)
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.t_major, "Impossible de copier l'image pour la radio: " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Impossible de copier l'image pour la radio: " & ex.Message)
         End Try
 
         radio_explorer.update_your_target()

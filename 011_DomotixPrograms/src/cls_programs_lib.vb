@@ -44,7 +44,7 @@ Public Class cls_programs_lib
             If DirectCast(oManagerItem.Value, cls_program).category = e_current_path Or (e_current_path = cls_translation.get_translation("programs", "all_programs")) Then
                 newItem = New cls_explorer_item
                 newItem.path = DirectCast(oManagerItem.Value, cls_program).name
-                newItem.type = enum_explorer_item_type.program
+                newItem.type = enum_explorer_item_type.file
                 newItem.text = DirectCast(oManagerItem.Value, cls_program).name
                 newItem.image = DirectCast(oManagerItem.Value, cls_program).img
                 r_t_explorer_item.add(newItem)

@@ -91,14 +91,14 @@ Public Class domotix_update
 
     Public Overrides Sub create_objects()
         MyBase.create_objects()
-        pref.add_parameter("enable_stable_update", "True", DomotixTools.cls_pref.enum_parameter_type.boolean, "Activer les maj stables", "", False, "", "Tous")
-        pref.add_parameter("enable_beta_update", "False", DomotixTools.cls_pref.enum_parameter_type.boolean, "Activer les maj béta", "", False, "", "Tous")
-        pref.add_parameter("create_backup_copy", "True", DomotixTools.cls_pref.enum_parameter_type.boolean, "Créer une copie de sauvegarde lors de la mise à jour", "", False, "", "Tous")
+        pref.add_parameter("enable_stable_update", "True", DomotixTools.cls_pref.enum_parameter_type.[boolean], "Activer les maj stables", "", False, "", "Tous")
+        pref.add_parameter("enable_beta_update", "False", DomotixTools.cls_pref.enum_parameter_type.[boolean], "Activer les maj béta", "", False, "", "Tous")
+        pref.add_parameter("create_backup_copy", "True", DomotixTools.cls_pref.enum_parameter_type.[boolean], "Créer une copie de sauvegarde lors de la mise à jour", "", False, "", "Tous")
         pref.save()
     End Sub
 
     Private Sub get_updates()
-        cls_log.log(cls_log.enum_log_criticity.notice, "Recherche des maj")
+        cls_log.log(cls_log.enum_log_criticity.info, "Recherche des maj")
         Dim ws As New ws_update.ws_update
         ws.Proxy = System.Net.WebProxy.GetDefaultProxy()
         ws.Proxy.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials

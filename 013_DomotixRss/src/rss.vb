@@ -65,7 +65,7 @@ Public Class rss
 
     Public Overrides Sub create_objects()
         Dim num As Byte
-        pref.add_parameter("alert_on_new_rss", "True", DomotixTools.cls_pref.enum_parameter_type.boolean_type, "Nom du flux rss no " & num, "nom du flux rss no " & num, True, "", "Tous")
+        pref.add_parameter("alert_on_new_rss", "True", DomotixTools.cls_pref.enum_parameter_type.[boolean], "Nom du flux rss no " & num, "nom du flux rss no " & num, True, "", "Tous")
         pref.save()
 
         obj_search = New cls_rss_searcher()

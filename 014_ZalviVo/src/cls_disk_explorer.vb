@@ -1,5 +1,5 @@
 Imports System.IO
-Imports LorvelorTools
+Imports DomotixTools
 
 ''' <summary>
 ''' Lists drives, folders and files as cls_explorer_item entries for browsing, and keeps files only

@@ -148,12 +148,12 @@ Public Class communication_module
 
     Public Overrides Sub create_objects()
         MyBase.create_objects()
-        pref.add_parameter("server_port", "667", cls_pref.enum_parameter_type.integer_value, "Port a ecouter pour le serveur", "", False, "", "Tous")
-        pref.add_parameter("client_port", "666", cls_pref.enum_parameter_type.integer_value, "Port écouté par les clients", "", False, "", "Tous")
-        pref.add_parameter("mode", "aucun", cls_pref.enum_parameter_type.integer_value, "Mode client ou serveur", "", False, "", "Tous")
-        pref.add_parameter("enable_communication", "false", cls_pref.enum_parameter_type.integer_value, "Activer la communication", "", False, "", "Tous")
-        pref.add_parameter("network_name", cls_computer.current_ip, cls_pref.enum_parameter_type.integer_value, "Nom de l'ordinateur sur le réseau domotix", "", False, "", "Tous")
-        pref.add_parameter("msg_format", "binary", cls_pref.enum_parameter_type.integer_value, "Format des msg echangés", "", False, "", "Tous")
+        pref.add_parameter("server_port", "667", cls_pref.enum_parameter_type.[integer], "Port a ecouter pour le serveur", "", False, "", "Tous")
+        pref.add_parameter("client_port", "666", cls_pref.enum_parameter_type.[integer], "Port écouté par les clients", "", False, "", "Tous")
+        pref.add_parameter("mode", "aucun", cls_pref.enum_parameter_type.[integer], "Mode client ou serveur", "", False, "", "Tous")
+        pref.add_parameter("enable_communication", "false", cls_pref.enum_parameter_type.[integer], "Activer la communication", "", False, "", "Tous")
+        pref.add_parameter("network_name", cls_computer.current_ip, cls_pref.enum_parameter_type.[integer], "Nom de l'ordinateur sur le réseau domotix", "", False, "", "Tous")
+        pref.add_parameter("msg_format", "binary", cls_pref.enum_parameter_type.[integer], "Format des msg echangés", "", False, "", "Tous")
         pref.save()
     End Sub
 
@@ -174,19 +174,19 @@ Public Class communication_module
         communication_impossible = False
         If Not IsNothing(e_msg) Then
             Select Case e_msg.msg_type
-                Case enum_tcp_msg_type.execute
+                Case enum_tcp_msg_type.execute_function
                     If IsNothing(e_msg.param2) Then e_msg.param2 = ""
                     If Not IsNothing(e_msg.param1) Then
                         cls_binder.execute(e_msg.param1.ToString, e_msg.param2.ToString, Nothing)
                     End If
-                Case enum_tcp_msg_type.add_server_property_handler
+                Case enum_tcp_msg_type.bind_to_property
                     bindings_server.add(e_msg.param1.ToString, e_msg.from)
                     If TypeOf e_msg.param2 Is DomotixTools.col_sh_data Then
                         cls_binder.bind_property_to_src(e_msg.param1.ToString, Me, CType(e_msg.param2, DomotixTools.col_sh_data))
                     Else
                         cls_binder.bind_property_to_src(e_msg.param1.ToString, Me, Nothing)
                     End If
-                Case enum_tcp_msg_type.update_server_property
+                Case enum_tcp_msg_type.value_has_changes
                     Dim property_name As String = e_msg.param1.ToString
                     Dim binding As cls_client_binding = bindings_client.get_item_by_property_name(property_name)
                     If Not IsNothing(binding) Then
@@ -312,7 +312,7 @@ Public Class communication_module
             Dim msg As New cls_tcp_message
             msg.from = cls_computer.current_ip
             msg.to = server_ip.value
-            msg.msg_type = enum_tcp_msg_type.execute
+            msg.msg_type = enum_tcp_msg_type.execute_function
             msg.param1 = method_name
             msg.param2 = method_param
             obj_communication.send_msg(msg)
@@ -323,7 +323,7 @@ Public Class communication_module
         Dim msg As New cls_tcp_message
         msg.from = cls_computer.current_ip
         msg.to = server_ip.value
-        msg.msg_type = enum_tcp_msg_type.add_server_property_handler
+        msg.msg_type = enum_tcp_msg_type.bind_to_property
         msg.param1 = e_property_name
         msg.param2 = e_target.get_bind_parameters
         obj_communication.send_msg(msg)
@@ -349,7 +349,7 @@ Public Class communication_module
             Dim msg As New cls_tcp_message
             msg.from = cls_computer.current_ip
             msg.to = server_ip.value
-            msg.msg_type = enum_tcp_msg_type.add_server_property_handler
+            msg.msg_type = enum_tcp_msg_type.bind_to_property
             msg.param1 = binding.property_name
             msg.param2 = ""
             obj_communication.send_msg(msg)
@@ -362,27 +362,27 @@ Public Class communication_module
         End If
     End Sub
 
-    Public Function get_bind_parameters() As DomotixTools.col_sh_data Implements DomotixProperties.i_bindable_target.get_bind_parameters
+    Public Function get_bind_parameters() As DomotixTools.col_sh_data Implements i_bindable_target.get_bind_parameters
         Return New col_sh_data()
     End Function
 
-    Public Property h_sources() As DomotixProperties.col_source Implements DomotixProperties.i_bindable_target.h_sources
+    Public Property h_sources() As col_source Implements i_bindable_target.h_sources
         Get
             Return Nothing
         End Get
-        Set(ByVal Value As DomotixProperties.col_source)
+        Set(ByVal Value As col_source)
 
         End Set
     End Property
 
-    Public Sub update_my_information(ByVal e_property As String, ByRef e_value As Object) Implements DomotixProperties.i_bindable_target.update_my_information
+    Public Sub update_my_information(ByVal e_property As String, ByRef e_value As Object) Implements i_bindable_target.update_my_information
         Dim binding As cls_server_binding = bindings_server.get_item_by_property_name(e_property)
         If Not IsNothing(binding) Then
             For i As Integer = 0 To binding.client_ip.Count - 1
                 Dim msg As New cls_tcp_message
                 msg.from = cls_computer.current_ip
                 msg.to = binding.client_ip.Item(i).ToString
-                msg.msg_type = enum_tcp_msg_type.update_server_property
+                msg.msg_type = enum_tcp_msg_type.value_has_changes
                 msg.param1 = e_property
                 msg.param2 = e_value
                 obj_communication.send_msg(msg)
@@ -391,7 +391,7 @@ Public Class communication_module
         End If
     End Sub
 
-    Public ReadOnly Property target_id() As Integer Implements DomotixProperties.i_bindable_target.target_id
+    Public ReadOnly Property target_id() As Integer Implements i_bindable_target.target_id
         Get
             Return -1
         End Get

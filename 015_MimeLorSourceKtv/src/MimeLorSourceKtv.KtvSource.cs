@@ -129,10 +129,10 @@ namespace MimeLorSourceKtv
 			// When neither folder yields a file, an empty list is returned rather than an error.
 			if (Operators.CompareString(channelFile, "", false) == 0)
 			{
-				cls_log.log(cls_log.enum_log_criticity.CRITICITY_IMPORTANT_INFO, "Impossible de localiser le fichier des chaines");
+				cls_log.log(cls_log.enum_log_criticity.error, "Impossible de localiser le fichier des chaines");
 				return channels;
 			}
-			cls_log.log(cls_log.enum_log_criticity.CRITICITY_IMPORTANT_INFO, "Fichiers des chaines pour KTV: " + channelFile);
+			cls_log.log(cls_log.enum_log_criticity.info, "Fichiers des chaines pour KTV: " + channelFile);
 			StreamReader streamReader = new StreamReader(channelFile);
 			// Each line is tested against all three patterns before the null check, so the loop
 			// stops only after the final null read.
@@ -163,7 +163,7 @@ namespace MimeLorSourceKtv
 				}
 			}
 			streamReader.Close();
-			cls_log.log(cls_log.enum_log_criticity.CRITICITY_IMPORTANT_INFO, Conversions.ToString(channels.Count) + " Chaines trouvées dans le fichier " + channelFile);
+			cls_log.log(cls_log.enum_log_criticity.info, Conversions.ToString(channels.Count) + " Chaines trouvées dans le fichier " + channelFile);
 			return channels;
 		}
 
@@ -194,7 +194,7 @@ namespace MimeLorSourceKtv
 			this.coef = -1;
 			this.ctrl = new uc_source_control();
 			this.pref = new cls_pref(this.working_path + "\\ktv.xml");
-			this.pref.add_parameter("ktv_directory", "C:\\Program Files\\K!TV\\", cls_pref.enum_parameter_type.PARAM_DIRECTORY_TYPE, "Dossier KTV", "Dossier d'installation de KTV", true, "", "Tous");
+			this.pref.add_parameter("ktv_directory", "C:\\Program Files\\K!TV\\", cls_pref.enum_parameter_type.directory, "Dossier KTV", "Dossier d'installation de KTV", true, "", "Tous");
 			this.read_ktv_files();
 			string className = null;
 			// The centre's own window is looked up by title so focus can be handed back after
@@ -325,7 +325,7 @@ namespace MimeLorSourceKtv
 				catch (Exception ex)
 				{
 					ProjectData.SetProjectError(ex);
-					cls_log.log(cls_log.enum_log_criticity.CRITICITY_ERROR, "impossible de renommer le fichier d'enregistrement pour KTV: " + ex.Message);
+					cls_log.log(cls_log.enum_log_criticity.error, "impossible de renommer le fichier d'enregistrement pour KTV: " + ex.Message);
 					ProjectData.ClearProjectError();
 				}
 			}
@@ -337,7 +337,7 @@ namespace MimeLorSourceKtv
 		{
 			if (!File.Exists(this.ktv_path))
 			{
-				cls_log.log(cls_log.enum_log_criticity.CRITICITY_ERROR, "Impossible de lancer KTV a cet emplacement: " + this.ktv_path);
+				cls_log.log(cls_log.enum_log_criticity.error, "Impossible de lancer KTV a cet emplacement: " + this.ktv_path);
 				cls_binder.dialog_manager.show_info(cls_translation.get_translation("tv", "ktv_path_is_incorrect", new string[0]));
 			}
 			else
@@ -374,7 +374,7 @@ namespace MimeLorSourceKtv
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				cls_log.log(cls_log.enum_log_criticity.CRITICITY_ERROR, "Impossible de fermer ktv: " + ex.Message);
+				cls_log.log(cls_log.enum_log_criticity.error, "Impossible de fermer ktv: " + ex.Message);
 				ProjectData.ClearProjectError();
 			}
 			try
@@ -384,7 +384,7 @@ namespace MimeLorSourceKtv
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				cls_log.log(cls_log.enum_log_criticity.CRITICITY_ERROR, "Impossible de unhooker ktv: " + ex.Message);
+				cls_log.log(cls_log.enum_log_criticity.error, "Impossible de unhooker ktv: " + ex.Message);
 				ProjectData.ClearProjectError();
 			}
 			// Cleared even when closing or unhooking failed, so the next show_channel launches
@@ -475,7 +475,7 @@ namespace MimeLorSourceKtv
 			this.zoomout_ini_path = Conversions.ToString(this.pref.get_param("ktv_directory")) + "Plugins\\ZoomOut\\ZoomOut.ini";
 			if (!File.Exists(this.ktv_path))
 			{
-				cls_log.log(cls_log.enum_log_criticity.CRITICITY_IMPORTANT_INFO, "Erreur: impossible de trouver le logiciel KTV à cet emplacement: " + this.ktv_path);
+				cls_log.log(cls_log.enum_log_criticity.error, "Erreur: impossible de trouver le logiciel KTV à cet emplacement: " + this.ktv_path);
 			}
 			else
 			{
@@ -494,7 +494,7 @@ namespace MimeLorSourceKtv
 				}
 				else
 				{
-					cls_log.log(cls_log.enum_log_criticity.CRITICITY_IMPORTANT_INFO, "Erreur: impossible d'éditer le fichier de préférence KTV. Fichier introuvable");
+					cls_log.log(cls_log.enum_log_criticity.error, "Erreur: impossible d'éditer le fichier de préférence KTV. Fichier introuvable");
 				}
 				this.update_zoomout_ini_file();
 			}

@@ -81,7 +81,7 @@ Public MustInherit Class cls_component_exe_base : Inherits cls_component_base
             ' A command that cannot be started is shown on screen and logged with its text, so
             ' the exception never reaches the caller.
             ZalviVo.cls_binder.dialog_manager.show_alert(Nothing, "Erreur...", 3)
-            ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.errors, "Erreur lors de l'execution de la commande " & e_cmd & " : " & ex.Message)
+            ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.error, "Erreur lors de l'execution de la commande " & e_cmd & " : " & ex.Message)
 
         End Try
 

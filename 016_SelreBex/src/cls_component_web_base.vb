@@ -181,7 +181,7 @@ Public MustInherit Class cls_component_web_base : Inherits cls_component_base
 
         ' The call's result is discarded, and callers store the new level right after it
         ' returns.
-        Call LorvelorTools.cls_http.instance.get_url(e_url)
+        Call DomotixTools.cls_http.instance.get_url(e_url)
 
     End Sub
 

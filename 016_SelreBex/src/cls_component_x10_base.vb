@@ -407,7 +407,7 @@ Public MustInherit Class cls_component_x10_base : Inherits cls_component_base
             If IsNothing(_controller) Then
                 Try
 
-                    ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.infos, "Initialisation du controler X10")
+                    ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.info, "Initialisation du controler X10")
                     Select Case _controller_type
 
                         Case "CM11"
@@ -421,7 +421,7 @@ Public MustInherit Class cls_component_x10_base : Inherits cls_component_base
                 Catch ex As Exception
 
                     ZalviVo.cls_binder.dialog_manager.show_alert(Nothing, "Controlleur introuvable", 5)
-                    ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.errors, "Erreur lors de l'initialisation du controller x10: " & ex.Message)
+                    ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.error, "Erreur lors de l'initialisation du controller x10: " & ex.Message)
 
                 End Try
             End If

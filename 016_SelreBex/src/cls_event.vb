@@ -1,12 +1,12 @@
 Public Class cls_event
-    Implements ZalviVo.LorvelorProperties.i_listview_data
+    Implements ZalviVo.DomotixProperties.i_listview_data
 
     Public num As Long
     Public code, name As String
 
     Public scenario As cls_scenario
 
-    Public Function get_listview_data() As System.Collections.Hashtable Implements ZalviVo.LorvelorProperties.i_listview_data.get_listview_data
+    Public Function get_listview_data() As System.Collections.Hashtable Implements ZalviVo.DomotixProperties.i_listview_data.get_listview_data
         Dim res As New Hashtable()
         res.Add("list_item_num", num)
         res.Add("list_item_code", code)

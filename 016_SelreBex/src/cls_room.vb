@@ -1,5 +1,5 @@
 Public Class cls_room
-    Implements ZalviVo.LorvelorProperties.i_listview_data
+    Implements ZalviVo.DomotixProperties.i_listview_data
 
     Public num As Long
     Public name As String
@@ -9,7 +9,7 @@ Public Class cls_room
     Public Overrides Function ToString() As String
         Return name
     End Function
-    Public Function get_listview_data() As Hashtable Implements ZalviVo.LorvelorProperties.i_listview_data.get_listview_data
+    Public Function get_listview_data() As Hashtable Implements ZalviVo.DomotixProperties.i_listview_data.get_listview_data
         Dim res As New Hashtable()
 
         res.Add("list_item_name", name)

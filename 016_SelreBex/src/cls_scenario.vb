@@ -65,7 +65,7 @@ Public Class col_scenario_action
     End Sub
 End Class
 Public Class cls_scenario
-    Implements ZalviVo.LorvelorProperties.i_listview_data
+    Implements ZalviVo.DomotixProperties.i_listview_data
     Public num As Long
     Public name As String
     Public actions As col_scenario_action
@@ -77,7 +77,7 @@ Public Class cls_scenario
     End Function
 
     'mantain compatibility with cls_component
-    Public Function get_listview_data() As Hashtable Implements ZalviVo.LorvelorProperties.i_listview_data.get_listview_data
+    Public Function get_listview_data() As Hashtable Implements ZalviVo.DomotixProperties.i_listview_data.get_listview_data
         Dim res As New Hashtable()
 
         ' The number is stored as a prefixed string, e.g. num 7 gives "scenario_7".

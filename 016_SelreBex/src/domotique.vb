@@ -156,11 +156,11 @@ Public Class domotique
 
         ' Registers each parameter with its default, such as COM1 and CM11 here. The save that
         ' follows writes them.
-        pref.add_parameter("x10_com_port", "COM1", DomotixTools.cls_pref.enum_parameter_type.s, "Port com pour le x10", "", True, , "Tous")
-        pref.add_parameter("x10_controller", "CM11", DomotixTools.cls_pref.enum_parameter_type.s, "Type de controller X10", "", True, , "Tous")
-        pref.add_parameter("door_event", "", DomotixTools.cls_pref.enum_parameter_type.s, "Evenement déclenchant la sonnette", "", True, , "Tous")
-        pref.add_parameter("door_camera_url", "", DomotixTools.cls_pref.enum_parameter_type.s, "Url de visualisation de la caméra", "", True, , "Tous")
-        pref.add_parameter("door_scenario_num", "", DomotixTools.cls_pref.enum_parameter_type.s, "Scénario a executer pour ouvrir la porte", "", True, , "Tous")
+        pref.add_parameter("x10_com_port", "COM1", DomotixTools.cls_pref.enum_parameter_type.[string], "Port com pour le x10", "", True, , "Tous")
+        pref.add_parameter("x10_controller", "CM11", DomotixTools.cls_pref.enum_parameter_type.[string], "Type de controller X10", "", True, , "Tous")
+        pref.add_parameter("door_event", "", DomotixTools.cls_pref.enum_parameter_type.[string], "Evenement déclenchant la sonnette", "", True, , "Tous")
+        pref.add_parameter("door_camera_url", "", DomotixTools.cls_pref.enum_parameter_type.[string], "Url de visualisation de la caméra", "", True, , "Tous")
+        pref.add_parameter("door_scenario_num", "", DomotixTools.cls_pref.enum_parameter_type.[string], "Scénario a executer pour ouvrir la porte", "", True, , "Tous")
 
         pref.save()
 
@@ -445,7 +445,7 @@ Public Class domotique
             Next
             list_scenario_actions.update_your_target()
         Else
-            ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.e, "No de scénario invalide")
+            ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.error, "No de scénario invalide")
         End If
     End Sub
     Public Sub customize_action_state(ByVal e_param As Object, ByVal e_param2 As Object)
@@ -794,7 +794,7 @@ Public Class domotique
     Public Overrides Sub on_event_raised(ByVal e_event As ZalviVo.DomotixEvent.cls_event, ByVal e_param As Object)
         MyBase.on_event_raised(e_event, e_param)
 
-        ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.d, "Execution du scénario lié à l'évènement " & e_event.module & "." & e_event.code)
+        ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.debug, "Execution du scénario lié à l'évènement " & e_event.module & "." & e_event.code)
 
         ' The lookup key is "module.code". An event with module "domotique" and code "door_ring"
         ' is played as "domotique.door_ring".

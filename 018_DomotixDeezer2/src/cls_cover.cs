@@ -89,7 +89,7 @@ namespace DomotixDeezer2
             }
             catch (Exception ex)
             {
-                ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.LOG_TYPE_ERROR, "Erreur lors de la récupération de l'image: " + ex.Message);
+                ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.error, "Erreur lors de la récupération de l'image: " + ex.Message);
             }
             return o_image;
         }

@@ -161,7 +161,7 @@ namespace DomotixDeezer2
             }
             else
             {
-                cls_log.log(cls_log.enum_log_criticity.LOG_TYPE_ERROR, "Le modele html pour deezer n'est pas disponible à cet emplacement: " + t_path);
+                cls_log.log(cls_log.enum_log_criticity.error, "Le modele html pour deezer n'est pas disponible à cet emplacement: " + t_path);
             }
 
             html_path = module_directory + "deezer.html";
@@ -301,7 +301,7 @@ namespace DomotixDeezer2
             }
             catch (Exception ex)
             {
-                cls_log.log(cls_log.enum_log_criticity.LOG_TYPE_ERROR, "Impossible de charger la playlist deezer: " + ex.Message);
+                cls_log.log(cls_log.enum_log_criticity.error, "Impossible de charger la playlist deezer: " + ex.Message);
             }
         }
 
@@ -328,7 +328,7 @@ namespace DomotixDeezer2
             }
             catch (Exception ex)
             {
-                cls_log.log(cls_log.enum_log_criticity.LOG_TYPE_ERROR, "Impossible de sauvegarder la playlist deezer: " + ex.Message);
+                cls_log.log(cls_log.enum_log_criticity.error, "Impossible de sauvegarder la playlist deezer: " + ex.Message);
             }
         }
 
@@ -371,7 +371,7 @@ namespace DomotixDeezer2
             }
             catch (Exception ex)
             {
-                cls_log.log(cls_log.enum_log_criticity.LOG_TYPE_ERROR, "Erreur lors de la recherche de l'image pour la chanson: " + ex.Message);
+                cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de la recherche de l'image pour la chanson: " + ex.Message);
             }
         }
 

@@ -8,7 +8,7 @@ Imports Un4seen.Bass.AddOn.Aac
 Imports Un4seen.Bass.AddOn.Mpc
 Imports System.Xml
 Imports System.Runtime.InteropServices
-Imports LorvelorTools
+Imports DomotixTools
 Imports Un4seen.Bass.AddOn.Tags
 
 ''' <summary>

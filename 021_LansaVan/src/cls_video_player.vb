@@ -1,5 +1,5 @@
-Imports LorvelorTools
-Imports LorvelorVlc
+Imports DomotixTools
+Imports DomotixVlc
 Public Class cls_video_player
     Inherits Panel
     ''' <summary>

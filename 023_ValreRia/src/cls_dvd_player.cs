@@ -520,9 +520,9 @@ namespace ValreRia
             i=checked((int) Microsoft.VisualBasic.DateAndTime.DateDiff(Microsoft.VisualBasic.DateInterval.Second, dm_DateRestant, dm_DateDurée, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1));
 
             this.current_chapitre = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(this.currnChapter) + "/" + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(this.chapter_count);
-            this.remaining_time= LorvelorTools.cls_tools.second_to_time(i,true,true);
-            this.duration=LorvelorTools.cls_tools.second_to_time(checked((int) this.TotalTitleTime.bHours * 3600 + checked((int) this.TotalTitleTime.bMinutes * 60) + checked((int) this.TotalTitleTime.bSeconds)),false,true);
-            this.elapsed_time=LorvelorTools.cls_tools.second_to_time(checked((int) this.currnTime.bHours * 3600 + checked((int) this.currnTime.bMinutes * 60) + checked((int) this.currnTime.bSeconds)),false,true);
+            this.remaining_time= DomotixTools.cls_tools.second_to_time(i,true,true);
+            this.duration=DomotixTools.cls_tools.second_to_time(checked((int) this.TotalTitleTime.bHours * 3600 + checked((int) this.TotalTitleTime.bMinutes * 60) + checked((int) this.TotalTitleTime.bSeconds)),false,true);
+            this.elapsed_time=DomotixTools.cls_tools.second_to_time(checked((int) this.currnTime.bHours * 3600 + checked((int) this.currnTime.bMinutes * 60) + checked((int) this.currnTime.bSeconds)),false,true);
             this.current_title=Microsoft.VisualBasic.CompilerServices.Conversions.ToString(this.currnTitle) + "/" + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(this.get_title_number());
 
             if(this.evt_information_has_changeEvent!=null)

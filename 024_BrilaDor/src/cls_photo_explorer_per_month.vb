@@ -59,7 +59,7 @@ Public Class cls_photo_explorer_per_month
                 For i = 0 To col_dates.Count - 1
                     obj_Item = New cls_explorer_item
                     obj_Date = Date.Parse(col_dates(i).ToString())
-                    obj_Item.type = enum_explorer_item_type.directory
+                    obj_Item.type = enum_explorer_item_type.folder
                     ' The label is the year, then the current culture's month name from MonthName.
                     obj_Item.text = obj_Date.Year & " - " & MonthName(obj_Date.Month)
                     ' The path is the date's ToString. get_file_list and

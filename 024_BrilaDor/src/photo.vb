@@ -289,10 +289,10 @@ Public Class photo
         Dim i As Byte
         For i = 1 To k_directory_count
             ' The slot names picture_dir1 to picture_dir8 match every loop over k_directory_count.
-            pref.add_parameter("picture_dir" & i, "", cls_pref.enum_parameter_type.s_directory, "Répertoire " & i, "Répertoire " & i & " contenant des images ou photos", True, "", "Tous")
+            pref.add_parameter("picture_dir" & i, "", cls_pref.enum_parameter_type.directory, "Répertoire " & i, "Répertoire " & i & " contenant des images ou photos", True, "", "Tous")
         Next
-        pref.add_parameter("default_slideshow_interval", "4", cls_pref.enum_parameter_type.i_integer, "Interval par défaut pour le diaporama", "Interval par défaut pour le diaporama", True, "", "Tous")
-        pref.add_parameter("enable_slideshow_interval_setting", "true", cls_pref.enum_parameter_type.b_boolean, "permettre de définir le temps entre 2 images ?", "", True, "", "Tous")
+        pref.add_parameter("default_slideshow_interval", "4", cls_pref.enum_parameter_type.[integer], "Interval par défaut pour le diaporama", "Interval par défaut pour le diaporama", True, "", "Tous")
+        pref.add_parameter("enable_slideshow_interval_setting", "true", cls_pref.enum_parameter_type.[boolean], "permettre de définir le temps entre 2 images ?", "", True, "", "Tous")
         pref.save()
         ' copie de la base de données si elle n'existe pas
         Dim t_file As String = pref_directory & "picture_thumb.mdb"

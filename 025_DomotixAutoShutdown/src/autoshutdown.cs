@@ -284,10 +284,10 @@ namespace DomotixAutoShutdown
 			// here.
 			base.create_objects();
 
-			pref.add_parameter("enable_auto_shutdown", "False", DomotixTools.cls_pref.enum_parameter_type.p_type_boolean, "Activer la fermeture automatique sur inactivite", "", false, "", "Tous");
-			pref.add_parameter("auto_shutdown_delay", "120", DomotixTools.cls_pref.enum_parameter_type.p_type_boolean, "Delai d'inactivite avant fermeture", "", false, "", "Tous");
-			pref.add_parameter("enable_screensaver", "False", DomotixTools.cls_pref.enum_parameter_type.p_type_boolean, "Activer l'economiseur d'écran", "", false, "", "Tous");
-			pref.add_parameter("screensaver_delay", "5", DomotixTools.cls_pref.enum_parameter_type.p_type_boolean, "Delai d'inactivite avant d'afficher l'economiseur d'ecran", "", false, "", "Tous");
+			pref.add_parameter("enable_auto_shutdown", "False", DomotixTools.cls_pref.enum_parameter_type.boolean, "Activer la fermeture automatique sur inactivite", "", false, "", "Tous");
+			pref.add_parameter("auto_shutdown_delay", "120", DomotixTools.cls_pref.enum_parameter_type.boolean, "Delai d'inactivite avant fermeture", "", false, "", "Tous");
+			pref.add_parameter("enable_screensaver", "False", DomotixTools.cls_pref.enum_parameter_type.boolean, "Activer l'economiseur d'écran", "", false, "", "Tous");
+			pref.add_parameter("screensaver_delay", "5", DomotixTools.cls_pref.enum_parameter_type.boolean, "Delai d'inactivite avant d'afficher l'economiseur d'ecran", "", false, "", "Tous");
 
 			pref.save();
 		}
@@ -392,7 +392,7 @@ namespace DomotixAutoShutdown
 				}
 				catch (Exception ex)
 				{
-					cls_log.log(cls_log.enum_log_criticity.log_error, "Erreur dans le timer d'auto extinction: " + ex.Message);
+					cls_log.log(cls_log.enum_log_criticity.error, "Erreur dans le timer d'auto extinction: " + ex.Message);
 				}
 			}
 

@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 Imports System.Xml
-Imports LorvelorTools
+Imports DomotixTools
 
 ''' <summary>
 ''' Turns key presses into action commands, using shortcuts loaded from keyboard_shortcuts.xml. It
@@ -18,7 +18,7 @@ Public Class cls_keyboard_remote
     ''' Kept in a field so the delegate stays alive as long as the hook uses it.
     ''' </summary>
     <MarshalAs(UnmanagedType.FunctionPtr)> _
-    Private callback As LorvelorTools.cls_api.KeyboardHookDelegate
+    Private callback As DomotixTools.cls_api.KeyboardHookDelegate
     Private modifier As cls_enum_modifier_key.enum_modifier_key = cls_enum_modifier_key.enum_modifier_key.none
     Private modifier_timestamp As Long
     Private last_code As Integer = -1
@@ -161,7 +161,7 @@ Public Class cls_keyboard_remote
 #Region "active window keyboard hook"
 
     <MarshalAs(UnmanagedType.FunctionPtr)> _
-    Private ExternalApplicationcallback As LorvelorTools.cls_api.KeyboardHookDelegate
+    Private ExternalApplicationcallback As DomotixTools.cls_api.KeyboardHookDelegate
     Private ExternalApplicationKeyboardHandle As Integer
 
     ''' <summary>
@@ -169,8 +169,8 @@ Public Class cls_keyboard_remote
     ''' window.
     ''' </summary>
     Private Sub start_external_application_keyboard_hook()
-        ExternalApplicationcallback = New LorvelorTools.cls_api.KeyboardHookDelegate(AddressOf ExternalApplicationKeyboardCallback)
-        ExternalApplicationKeyboardHandle = LorvelorTools.cls_api.SetWindowsHookEx(LorvelorTools.cls_api.WH_KEYBOARD_LL, _
+        ExternalApplicationcallback = New DomotixTools.cls_api.KeyboardHookDelegate(AddressOf ExternalApplicationKeyboardCallback)
+        ExternalApplicationKeyboardHandle = DomotixTools.cls_api.SetWindowsHookEx(DomotixTools.cls_api.WH_KEYBOARD_LL, _
                                                               ExternalApplicationcallback, _
                                                               Runtime.InteropServices.Marshal.GetHINSTANCE( _
                                                               System.Reflection.Assembly.GetExecutingAssembly().GetModules()(0)), _
@@ -179,7 +179,7 @@ Public Class cls_keyboard_remote
     End Sub
 
     Public Sub stop_external_application_keyboard_hook()
-        LorvelorTools.cls_api.UnhookWindowsHookEx(ExternalApplicationKeyboardHandle)
+        DomotixTools.cls_api.UnhookWindowsHookEx(ExternalApplicationKeyboardHandle)
     End Sub
 
 
@@ -190,7 +190,7 @@ Public Class cls_keyboard_remote
     Private Function ExternalApplicationKeyboardCallback(ByVal Code As Integer, ByVal wParam As Integer, ByRef lParam As Integer) As Integer
         Try
 
-            Dim ahwnd As IntPtr = LorvelorTools.cls_api.GetForegroundWindow
+            Dim ahwnd As IntPtr = DomotixTools.cls_api.GetForegroundWindow
             ' Keys are handled only when there is no foreground window, or when the foreground
             ' window is one of the registered handles. With none registered, only the
             ' no-foreground case remains.
@@ -203,7 +203,7 @@ Public Class cls_keyboard_remote
                     End If
                 End If
             End If
-            Return LorvelorTools.cls_api.CallNextHookEx(ExternalApplicationKeyboardHandle, Code, wParam, 0)
+            Return DomotixTools.cls_api.CallNextHookEx(ExternalApplicationKeyboardHandle, Code, wParam, 0)
         Catch ex As Exception
 
         End Try

@@ -1,5 +1,5 @@
 Imports System.Runtime.InteropServices
-Imports LorvelorTools
+Imports DomotixTools
 ''' <summary>
 ''' Receives remote buttons from the helper LorvelorMce.exe as a registered window message and turns
 ''' them into action commands.

@@ -82,7 +82,7 @@ Public Class domotix_starter_optimizer : Inherits cls_module
             ' logged; the exit code of ngen is not read.
             proc.WaitForExit()
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.ERR, "Erreur lors de la création de l'image native pour le fichier " & e_file_path & " :" & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de la création de l'image native pour le fichier " & e_file_path & " :" & ex.Message)
         End Try
 
         ' Lets the wait message repaint between files during the long blocking loop.
@@ -108,7 +108,7 @@ Public Class domotix_starter_optimizer : Inherits cls_module
             proc = Process.Start(proc_info)
             proc.WaitForExit()
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.ERR, "Erreur lors de la suppression de l'image native pour le fichier " & module_name & " :" & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de la suppression de l'image native pour le fichier " & module_name & " :" & ex.Message)
         End Try
 
         System.Windows.Forms.Application.DoEvents()

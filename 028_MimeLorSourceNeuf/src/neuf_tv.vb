@@ -137,7 +137,7 @@ Public Class neuf_tv
     Public Sub New(ByVal e_working_path As String, ByVal e_record_directory As String)
         MyBase.New("NeufTV", e_working_path, e_record_directory)
         pref = New DomotixTools.cls_pref(Me.working_path & "\neuftv.xml")
-        pref.add_parameter("force_port", "", DomotixTools.cls_pref.enum_parameter_type.Alpha, "Forcer le port de VLC", "", True, "", "Tous")
+        pref.add_parameter("force_port", "", DomotixTools.cls_pref.enum_parameter_type.[string], "Forcer le port de VLC", "", True, "", "Tous")
 
 
         'Init the neuftv object
@@ -163,7 +163,7 @@ Public Class neuf_tv
             If Me.pref.get_param("force_port") <> "" Then
                 'Force vlc port
                 err = Me.obj_vlc.AddTarget(channel_code, New String() {":rtp-client-port=" & Me.pref.get_param("force_port")})
-                ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.Tchat_to_develloper, "VLC: resultat du forcage de port: " & err.ToString)
+                ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.debug, "VLC: resultat du forcage de port: " & err.ToString)
             Else
                 Me.obj_vlc.AddTarget(channel_code, Nothing)
             End If

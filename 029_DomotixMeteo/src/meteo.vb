@@ -26,8 +26,8 @@ Public Class meteo
     Public Sub New(ByVal e_module_directory As String, ByVal e_pref_directory As String)
         MyBase.New("meteo", e_module_directory, e_pref_directory)
         For i As Integer = 1 To 5
-            pref.add_parameter("city_code" & i, "", DomotixTools.cls_pref.enum_parameter_type.param_list_item, "Code météo", "", False, "", "Tous")
-            pref.add_parameter("city_name" & i, "Aucune ville", DomotixTools.cls_pref.enum_parameter_type.param_list_item, "Ville " & i, "", False, "", "Tous")
+            pref.add_parameter("city_code" & i, "", DomotixTools.cls_pref.enum_parameter_type.list, "Code météo", "", False, "", "Tous")
+            pref.add_parameter("city_name" & i, "Aucune ville", DomotixTools.cls_pref.enum_parameter_type.list, "Ville " & i, "", False, "", "Tous")
         Next
         pref.save()
 
@@ -106,7 +106,7 @@ Public Class meteo
                 pref.save()
             End If
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.LOG_CRITICITY_ERROR, "Erreur lors de la recherche d'une ville dans le module météo: " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de la recherche d'une ville dans le module météo: " & ex.Message)
         End Try
         fill_list_cities()
     End Sub

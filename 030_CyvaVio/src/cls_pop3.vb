@@ -36,7 +36,7 @@ Public Class cls_pop3
 
         Catch e As Exception
 
-            log(enum_log_criticity.erreur, "Impossible de se connecter au serveur POP: " & e.Message)
+            log(enum_log_criticity.error, "Impossible de se connecter au serveur POP: " & e.Message)
             Return -1
 
         End Try
@@ -53,7 +53,7 @@ Public Class cls_pop3
 
         If data.Length > 3 Then
             If data.Substring(0, 4) = "-ERR" Then
-                log(enum_log_criticity.erreur, "Utilisateur mail incorrect")
+                log(enum_log_criticity.error, "Utilisateur mail incorrect")
                 Return -1
             End If
         End If
@@ -68,7 +68,7 @@ Public Class cls_pop3
 
         If data.Length > 3 Then
             If data.Substring(0, 4) = "-ERR" Then
-                log(enum_log_criticity.erreur, "Mot de passe mail incorrect")
+                log(enum_log_criticity.error, "Mot de passe mail incorrect")
                 Return -1
             End If
         End If
@@ -89,7 +89,7 @@ Public Class cls_pop3
 
             If data.Length > 3 Then
                 If data.Substring(0, 4) = "-ERR" Then
-                    log(enum_log_criticity.erreur, "Impossible d'obtenir les STAT du serveur POP")
+                    log(enum_log_criticity.error, "Impossible d'obtenir les STAT du serveur POP")
                     Return -1
                 End If
             End If
@@ -105,7 +105,7 @@ Public Class cls_pop3
 
             If data.Length > 3 Then
                 If data.Substring(0, 4) = "-ERR" Then
-                    log(enum_log_criticity.erreur, "Impossible d'obtenir les STAT du serveur POP")
+                    log(enum_log_criticity.error, "Impossible d'obtenir les STAT du serveur POP")
                     Return -1
                 End If
             End If
@@ -119,7 +119,7 @@ Public Class cls_pop3
 
 
         Catch e As Exception
-            log(enum_log_criticity.erreur, "Impossible de récupérer le nombre de messages")
+            log(enum_log_criticity.error, "Impossible de récupérer le nombre de messages")
         End Try
 
         Return msgCount

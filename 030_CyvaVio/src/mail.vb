@@ -1,9 +1,9 @@
 Imports ZalviVo
-Imports ZalviVo.LorvelorModules
-Imports ZalviVo.LorvelorProperties
-Imports ZalviVo.LorvelorMethods
-Imports ZalviVo.LorvelorEvent
-Imports LorvelorTools
+Imports ZalviVo.DomotixModules
+Imports ZalviVo.DomotixProperties
+Imports ZalviVo.DomotixMethods
+Imports ZalviVo.DomotixEvent
+Imports DomotixTools
 
 ''' <summary>
 ''' Mail module: polls a POP3 server on a timer, stores new messages through cls_mail_lib and shows
@@ -47,7 +47,7 @@ Public Sub New(ByVal e_module_directory As String, ByVal e_pref_directory As Str
     MyBase.New("mail", e_module_directory, e_pref_directory)
 End Sub
 
-Public Overrides Sub declare_methods(ByRef e_methods As LorvelorMethods.col_methods)
+Public Overrides Sub declare_methods(ByRef e_methods As DomotixMethods.col_methods)
     e_methods.Add("set_login", AddressOf set_login, "Définir le login", "Aucun")
     e_methods.Add("set_password", AddressOf set_password, "Définir le mot de passe", "Aucun")
     e_methods.Add("set_pop", AddressOf set_pop, "Définir le serveur pop", "Aucun")
@@ -129,7 +129,7 @@ Public Sub connect(ByVal e_param As Object, ByVal e_param2 As Object)
         Try
             int_time = CType(pref.get_param("pop_request_interval"), Integer)
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.errors, "L'interval pour l'interrogation du serveur POP est incorrect !")
+            cls_log.log(cls_log.enum_log_criticity.error, "L'interval pour l'interrogation du serveur POP est incorrect !")
         End Try
 
         ' A due time of 0 runs the first check at once. The period is in ms: 300 s gives 300000.
@@ -185,16 +185,16 @@ Public Overrides Sub create_objects()
             Dim db_binder_path As String = module_directory & "dmtx_mail.mdb"
             IO.File.Copy(db_binder_path, db_path)
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.errors, "impossible de copier la base de données mail: " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "impossible de copier la base de données mail: " & ex.Message)
         End Try
     End If
     obj_lib = New cls_mail_lib(db_path)
 
-    pref.add_parameter("pop", "", cls_pref.enum_parameter_type.str, "pop", "pop", True, "", "Tous")
-    pref.add_parameter("login", "", cls_pref.enum_parameter_type.str, "login", "login", True, "", "Tous")
-    pref.add_parameter("password", "", cls_pref.enum_parameter_type.str, "password", "", True, "", "Tous")
-    pref.add_parameter("pop_request_interval", "300", cls_pref.enum_parameter_type.str, "intervalle entre 2 demandes des nouveaux msg sur le serveur (en sec)", "", True, "", "Tous")
-    pref.add_parameter("port", "110", cls_pref.enum_parameter_type.str, "Port du serveur Pop", "", True, "", "Tous")
+    pref.add_parameter("pop", "", cls_pref.enum_parameter_type.[string], "pop", "pop", True, "", "Tous")
+    pref.add_parameter("login", "", cls_pref.enum_parameter_type.[string], "login", "login", True, "", "Tous")
+    pref.add_parameter("password", "", cls_pref.enum_parameter_type.[string], "password", "", True, "", "Tous")
+    pref.add_parameter("pop_request_interval", "300", cls_pref.enum_parameter_type.[string], "intervalle entre 2 demandes des nouveaux msg sur le serveur (en sec)", "", True, "", "Tous")
+    pref.add_parameter("port", "110", cls_pref.enum_parameter_type.[string], "Port du serveur Pop", "", True, "", "Tous")
     pref.save()
 
     obj_pop = New cls_pop3
@@ -225,7 +225,7 @@ Public Overrides Sub Dispose()
             tim.Dispose()
         End If
     Catch ex As Exception
-        cls_log.log(cls_log.enum_log_criticity.errors, "Impossible de tuer le timer pour l'interrogation du serveur POP")
+        cls_log.log(cls_log.enum_log_criticity.error, "Impossible de tuer le timer pour l'interrogation du serveur POP")
     End Try
     MyBase.Dispose()
 End Sub
@@ -323,7 +323,7 @@ Private Sub fill_attachment_list(ByVal e_param As Object, ByVal e_param2 As Obje
         Try
             IO.File.Delete(s)
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.errors, "Impossible de supprimer la PJ : " & s & " : " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Impossible de supprimer la PJ : " & s & " : " & ex.Message)
         End Try
     Next
 
@@ -364,7 +364,7 @@ Private Sub fill_attachment_list(ByVal e_param As Object, ByVal e_param2 As Obje
             End Select
 
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.errors, "Impossible de cree la PJ : " & file_path & " : " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Impossible de cree la PJ : " & file_path & " : " & ex.Message)
         End Try
         
 
@@ -379,7 +379,7 @@ Private Sub fill_attachment_list(ByVal e_param As Object, ByVal e_param2 As Obje
     Next
 End Sub
 
-Public Overrides Sub declare_events(ByRef e_events As LorvelorEvent.col_event)
+Public Overrides Sub declare_events(ByRef e_events As DomotixEvent.col_event)
     ' Keeps the base events and adds new_mail, which timer_Tick raises once per inserted message.
     MyBase.declare_events(e_events)
     e_events.add(Me.module_name, "new_mail", "Nouvel email")

@@ -75,7 +75,7 @@ namespace MimeLorSourceProgDvb
             // A missing or unreadable channel file yields an empty list rather than an error.
             if (!File.Exists(directory))
             {
-                cls_log.log(cls_log.enum_log_criticity.Error, "Impossible de trouver le fichier des chaines de ProgDvb" );
+                cls_log.log(cls_log.enum_log_criticity.error, "Impossible de trouver le fichier des chaines de ProgDvb" );
                 return channel;
             }
 
@@ -85,7 +85,7 @@ namespace MimeLorSourceProgDvb
             DVBTable = new DvbTable();
             if (!DVBTable.Load(directory))
             {
-                cls_log.log(cls_log.enum_log_criticity.Error, "Impossible d'extraire la liste des chaines de ProgDvb");
+                cls_log.log(cls_log.enum_log_criticity.error, "Impossible d'extraire la liste des chaines de ProgDvb");
                 return channel;
             }
 
@@ -115,9 +115,9 @@ namespace MimeLorSourceProgDvb
             coef = -1;
             ctrl = new uc_source_control();
             pref = new cls_pref(working_path + @"\ProgDVB.xml");
-            pref.add_parameter("progdvb_directory", @"C:\Program Files\ProgDVB\", cls_pref.enum_parameter_type.P_directory, "Dossier ProgDVB", "Dossier d'installation de ProgDVB", true, "", "Tous");
-            pref.add_parameter("sh_start_record", "", cls_pref.enum_parameter_type.P_shortcut, "Raccourci démarer enr", "Raccourci démarer enr", true, "", "Tous");
-            pref.add_parameter("sh_stop_record", "", cls_pref.enum_parameter_type.P_shortcut, "Raccourci fin enr", "Raccourci fin enr", true, "", "Tous");
+            pref.add_parameter("progdvb_directory", @"C:\Program Files\ProgDVB\", cls_pref.enum_parameter_type.directory, "Dossier ProgDVB", "Dossier d'installation de ProgDVB", true, "", "Tous");
+            pref.add_parameter("sh_start_record", "", cls_pref.enum_parameter_type.shortcut, "Raccourci démarer enr", "Raccourci démarer enr", true, "", "Tous");
+            pref.add_parameter("sh_stop_record", "", cls_pref.enum_parameter_type.shortcut, "Raccourci fin enr", "Raccourci fin enr", true, "", "Tous");
 
             string class_name = null;
             string window_name = "Domotix";
@@ -132,7 +132,7 @@ namespace MimeLorSourceProgDvb
             else
                 progdvb_path = pref.get_param("progdvb_directory") + @"ProgDvb.exe";
 
-            cls_log.log(cls_log.enum_log_criticity.Info, "Chemin de progdvb: " + progdvb_path);
+            cls_log.log(cls_log.enum_log_criticity.info, "Chemin de progdvb: " + progdvb_path);
 
         }
         public override void show_channel(string channel_code)
@@ -220,7 +220,7 @@ namespace MimeLorSourceProgDvb
         {
             if (!File.Exists(progdvb_path))
             {
-                cls_log.log(cls_log.enum_log_criticity.Error, "Impossible de lancer ProgDVB a cet emplacement: " + progdvb_path);
+                cls_log.log(cls_log.enum_log_criticity.error, "Impossible de lancer ProgDVB a cet emplacement: " + progdvb_path);
                 cls_binder.dialog_manager.show_info(cls_translation.get_translation("tv", "ProgDVB_path_is_incorrect"));
                 return;
             }
@@ -268,7 +268,7 @@ namespace MimeLorSourceProgDvb
             }
             catch (Exception e)
             {
-                cls_log.log(cls_log.enum_log_criticity.Error, "Impossible de fermer ProgDVB: " + e.Message);
+                cls_log.log(cls_log.enum_log_criticity.error, "Impossible de fermer ProgDVB: " + e.Message);
             }
             try
             {
@@ -276,7 +276,7 @@ namespace MimeLorSourceProgDvb
             }
             catch (Exception e)
             {
-                cls_log.log(cls_log.enum_log_criticity.Error, "Impossible de unhooker ProgDVB: " + e.Message);
+                cls_log.log(cls_log.enum_log_criticity.error, "Impossible de unhooker ProgDVB: " + e.Message);
             }
 
             // The flag is cleared even when closing or unhooking failed, so the next show_channel
@@ -389,7 +389,7 @@ namespace MimeLorSourceProgDvb
         {
             if (!File.Exists(e_file_path))
             {
-                cls_log.log(cls_log.enum_log_criticity.Error, "Impossible de trouver le fichier ini de progdvb a cet emplacement: "+e_file_path);
+                cls_log.log(cls_log.enum_log_criticity.error, "Impossible de trouver le fichier ini de progdvb a cet emplacement: "+e_file_path);
                 return false;
             }
             else
@@ -415,7 +415,7 @@ namespace MimeLorSourceProgDvb
                 }
                 catch (Exception e)
                 {
-                    cls_log.log(cls_log.enum_log_criticity.Error, "Impossible de trouver le fichier ini de progdvb: " + e.Message);
+                    cls_log.log(cls_log.enum_log_criticity.error, "Impossible de trouver le fichier ini de progdvb: " + e.Message);
                     return false;
                 }
 

@@ -1,8 +1,8 @@
 Imports ZalviVo
-Imports ZalviVo.LorvelorModules
-Imports ZalviVo.LorvelorProperties
-Imports ZalviVo.LorvelorMethods
-Imports LorvelorTools
+Imports ZalviVo.DomotixModules
+Imports ZalviVo.DomotixProperties
+Imports ZalviVo.DomotixMethods
+Imports DomotixTools
 Imports Microsoft.VisualBasic
 Imports System.Collections.Generic
 
@@ -155,9 +155,9 @@ Public Class internet
     Public Overrides Sub create_objects()
 
         ' Preferences
-        pref.add_parameter("home_page", "www.homeportal.example", cls_pref.enum_parameter_type.html_url, "Page d'accueil", "Url de la page à afficher par défaut", True, "", "Tous")
+        pref.add_parameter("home_page", "www.homeportal.example", cls_pref.enum_parameter_type.[string], "Page d'accueil", "Url de la page à afficher par défaut", True, "", "Tous")
         ' The default "Grande" must be one of the comma-separated choices.
-        pref.add_parameter("text_size", "Grande", cls_pref.enum_parameter_type.e_liste, "Taille du texte", "", True, "Petite,Moyenne,Grande", "Tous")
+        pref.add_parameter("text_size", "Grande", cls_pref.enum_parameter_type.list, "Taille du texte", "", True, "Petite,Moyenne,Grande", "Tous")
         pref.save()
 
         ' Objects

@@ -85,7 +85,7 @@ Public Class ctrl_web
         ' 400 gives X = 310.
         t_p.X = Me.Parent.Left + Me.Left + Me.Width / 2
         t_p.Y = Me.Parent.Top + Me.Top + Me.Height / 2
-        LorvelorTools.cls_mouse.clickat(t_p, LorvelorTools.cls_mouse.mouse_buttons.left)
+        DomotixTools.cls_mouse.clickat(t_p, DomotixTools.cls_mouse.mouse_buttons.left)
     End Sub
     Public Sub click_at(ByVal e_p As Point)
         If IsNothing(Me.Parent) Then Exit Sub
@@ -99,7 +99,7 @@ Public Class ctrl_web
                 t_p.Y += 20
             End If
         End If
-        LorvelorTools.cls_mouse.clickat(t_p, LorvelorTools.cls_mouse.mouse_buttons.left)
+        DomotixTools.cls_mouse.clickat(t_p, DomotixTools.cls_mouse.mouse_buttons.left)
     End Sub
     Public Sub [goto](ByVal e_url As String)
         Try

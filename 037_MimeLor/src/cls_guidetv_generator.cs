@@ -288,7 +288,7 @@ namespace MimeLor
                     }
                     catch (Exception exc)
                     {
-                        cls_log.log(cls_log.enum_log_criticity.ERROR, exc.Message);
+                        cls_log.log(cls_log.enum_log_criticity.error, exc.Message);
                     }
                 }
                 

@@ -1,5 +1,5 @@
 Imports ZalviVo
-Imports ZalviVo.LorvelorProperties
+Imports ZalviVo.DomotixProperties
 
 Namespace MimeLor
 
@@ -99,13 +99,13 @@ Public Class cls_record_manager
         ' Refused if an existing record starts or stops inside the new one's start to stop range.
         Dim criteria As String = "(rec_time_start >= '" & e_record.time_start.ToString + "' and rec_time_start < '" & e_record.time_stop.ToString + "') or (rec_time_stop >= '" & e_record.time_start.ToString + "' and rec_time_stop < '" & e_record.time_stop.ToString + "')"
         If ds.tbl_records.Select(criteria).Length > 0 Then
-            cls_binder.dialog_manager.show_info(LorvelorTools.cls_translation.get_translation("tv", "impossible_to_schedule_record_it_overlap_another"))
+            cls_binder.dialog_manager.show_info(DomotixTools.cls_translation.get_translation("tv", "impossible_to_schedule_record_it_overlap_another"))
             Return False
         End If
         ' Only scheduled records are refused when they start in the past. Manual ones may start
         ' now.
         If e_record.record_type = enum_record_type.scheduled And e_record.time_start < Now Then
-            cls_binder.dialog_manager.show_info(LorvelorTools.cls_translation.get_translation("tv", "impossible_to_schedule_record_it_already_start"))
+            cls_binder.dialog_manager.show_info(DomotixTools.cls_translation.get_translation("tv", "impossible_to_schedule_record_it_already_start"))
             Return False
         End If
         Dim dr As ds_records.tbl_recordsRow
@@ -218,7 +218,7 @@ Public Class cls_record_manager
             rows(0).rec_time_stop = Now
             save()
         Else
-            cls_log.log(cls_log.enum_log_criticity.Warning, "Impossible de mettre fin à l'enregistrement : rec_type='" + enum_record_type.manual.ToString + "' and rec_record_state = '" + enum_record_state.started.ToString + "'")
+            cls_log.log(cls_log.enum_log_criticity.error, "Impossible de mettre fin à l'enregistrement : rec_type='" + enum_record_type.manual.ToString + "' and rec_record_state = '" + enum_record_state.started.ToString + "'")
         End If
     End Sub
 

@@ -12,7 +12,7 @@ Namespace MimeLor
                 Try
                     _logo_directory_url = ws.get_channel_logo_directory
                 Catch ex As Exception
-                    cls_log.log(cls_log.enum_log_criticity.Warning, "Impossible de récupérer l'url du dossier des logos TV")
+                    cls_log.log(cls_log.enum_log_criticity.error, "Impossible de récupérer l'url du dossier des logos TV")
                 End Try
             End If
             Return _logo_directory_url
@@ -60,7 +60,7 @@ Namespace MimeLor
             Dim local_path As String = logo_directory + e_channel_name + ".gif"
             If IO.File.Exists(local_path) = True Then
                 Try
-                    Return LorvelorTools.cls_image.load_image(local_path, True)
+                    Return DomotixTools.cls_image.load_image(local_path, True)
                 Catch ex As Exception
                     Return Nothing
                 End Try
@@ -70,9 +70,9 @@ Namespace MimeLor
                 End If
 
                 Dim filepath As String = logo_directory_url + e_channel_name + ".gif"
-                ZalviVo.cls_binder.dialog_manager.show_wait(LorvelorTools.cls_translation.get_translation("tv", "downloading_channel_logo", e_channel_name))
-                If LorvelorTools.cls_http.instance.download_file(filepath, local_path) = True Then
-                    Return LorvelorTools.cls_image.load_image(local_path, False)
+                ZalviVo.cls_binder.dialog_manager.show_wait(DomotixTools.cls_translation.get_translation("tv", "downloading_channel_logo", e_channel_name))
+                If DomotixTools.cls_http.instance.download_file(filepath, local_path) = True Then
+                    Return DomotixTools.cls_image.load_image(local_path, False)
                 Else
                     ' When the download fails, the built-in placeholder is saved under this
                     ' channel's file name. Later calls then load it locally and never retry the
@@ -84,14 +84,14 @@ Namespace MimeLor
                     Try
                         i.Save(local_path)
                     Catch ex As Exception
-                        cls_log.log(cls_log.enum_log_criticity.minor, "Erreur lors de l'enregistremetn du logo pour la chaine : " + e_channel_name)
+                        cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de l'enregistremetn du logo pour la chaine : " + e_channel_name)
                     End Try
-                    get_channel_logo = LorvelorTools.cls_image.load_image(local_path, False)
-                    cls_log.log(cls_log.enum_log_criticity.minor, "Impossible de trouver l'image pour la chaine: " + e_channel_name)
+                    get_channel_logo = DomotixTools.cls_image.load_image(local_path, False)
+                    cls_log.log(cls_log.enum_log_criticity.error, "Impossible de trouver l'image pour la chaine: " + e_channel_name)
                 End If
             End If
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.minor, "Erreur lors de la récupération de la chaine: " + e_channel_name + " : " + ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de la récupération de la chaine: " + e_channel_name + " : " + ex.Message)
         End Try
     End Function
 

@@ -1,4 +1,4 @@
-Imports LorvelorTools
+Imports DomotixTools
 Imports ZalviVo.cls_binder
 Namespace MimeLor
 ''' <summary>

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports ZalviVo
 Imports ZalviVo.cls_binder
-Imports LorvelorTools
+Imports DomotixTools
 Namespace MimeLor
 ''' <summary>
 ''' Loads every plug-in found under the folder and holds the current source.

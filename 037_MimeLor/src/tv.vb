@@ -40,7 +40,7 @@ Public Class tv
 
     Public Sub New(ByVal e_module_directory As String, ByVal e_pref_directory As String)
         MyBase.New("tv", e_module_directory, e_pref_directory)
-        cls_log.log(cls_log.enum_log_criticity.log_info, "Constructeur TV")
+        cls_log.log(cls_log.enum_log_criticity.info, "Constructeur TV")
 
         ' Depends on obj_records and obj_tv_sources already existing. Any exception here is logged
         ' and construction still completes, possibly with no records or no active source.
@@ -50,15 +50,15 @@ Public Class tv
             ' every channel.
             cls_tv_channel.logo_directory = logo_directory
 
-            cls_log.log(cls_log.enum_log_criticity.log_info, "TV: remplissage des enregistrements")
+            cls_log.log(cls_log.enum_log_criticity.info, "TV: remplissage des enregistrements")
             obj_records.fill_records_list()
 
-            cls_log.log(cls_log.enum_log_criticity.log_info, "TV: activation de la source")
+            cls_log.log(cls_log.enum_log_criticity.info, "TV: activation de la source")
             ' The source saved in the preferences is reactivated at start-up. The source-change
             ' handler below stores each newly selected source there.
             obj_tv_sources.activate_source(pref.get_param("tv_source"))
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.log_error, "Erreur lors de l'instanciation du module TV: " & vbNewLine & ex.Message & vbNewLine & ex.StackTrace)
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de l'instanciation du module TV: " & vbNewLine & ex.Message & vbNewLine & ex.StackTrace)
         End Try
     End Sub
 
@@ -251,11 +251,11 @@ Public Class tv
         pref.set_param("tv_source", e_src_name)
         cls_binder.dialog_manager.show_wait(cls_translation.get_translation("tv", "loading_tv_source", e_src_name))
 
-        cls_log.log(cls_log.enum_log_criticity.log_info, "TV: remplissage de la liste des chaines")
+        cls_log.log(cls_log.enum_log_criticity.info, "TV: remplissage de la liste des chaines")
         fill_channel_list()
 
         If Not IsNothing(cls_tv_source_manager.current_source) Then
-            cls_log.log(cls_log.enum_log_criticity.log_info, "TV: chargement du control TV")
+            cls_log.log(cls_log.enum_log_criticity.info, "TV: chargement du control TV")
             tv_ctrl.value = cls_tv_source_manager.current_source.get_control
             is_tv_source_selected.value = True
         Else
@@ -376,7 +376,7 @@ Public Class tv
         Dim program_notif As cls_program = cls_program_manager.get_channel_from_id(CInt(e_param))
 
         If IsNothing(program_notif) Then
-            cls_log.log(cls_log.enum_log_criticity.log_error, "Erreur: impossible de retrouver le programme à partir de son numéro (" & e_param.ToString & ")")
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur: impossible de retrouver le programme à partir de son numéro (" & e_param.ToString & ")")
             Exit Sub
         End If
 
@@ -413,7 +413,7 @@ Public Class tv
         Dim channel As cls_tv_channel
 
         If IsNothing(program) Then
-            cls_log.log(cls_log.enum_log_criticity.log_error, "Erreur: impossible de retrouver le programme à partir de son numéro (" & e_param.ToString & ")")
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur: impossible de retrouver le programme à partir de son numéro (" & e_param.ToString & ")")
             Exit Sub
         End If
 
@@ -488,7 +488,7 @@ Public Class tv
                 cls_binder.dialog_manager.show_alert(Nothing, cls_translation.get_translation("tv", "record_ended", e_record.description), 10)
             End If
         Else
-            cls_log.log(cls_log.enum_log_criticity.log_error, "Notification de fin d'enregistrement et parametre e_record vide :(")
+            cls_log.log(cls_log.enum_log_criticity.error, "Notification de fin d'enregistrement et parametre e_record vide :(")
         End If
     End Sub
 
@@ -645,7 +645,7 @@ Public Class tv
                 current_program.update_your_target()
             End If
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.log_error, "Erreur lors de la mise a jour des infos du programme TV en cours: " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de la mise a jour des infos du programme TV en cours: " & ex.Message)
         End Try
     End Sub
 #End Region

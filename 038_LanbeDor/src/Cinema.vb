@@ -35,8 +35,8 @@ Public Class cinema
 
         ' An empty code marks a free slot. "Libre" is the default name.
         For index = 1 To k_cinema_count
-            pref.add_parameter("cinema_code" & index, "", DomotixTools.cls_pref.enum_parameter_type.enum_param_type_text_auto_completion, "Cinéma " & index, "Sélectionnez votre salle de cinéma no " & index, False, "", "Tous")
-            pref.add_parameter("cinema_name" & index, "Libre", DomotixTools.cls_pref.enum_parameter_type.enum_param_type_text_auto_completion, "Cinéma " & index, "Sélectionnez votre salle de cinéma no " & index, False, "", "Tous")
+            pref.add_parameter("cinema_code" & index, "", DomotixTools.cls_pref.enum_parameter_type.[string], "Cinéma " & index, "Sélectionnez votre salle de cinéma no " & index, False, "", "Tous")
+            pref.add_parameter("cinema_name" & index, "Libre", DomotixTools.cls_pref.enum_parameter_type.[string], "Cinéma " & index, "Sélectionnez votre salle de cinéma no " & index, False, "", "Tous")
         Next
         pref.save()
 

@@ -1,5 +1,5 @@
 Imports System.Text.RegularExpressions
-Imports LorvelorTools
+Imports DomotixTools
 Imports ZalviVo
 
 ''' <summary>

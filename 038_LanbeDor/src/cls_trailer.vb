@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 Imports System.Xml
-Imports LorvelorTools
+Imports DomotixTools
 Imports ZalviVo
 
 ''' <summary>

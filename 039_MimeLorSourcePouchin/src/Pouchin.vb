@@ -42,11 +42,11 @@ Public Class Pouchin
         Dim xn As Xml.XmlNode
         Dim list As New col_tv_channel
         If Not File.Exists(pouchin_channels_path) Then
-            cls_log.log(cls_log.enum_log_criticity.s_notice, "Impossible de localiser le fichier des chaines pour pouchin")
+            cls_log.log(cls_log.enum_log_criticity.error, "Impossible de localiser le fichier des chaines pour pouchin")
             Return list
         End If
 
-        cls_log.log(cls_log.enum_log_criticity.s_notice, "Fichiers des chaines pour Pouchin: " & pouchin_channels_path)
+        cls_log.log(cls_log.enum_log_criticity.info, "Fichiers des chaines pour Pouchin: " & pouchin_channels_path)
 
         Dim sr As New StreamReader(pouchin_channels_path)
         Dim doc As New Xml.XmlDocument
@@ -66,7 +66,7 @@ Public Class Pouchin
             Next
             list.add(chaine)
         Next
-        cls_log.log(cls_log.enum_log_criticity.s_notice, list.Count & " Chaines trouvées dans le fichier " & pouchin_channels_path)
+        cls_log.log(cls_log.enum_log_criticity.info, list.Count & " Chaines trouvées dans le fichier " & pouchin_channels_path)
         Return list
     End Function
 #End Region
@@ -76,9 +76,9 @@ Public Class Pouchin
         MyBase.New("PouchinTV", e_working_path, e_record_directory)
         ctrl = New uc_source_control
         pref = New cls_pref(working_path & "\pouchin.xml")
-        pref.add_parameter("pouchin_directory", "C:\Program Files\PouchinTvMod\", cls_pref.enum_parameter_type.s_text, "Dossier KTV", "Dossier d'installation de KTV", True, "", "Tous")
-        pref.add_parameter("record_type", "TS", cls_pref.enum_parameter_type.s_text, "Type d'enregistrement: PS ou TS", "Type d'enregistrement: PS ou TS", True, "", "Tous")
-        pref.add_parameter("wait_for_handle_delay", "5000", cls_pref.enum_parameter_type.s_text, "Temps a attendre avant de récupérer le handle de pouchin", "", True, "", "Tous")
+        pref.add_parameter("pouchin_directory", "C:\Program Files\PouchinTvMod\", cls_pref.enum_parameter_type.[string], "Dossier KTV", "Dossier d'installation de KTV", True, "", "Tous")
+        pref.add_parameter("record_type", "TS", cls_pref.enum_parameter_type.[string], "Type d'enregistrement: PS ou TS", "Type d'enregistrement: PS ou TS", True, "", "Tous")
+        pref.add_parameter("wait_for_handle_delay", "5000", cls_pref.enum_parameter_type.[string], "Temps a attendre avant de récupérer le handle de pouchin", "", True, "", "Tous")
         pref.save()
 
         read_pouchin_files()
@@ -122,13 +122,13 @@ Public Class Pouchin
             sw.Write(config_path)
             sw.Close()
         Else
-            cls_log.log(cls_log.enum_log_criticity.s_error, cls_translation.get_translation("tv", "unable_to_edit_pouchin_preferences"))
+            cls_log.log(cls_log.enum_log_criticity.error, cls_translation.get_translation("tv", "unable_to_edit_pouchin_preferences"))
         End If
     End Sub
 
     Private Sub start_pouchin()
         If Not File.Exists(pouchin_path) Then
-            cls_log.log(cls_log.enum_log_criticity.s_error, "Impossible de lancer Pouchin a cet emplacement: " & pouchin_path)
+            cls_log.log(cls_log.enum_log_criticity.error, "Impossible de lancer Pouchin a cet emplacement: " & pouchin_path)
             cls_binder.dialog_manager.show_info(cls_translation.get_translation("tv", "pouchin_path_is_incorrect"))
         Else
             p = New Process
@@ -142,7 +142,7 @@ Public Class Pouchin
             ' FindWindow returns a zero handle if no window has this title yet. The steps below
             ' still run and the viewer is still marked open.
             pouchin_window_handle = cls_api.FindWindow(vbNullString, k_pref_directory_name)
-            cls_log.log(cls_log.enum_log_criticity.s_notice, "handle de Pouchin: " & pouchin_window_handle.ToString)
+            cls_log.log(cls_log.enum_log_criticity.info, "handle de Pouchin: " & pouchin_window_handle.ToString)
             ' Re-parents the viewer's window into the control so it is drawn inside the media
             ' centre.
             cls_api.SetParent(pouchin_window_handle, ctrl.Handle)
@@ -164,7 +164,7 @@ Public Class Pouchin
             ' and killed below.
             cls_api.SendMessage(pouchin_window_handle, &H10, 0, 0)
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.s_error, "Impossible de fermer ktv: " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Impossible de fermer ktv: " & ex.Message)
         End Try
         Try
             If Not IsNothing(p) Then
@@ -173,7 +173,7 @@ Public Class Pouchin
                 p = Nothing
             End If
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.s_error, "Impossible de fermer le process pouchin:" & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Impossible de fermer le process pouchin:" & ex.Message)
         End Try
         cls_keyboard_remote.unhook_external_application(pouchin_window_handle)
         pouchin_is_open = False
@@ -223,7 +223,7 @@ Public Class Pouchin
         pouchin_config_path = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Pouchin TV Mod\" & k_config_file_name
         pouchin_channels_path = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Pouchin TV Mod\" & k_channel_file_name
         If Not File.Exists(pouchin_path) Then
-            cls_log.log(cls_log.enum_log_criticity.s_notice, "Erreur: impossible de trouver le logiciel Pouchin à cet emplacement: " & pouchin_path)
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur: impossible de trouver le logiciel Pouchin à cet emplacement: " & pouchin_path)
         Else
             update_config_file()
         End If
@@ -371,7 +371,7 @@ Public Class Pouchin
             ' If the watcher saw no file, the rename fails and is only logged.
             File.Move(created_record_file_path, current_record.path)
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.s_error, "impossible de renommer le fichier d'enregistrement pour Pouchin: " & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "impossible de renommer le fichier d'enregistrement pour Pouchin: " & ex.Message)
         End Try
         cls_binder.dialog_manager.close_wait()
         MyBase.stop_record()

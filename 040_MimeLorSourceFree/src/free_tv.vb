@@ -121,9 +121,9 @@ Public Class free_tv
     Sub New(ByVal e_working_path As String, ByVal e_record_directory As String)
         MyBase.New("FreeTv", e_working_path, e_record_directory)
         pref = New DomotixTools.cls_pref(working_path & "\freetv.xml")
-        pref.add_parameter("force_port", "", DomotixTools.cls_pref.enum_parameter_type.text, "Forcer le port de VLC", "", True, "", "Tous")
+        pref.add_parameter("force_port", "", DomotixTools.cls_pref.enum_parameter_type.[string], "Forcer le port de VLC", "", True, "", "Tous")
         ' "xxxxx" is a placeholder that start_record replaces with the recording's file path.
-        pref.add_parameter("command_record", ":sout=#transcode{vcodec=mp2v,vb=2000,scale=1,acodec=mpga,ab=384,channels=2}:duplicate{dst=std{access=file,mux=ps,dst=""xxxxx""}}", DomotixTools.cls_pref.enum_parameter_type.text, "", "", True, "", "Tous")
+        pref.add_parameter("command_record", ":sout=#transcode{vcodec=mp2v,vb=2000,scale=1,acodec=mpga,ab=384,channels=2}:duplicate{dst=std{access=file,mux=ps,dst=""xxxxx""}}", DomotixTools.cls_pref.enum_parameter_type.[string], "", "", True, "", "Tous")
         pref.save()
         obj_free_tv = New cls_free_tv(working_path)
         obj_vlc = New DomotixVlc.cls_vlc

@@ -1,7 +1,7 @@
 Imports ZalviVo.cls_log
-Imports LorvelorTools
-Imports LorvelorTools.cls_tools
-Imports LorvelorTools.cls_plugin
+Imports DomotixTools
+Imports DomotixTools.cls_tools
+Imports DomotixTools.cls_plugin
 Imports ZalviVo
 
 Imports System.Runtime.InteropServices
@@ -109,7 +109,7 @@ Public Class cls_dailymotion_grabber
             Catch ex As Exception
                 ' Results raised before the error stay raised. The method still returns
                 ' whether any were raised.
-                log(enum_log_criticity.LOG_ERROR, "Erreur lors de la récupération des vidéos:" & ex.Message)
+                log(enum_log_criticity.error, "Erreur lors de la récupération des vidéos:" & ex.Message)
             End Try
         End If
 

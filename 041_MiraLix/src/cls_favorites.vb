@@ -1,6 +1,6 @@
-Imports LorvelorTools
-Imports LorvelorTools.cls_tools
-Imports LorvelorTools.cls_plugin
+Imports DomotixTools
+Imports DomotixTools.cls_tools
+Imports DomotixTools.cls_plugin
 
 Imports System.Runtime.InteropServices
 Imports System.Runtime.InteropServices.Marshal

@@ -1,5 +1,5 @@
-Imports LorvelorTools.cls_tools
-Imports LorvelorTools.cls_plugin
+Imports DomotixTools.cls_tools
+Imports DomotixTools.cls_plugin
 
 Imports System.Drawing
 Imports System.Runtime.InteropServices.Marshal

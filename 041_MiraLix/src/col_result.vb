@@ -1,6 +1,6 @@
-Imports LorvelorTools.cls_tools
-Imports LorvelorTools.cls_misc
-Imports LorvelorTools.cls_plugin
+Imports DomotixTools.cls_tools
+Imports DomotixTools.cls_misc
+Imports DomotixTools.cls_plugin
 Imports System.Runtime.InteropServices.Marshal
 Imports System.Reflection.Assembly
 Imports System.Drawing.Image

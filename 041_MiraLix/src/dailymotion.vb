@@ -1,11 +1,11 @@
-Imports LorvelorTools.cls_translation
+Imports DomotixTools.cls_translation
 Imports ZalviVo
 Imports ZalviVo.cls_log
-Imports LorvelorTools.cls_tools
-Imports LorvelorTools.cls_plugin
-Imports ZalviVo.LorvelorModules
-Imports ZalviVo.LorvelorMethods
-Imports ZalviVo.LorvelorProperties
+Imports DomotixTools.cls_tools
+Imports DomotixTools.cls_plugin
+Imports ZalviVo.DomotixModules
+Imports ZalviVo.DomotixMethods
+Imports ZalviVo.DomotixProperties
 
 Imports System.Drawing
 Imports System.Runtime.InteropServices

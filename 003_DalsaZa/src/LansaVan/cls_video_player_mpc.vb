@@ -57,7 +57,7 @@ Namespace LansaVan
             ' The stored value is a folder that the executable name is appended to directly, so it
             ' must end with a backslash.
             pref.add_parameter("mpc_path", "C:\Program Files\Media Player Classic\", _
-                                           cls_pref.enum_parameter_type.string, _
+                                           cls_pref.enum_parameter_type.[string], _
                                            "dossier de mpc", _
                                            "dossier de mpc", True)
             pref.save()

@@ -57,7 +57,7 @@ Namespace LansaVan
 
                     s_file_to_open = "dvd://" & s_media_direcory
                 Catch ex As Exception
-                    cls_log.log(cls_log.enum_log_criticity.warning, _
+                    cls_log.log(cls_log.enum_log_criticity.error, _
                             "Impossible de jouer le fichier " & e_file_path & ": " & ex.Message)
                     s_file_to_open = ""
                 End Try

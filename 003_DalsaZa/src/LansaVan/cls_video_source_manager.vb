@@ -53,7 +53,7 @@ Namespace LansaVan
 
             pref = New cls_pref(s_pref_file)
             pref.add_parameter("video_source", "dx", _
-                                           cls_pref.enum_parameter_type.string, _
+                                           cls_pref.enum_parameter_type.[string], _
                                            "lecteur video a utiliser", _
                                            "lecteur video a utiliser", True)
 

@@ -159,7 +159,7 @@ Namespace DomotixModules
 
         End Sub
 
-        Public Sub raise_event(ByVal e_event_code As String, ByVal e_param As Object)
+        Public Sub raise_event(ByVal e_event_code As String, Optional ByVal e_param As Object = Nothing)
             Dim my_event As ZalviVo.DomotixEvent.cls_event
             my_event = events.get_item_by_code(e_event_code)
             If Not IsNothing(my_event) Then

@@ -27,7 +27,7 @@ Namespace DomotixModules
                 ' Lazy creation. If CreateInstance throws, the exception reaches the caller,
                 ' _objet stays Nothing and the next read retries.
                 If IsNothing(_objet) Then
-                    cls_log.log(cls_log.enum_log_criticity.info, translate("loading_module", "dmtx", name))
+                    cls_log.log(cls_log.enum_log_criticity.info, DomotixTools.cls_translation.get_translation("dmtx", "loading_module", name))
                     ' The module class needs a public constructor taking (module_directory,
                     ' pref_directory) in that order. Otherwise CreateInstance throws
                     ' MissingMethodException.

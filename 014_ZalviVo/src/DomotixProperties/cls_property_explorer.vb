@@ -41,7 +41,7 @@ Public Class cls_property_explorer
             e_list = create_list(e_f_param)
             ' The "id" parameter is copied onto the list so the receiver can tell which target the
             ' list is meant for.
-            If e_f_param.ContainsKey("id") Then e_list.target_id = e_f_param.get_item("id").value.ToString
+            If e_f_param.ContainsKey("id") Then e_list.target_id = e_f_param.item("id").value.ToString
             e_target.update_my_information(module_name & "." & name, e_list)
         End If
     End Sub
@@ -52,15 +52,15 @@ Public Class cls_property_explorer
     Private Function create_list(ByRef e_param As col_sh_data) As col_listview_data
         Dim my_listview_data As New col_listview_data("data_pour_" & module_name & "_" & name)
         Dim current_path As String = ""
-        If e_param.ContainsKey("current_path") Then current_path = e_param.get_item("current_path").value.ToString
+        If e_param.ContainsKey("current_path") Then current_path = e_param.item("current_path").value.ToString
         Dim previous_path As String = ""
-        If e_param.ContainsKey("previous_path") Then previous_path = e_param.get_item("previous_path").value.ToString
+        If e_param.ContainsKey("previous_path") Then previous_path = e_param.item("previous_path").value.ToString
         Dim show_return As Boolean = True
-        If e_param.ContainsKey("show_return") Then show_return = CBool(e_param.get_item("show_return").value)
+        If e_param.ContainsKey("show_return") Then show_return = CBool(e_param.item("show_return").value)
         Dim hide_folders As Boolean = False
-        If e_param.ContainsKey("hide_folders") Then hide_folders = CBool(e_param.get_item("hide_folders").value)
+        If e_param.ContainsKey("hide_folders") Then hide_folders = CBool(e_param.item("hide_folders").value)
         Dim hide_files As Boolean = False
-        If e_param.ContainsKey("hide_files") Then hide_files = CBool(e_param.get_item("hide_files").value)
+        If e_param.ContainsKey("hide_files") Then hide_files = CBool(e_param.item("hide_files").value)
 
         ' For example "0\0\8" becomes a real path by walking item positions: entry 0 of the roots,
         ' then entry 0 and then entry 8 of each folder listing along the way.
@@ -162,9 +162,9 @@ Public Class cls_property_explorer
 
     Public Function is_at_root(ByRef e_param As col_sh_data) As Boolean
         Dim current_path As String = ""
-        If e_param.ContainsKey("current_path") Then current_path = e_param.get_item("current_path").value.ToString
+        If e_param.ContainsKey("current_path") Then current_path = e_param.item("current_path").value.ToString
         Dim lock_root_path As String = ""
-        If e_param.ContainsKey("lock_root_path") Then lock_root_path = e_param.get_item("lock_root_path").value.ToString
+        If e_param.ContainsKey("lock_root_path") Then lock_root_path = e_param.item("lock_root_path").value.ToString
 
         If current_path = "" Then Return True
         If current_path = lock_root_path Then Return True

@@ -21,6 +21,7 @@ Public Class col_listview_data
     Public Delegate Sub delegate_evt_selected_index_change(ByVal e_index As Integer)
 
     Public selected_deeper_folder_path As String
+    Public selected_file_path As String
     Public id As String
     Private sort_key As String
     Private sort_order As SortOrder

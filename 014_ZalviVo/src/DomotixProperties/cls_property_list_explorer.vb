@@ -1,10 +1,10 @@
-Imports ZalviVo.LorvelorMethods
-Namespace LorvelorProperties
+Imports ZalviVo.DomotixMethods
+Namespace DomotixProperties
 Public Class cls_property_list_explorer
     Inherits cls_property_list
 
-    Public Event evt_file_selected(ByVal e_obj_file As LorvelorTools.cls_explorer_item)
-    Private obj_explorer As LorvelorTools.i_explorer
+    Public Event evt_file_selected(ByVal e_obj_file As ZalviVo.cls_explorer_item)
+    Private obj_explorer As ZalviVo.i_explorer
     Private current_real_path As String
 
     Public current_path As cls_property_string
@@ -28,7 +28,7 @@ Public Class cls_property_list_explorer
     ''' </summary>
     Private h_cache As New Hashtable()
 
-    Public Sub New(ByVal e_name As String, ByVal e_module_name As String, ByRef e_obj_explorer As LorvelorTools.i_explorer)
+    Public Sub New(ByVal e_name As String, ByVal e_module_name As String, ByRef e_obj_explorer As ZalviVo.i_explorer)
         MyBase.New(e_name, e_module_name)
         Me.set_obj_explorer(e_obj_explorer)
     End Sub
@@ -72,9 +72,9 @@ Public Class cls_property_list_explorer
                 cls_binder.dialog_manager.show_wait("Chargement de la liste")
             End If
             If Not (IsNothing(obj_explorer)) Then
-                Dim l_root_folders As LorvelorTools.col_explorer_item = obj_explorer.root_folders
+                Dim l_root_folders As ZalviVo.col_explorer_item = obj_explorer.root_folders
                 If current_real_path = "" AndAlso l_root_folders.Count > 0 Then
-                    Dim l_folder As LorvelorTools.cls_explorer_item
+                    Dim l_folder As ZalviVo.cls_explorer_item
                     For Each l_folder In l_root_folders
 
                         Dim l_data As New cls_listview_data()
@@ -97,10 +97,10 @@ Public Class cls_property_list_explorer
                         value.Add(l_data)
                     End If
 
-                    Dim l_folder_list As LorvelorTools.col_explorer_item = obj_explorer.get_folder_list(current_real_path)
-                    Dim l_file_list As LorvelorTools.col_explorer_item = obj_explorer.get_file_list(current_real_path)
+                    Dim l_folder_list As ZalviVo.col_explorer_item = obj_explorer.get_folder_list(current_real_path)
+                    Dim l_file_list As ZalviVo.col_explorer_item = obj_explorer.get_file_list(current_real_path)
 
-                    Dim l_file As LorvelorTools.cls_explorer_item
+                    Dim l_file As ZalviVo.cls_explorer_item
                     For Each l_file In l_folder_list
                         Dim l_data As New cls_listview_data()
                         l_data.add_info("list_item_type", "folder")
@@ -142,11 +142,11 @@ Public Class cls_property_list_explorer
         End If
     End Sub
 
-    Public Sub select_next_file(ByVal e_param As Object)
+    Public Sub select_next_file(ByVal e_param As Object, ByVal e_param2 As Object)
 
     End Sub
 
-    Public Sub validate(ByVal e_param As Object)
+    Public Sub validate(ByVal e_param As Object, ByVal e_param2 As Object)
         value.selected_file_path = ""
 
         ' Entering a root replaces the breadcrumb. Entering a folder appends to it. Both cases
@@ -201,7 +201,7 @@ Public Class cls_property_list_explorer
     ''' <summary>
     ''' Nothing is ignored. A new explorer resets to the root and rebuilds the list.
     ''' </summary>
-    Public Sub set_obj_explorer(ByRef e_obj_explorer As LorvelorTools.i_explorer)
+    Public Sub set_obj_explorer(ByRef e_obj_explorer As ZalviVo.i_explorer)
         If IsNothing(e_obj_explorer) Then
         Else
             Me.obj_explorer = e_obj_explorer
@@ -229,7 +229,7 @@ Public Class cls_property_list_explorer
     ''' <summary>
     ''' Changes only the real path. The breadcrumb text and path_stack stay as they were.
     ''' </summary>
-    Public Sub [goto](ByVal e_param As Object)
+    Public Sub [goto](ByVal e_param As Object, ByVal e_param2 As Object)
         current_real_path = e_param
         update_your_target()
     End Sub

@@ -1,7 +1,7 @@
-Imports ZalviVo.LorvelorMethods
-Imports LorvelorTools
+Imports ZalviVo.DomotixMethods
+Imports DomotixTools
 
-Namespace LorvelorProperties
+Namespace DomotixProperties
 ''' <summary>
 ''' Holds one video's details. elapsed_time and duration use the same unit and are passed on
 ''' unchanged in evt_video_end.
@@ -29,14 +29,13 @@ Public Class cls_property_video
     End Sub
 
     ''' <summary>
-    ''' Only the first non-null handler is called. If none exists, info is not refreshed. info must
+    ''' Only the first non-null target is called. If none exists, info is not refreshed. info must
     ''' already exist through declare_properties before a non-null value is set.
     ''' </summary>
     Public Overrides Sub update_your_target()
-        Dim handler As cls_property.dlg_update_my_information
-        For Each handler In t_handler   
-            If Not (IsNothing(handler)) Then
-                handler((module_name & "." & name), _value)
+        For Each obj_target As i_bindable_target In Me.targets
+            If Not (IsNothing(obj_target)) Then
+                obj_target.update_my_information((module_name & "." & name), _value)
                 If Not IsNothing(_value) Then
                     ' The table is cleared and refilled so it always shows only the current video.
                     info.value.Clear()
@@ -67,7 +66,7 @@ Public Class cls_property_video
         e_methods.add((name & ".on_end"), AddressOf on_end, "Fin de lecture d'une vidéo", "Aucun")
     End Sub
 
-    Public Sub on_end(ByVal e_param As Object)
+    Public Sub on_end(ByVal e_param As Object, ByVal e_param2 As Object)
         ' e_param must be a cls_video_data.
         Dim l_video As cls_video_data = CType(e_param, cls_video_data)
         RaiseEvent evt_video_end(l_video.path, l_video.elapsed_time, l_video.duration)

@@ -5,13 +5,13 @@
  Global.System.ComponentModel.DesignerCategoryAttribute("code"),  _
  Global.System.ComponentModel.ToolboxItem(true),  _
  Global.System.Xml.Serialization.XmlSchemaProviderAttribute("GetTypedDataSetSchema"),  _
- Global.System.Xml.Serialization.XmlRootAttribute("ds_lorvelor_property"),  _
+ Global.System.Xml.Serialization.XmlRootAttribute("ds_domotix_property"),  _
  Global.System.ComponentModel.Design.HelpKeywordAttribute("vs.data.DataSet"),  _
  Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Design.TypedDataSetGenerator", "2.0.0.0")>  _
-Public Class ds_lorvelor_property
+Public Class ds_domotix_property
     Inherits Global.System.Data.DataSet
     
-    Private tabletbl_lorvelor_properties As tbl_lorvelor_propertiesDataTable
+    Private tabletbl_domotix_properties As tbl_domotix_propertiesDataTable
     
     Private _schemaSerializationMode As Global.System.Data.SchemaSerializationMode = Global.System.Data.SchemaSerializationMode.IncludeSchema
     
@@ -40,8 +40,8 @@ Public Class ds_lorvelor_property
         If (Me.DetermineSchemaSerializationMode(info, context) = Global.System.Data.SchemaSerializationMode.IncludeSchema) Then
             Dim ds As Global.System.Data.DataSet = New Global.System.Data.DataSet()
             ds.ReadXmlSchema(New Global.System.Xml.XmlTextReader(New Global.System.IO.StringReader(strSchema)))
-            If (Not (ds.Tables("tbl_lorvelor_properties")) Is Nothing) Then
-                MyBase.Tables.Add(New tbl_lorvelor_propertiesDataTable(ds.Tables("tbl_lorvelor_properties")))
+            If (Not (ds.Tables("tbl_domotix_properties")) Is Nothing) Then
+                MyBase.Tables.Add(New tbl_domotix_propertiesDataTable(ds.Tables("tbl_domotix_properties")))
             End If
             Me.DataSetName = ds.DataSetName
             Me.Prefix = ds.Prefix
@@ -63,9 +63,9 @@ Public Class ds_lorvelor_property
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
      Global.System.ComponentModel.Browsable(false),  _
      Global.System.ComponentModel.DesignerSerializationVisibility(Global.System.ComponentModel.DesignerSerializationVisibility.Content)>  _
-    Public ReadOnly Property tbl_lorvelor_properties() As tbl_lorvelor_propertiesDataTable
+    Public ReadOnly Property tbl_domotix_properties() As tbl_domotix_propertiesDataTable
         Get
-            Return Me.tabletbl_lorvelor_properties
+            Return Me.tabletbl_domotix_properties
         End Get
     End Property
     
@@ -106,7 +106,7 @@ Public Class ds_lorvelor_property
     
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
     Public Overrides Function Clone() As Global.System.Data.DataSet
-        Dim cln As ds_lorvelor_property = CType(MyBase.Clone,ds_lorvelor_property)
+        Dim cln As ds_domotix_property = CType(MyBase.Clone,ds_domotix_property)
         cln.InitVars
         cln.SchemaSerializationMode = Me.SchemaSerializationMode
         Return cln
@@ -128,8 +128,8 @@ Public Class ds_lorvelor_property
             Me.Reset
             Dim ds As Global.System.Data.DataSet = New Global.System.Data.DataSet()
             ds.ReadXml(reader)
-            If (Not (ds.Tables("tbl_lorvelor_properties")) Is Nothing) Then
-                MyBase.Tables.Add(New tbl_lorvelor_propertiesDataTable(ds.Tables("tbl_lorvelor_properties")))
+            If (Not (ds.Tables("tbl_domotix_properties")) Is Nothing) Then
+                MyBase.Tables.Add(New tbl_domotix_propertiesDataTable(ds.Tables("tbl_domotix_properties")))
             End If
             Me.DataSetName = ds.DataSetName
             Me.Prefix = ds.Prefix
@@ -160,28 +160,28 @@ Public Class ds_lorvelor_property
     
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
     Friend Overloads Sub InitVars(ByVal initTable As Boolean)
-        Me.tabletbl_lorvelor_properties = CType(MyBase.Tables("tbl_lorvelor_properties"),tbl_lorvelor_propertiesDataTable)
+        Me.tabletbl_domotix_properties = CType(MyBase.Tables("tbl_domotix_properties"),tbl_domotix_propertiesDataTable)
         If (initTable = true) Then
-            If (Not (Me.tabletbl_lorvelor_properties) Is Nothing) Then
-                Me.tabletbl_lorvelor_properties.InitVars
+            If (Not (Me.tabletbl_domotix_properties) Is Nothing) Then
+                Me.tabletbl_domotix_properties.InitVars
             End If
         End If
     End Sub
     
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
     Private Sub InitClass()
-        Me.DataSetName = "ds_lorvelor_property"
+        Me.DataSetName = "ds_domotix_property"
         Me.Prefix = ""
-        Me.Namespace = "http://tempuri.org/ds_lorvelor_property.xsd"
+        Me.Namespace = "http://tempuri.org/ds_domotix_property.xsd"
         Me.Locale = New Global.System.Globalization.CultureInfo("en-US")
         Me.EnforceConstraints = true
         Me.SchemaSerializationMode = Global.System.Data.SchemaSerializationMode.IncludeSchema
-        Me.tabletbl_lorvelor_properties = New tbl_lorvelor_propertiesDataTable()
-        MyBase.Tables.Add(Me.tabletbl_lorvelor_properties)
+        Me.tabletbl_domotix_properties = New tbl_domotix_propertiesDataTable()
+        MyBase.Tables.Add(Me.tabletbl_domotix_properties)
     End Sub
     
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
-    Private Function ShouldSerializetbl_lorvelor_properties() As Boolean
+    Private Function ShouldSerializetbl_domotix_properties() As Boolean
         Return false
     End Function
     
@@ -194,7 +194,7 @@ Public Class ds_lorvelor_property
     
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
     Public Shared Function GetTypedDataSetSchema(ByVal xs As Global.System.Xml.Schema.XmlSchemaSet) As Global.System.Xml.Schema.XmlSchemaComplexType
-        Dim ds As ds_lorvelor_property = New ds_lorvelor_property()
+        Dim ds As ds_domotix_property = New ds_domotix_property()
         Dim type As Global.System.Xml.Schema.XmlSchemaComplexType = New Global.System.Xml.Schema.XmlSchemaComplexType()
         Dim sequence As Global.System.Xml.Schema.XmlSchemaSequence = New Global.System.Xml.Schema.XmlSchemaSequence()
         xs.Add(ds.GetSchemaSerializable)
@@ -205,7 +205,7 @@ Public Class ds_lorvelor_property
         Return type
     End Function
     
-    Public Delegate Sub tbl_lorvelor_propertiesRowChangeEventHandler(ByVal sender As Object, ByVal e As tbl_lorvelor_propertiesRowChangeEvent)
+    Public Delegate Sub tbl_domotix_propertiesRowChangeEventHandler(ByVal sender As Object, ByVal e As tbl_domotix_propertiesRowChangeEvent)
     
     '''<summary>
     '''Represents the strongly named DataTable class.
@@ -213,7 +213,7 @@ Public Class ds_lorvelor_property
     <Global.System.Serializable(),  _
      Global.System.Xml.Serialization.XmlSchemaProviderAttribute("GetTypedTableSchema"),  _
      Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Design.TypedDataSetGenerator", "2.0.0.0")>  _
-    Public Class tbl_lorvelor_propertiesDataTable
+    Public Class tbl_domotix_propertiesDataTable
         Inherits Global.System.Data.DataTable
         Implements Global.System.Collections.IEnumerable
         
@@ -226,7 +226,7 @@ Public Class ds_lorvelor_property
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Sub New()
             MyBase.New
-            Me.TableName = "tbl_lorvelor_properties"
+            Me.TableName = "tbl_domotix_properties"
             Me.BeginInit
             Me.InitClass
             Me.EndInit
@@ -285,32 +285,32 @@ Public Class ds_lorvelor_property
         End Property
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
-        Public Default ReadOnly Property Item(ByVal index As Integer) As tbl_lorvelor_propertiesRow
+        Public Default ReadOnly Property Item(ByVal index As Integer) As tbl_domotix_propertiesRow
             Get
-                Return CType(Me.Rows(index),tbl_lorvelor_propertiesRow)
+                Return CType(Me.Rows(index),tbl_domotix_propertiesRow)
             End Get
         End Property
         
-        Public Event tbl_lorvelor_propertiesRowChanging As tbl_lorvelor_propertiesRowChangeEventHandler
+        Public Event tbl_domotix_propertiesRowChanging As tbl_domotix_propertiesRowChangeEventHandler
         
-        Public Event tbl_lorvelor_propertiesRowChanged As tbl_lorvelor_propertiesRowChangeEventHandler
+        Public Event tbl_domotix_propertiesRowChanged As tbl_domotix_propertiesRowChangeEventHandler
         
-        Public Event tbl_lorvelor_propertiesRowDeleting As tbl_lorvelor_propertiesRowChangeEventHandler
+        Public Event tbl_domotix_propertiesRowDeleting As tbl_domotix_propertiesRowChangeEventHandler
         
-        Public Event tbl_lorvelor_propertiesRowDeleted As tbl_lorvelor_propertiesRowChangeEventHandler
+        Public Event tbl_domotix_propertiesRowDeleted As tbl_domotix_propertiesRowChangeEventHandler
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
-        Public Overloads Sub Addtbl_lorvelor_propertiesRow(ByVal row As tbl_lorvelor_propertiesRow)
+        Public Overloads Sub Addtbl_domotix_propertiesRow(ByVal row As tbl_domotix_propertiesRow)
             Me.Rows.Add(row)
         End Sub
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
-        Public Overloads Function Addtbl_lorvelor_propertiesRow(ByVal prop_module_name As String, ByVal prop_name As String, ByVal prop_keys As String) As tbl_lorvelor_propertiesRow
-            Dim rowtbl_lorvelor_propertiesRow As tbl_lorvelor_propertiesRow = CType(Me.NewRow,tbl_lorvelor_propertiesRow)
+        Public Overloads Function Addtbl_domotix_propertiesRow(ByVal prop_module_name As String, ByVal prop_name As String, ByVal prop_keys As String) As tbl_domotix_propertiesRow
+            Dim rowtbl_domotix_propertiesRow As tbl_domotix_propertiesRow = CType(Me.NewRow,tbl_domotix_propertiesRow)
             Dim columnValuesArray() As Object = New Object() {prop_module_name, prop_name, prop_keys}
-            rowtbl_lorvelor_propertiesRow.ItemArray = columnValuesArray
-            Me.Rows.Add(rowtbl_lorvelor_propertiesRow)
-            Return rowtbl_lorvelor_propertiesRow
+            rowtbl_domotix_propertiesRow.ItemArray = columnValuesArray
+            Me.Rows.Add(rowtbl_domotix_propertiesRow)
+            Return rowtbl_domotix_propertiesRow
         End Function
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
@@ -320,14 +320,14 @@ Public Class ds_lorvelor_property
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Overrides Function Clone() As Global.System.Data.DataTable
-            Dim cln As tbl_lorvelor_propertiesDataTable = CType(MyBase.Clone,tbl_lorvelor_propertiesDataTable)
+            Dim cln As tbl_domotix_propertiesDataTable = CType(MyBase.Clone,tbl_domotix_propertiesDataTable)
             cln.InitVars
             Return cln
         End Function
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Protected Overrides Function CreateInstance() As Global.System.Data.DataTable
-            Return New tbl_lorvelor_propertiesDataTable()
+            Return New tbl_domotix_propertiesDataTable()
         End Function
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
@@ -351,46 +351,46 @@ Public Class ds_lorvelor_property
         End Sub
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
-        Public Function Newtbl_lorvelor_propertiesRow() As tbl_lorvelor_propertiesRow
-            Return CType(Me.NewRow,tbl_lorvelor_propertiesRow)
+        Public Function Newtbl_domotix_propertiesRow() As tbl_domotix_propertiesRow
+            Return CType(Me.NewRow,tbl_domotix_propertiesRow)
         End Function
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Protected Overrides Function NewRowFromBuilder(ByVal builder As Global.System.Data.DataRowBuilder) As Global.System.Data.DataRow
-            Return New tbl_lorvelor_propertiesRow(builder)
+            Return New tbl_domotix_propertiesRow(builder)
         End Function
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Protected Overrides Function GetRowType() As Global.System.Type
-            Return GetType(tbl_lorvelor_propertiesRow)
+            Return GetType(tbl_domotix_propertiesRow)
         End Function
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Protected Overrides Sub OnRowChanged(ByVal e As Global.System.Data.DataRowChangeEventArgs)
             MyBase.OnRowChanged(e)
-            RaiseEvent tbl_lorvelor_propertiesRowChanged(Me, New tbl_lorvelor_propertiesRowChangeEvent(CType(e.Row,tbl_lorvelor_propertiesRow), e.Action))
+            RaiseEvent tbl_domotix_propertiesRowChanged(Me, New tbl_domotix_propertiesRowChangeEvent(CType(e.Row,tbl_domotix_propertiesRow), e.Action))
         End Sub
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Protected Overrides Sub OnRowChanging(ByVal e As Global.System.Data.DataRowChangeEventArgs)
             MyBase.OnRowChanging(e)
-            RaiseEvent tbl_lorvelor_propertiesRowChanging(Me, New tbl_lorvelor_propertiesRowChangeEvent(CType(e.Row,tbl_lorvelor_propertiesRow), e.Action))
+            RaiseEvent tbl_domotix_propertiesRowChanging(Me, New tbl_domotix_propertiesRowChangeEvent(CType(e.Row,tbl_domotix_propertiesRow), e.Action))
         End Sub
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Protected Overrides Sub OnRowDeleted(ByVal e As Global.System.Data.DataRowChangeEventArgs)
             MyBase.OnRowDeleted(e)
-            RaiseEvent tbl_lorvelor_propertiesRowDeleted(Me, New tbl_lorvelor_propertiesRowChangeEvent(CType(e.Row,tbl_lorvelor_propertiesRow), e.Action))
+            RaiseEvent tbl_domotix_propertiesRowDeleted(Me, New tbl_domotix_propertiesRowChangeEvent(CType(e.Row,tbl_domotix_propertiesRow), e.Action))
         End Sub
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Protected Overrides Sub OnRowDeleting(ByVal e As Global.System.Data.DataRowChangeEventArgs)
             MyBase.OnRowDeleting(e)
-            RaiseEvent tbl_lorvelor_propertiesRowDeleting(Me, New tbl_lorvelor_propertiesRowChangeEvent(CType(e.Row,tbl_lorvelor_propertiesRow), e.Action))
+            RaiseEvent tbl_domotix_propertiesRowDeleting(Me, New tbl_domotix_propertiesRowChangeEvent(CType(e.Row,tbl_domotix_propertiesRow), e.Action))
         End Sub
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
-        Public Sub Removetbl_lorvelor_propertiesRow(ByVal row As tbl_lorvelor_propertiesRow)
+        Public Sub Removetbl_domotix_propertiesRow(ByVal row As tbl_domotix_propertiesRow)
             Me.Rows.Remove(row)
         End Sub
         
@@ -398,7 +398,7 @@ Public Class ds_lorvelor_property
         Public Shared Function GetTypedTableSchema(ByVal xs As Global.System.Xml.Schema.XmlSchemaSet) As Global.System.Xml.Schema.XmlSchemaComplexType
             Dim type As Global.System.Xml.Schema.XmlSchemaComplexType = New Global.System.Xml.Schema.XmlSchemaComplexType()
             Dim sequence As Global.System.Xml.Schema.XmlSchemaSequence = New Global.System.Xml.Schema.XmlSchemaSequence()
-            Dim ds As ds_lorvelor_property = New ds_lorvelor_property()
+            Dim ds As ds_domotix_property = New ds_domotix_property()
             xs.Add(ds.GetSchemaSerializable)
             Dim any1 As Global.System.Xml.Schema.XmlSchemaAny = New Global.System.Xml.Schema.XmlSchemaAny()
             any1.Namespace = "http://www.w3.org/2001/XMLSchema"
@@ -417,7 +417,7 @@ Public Class ds_lorvelor_property
             type.Attributes.Add(attribute1)
             Dim attribute2 As Global.System.Xml.Schema.XmlSchemaAttribute = New Global.System.Xml.Schema.XmlSchemaAttribute()
             attribute2.Name = "tableTypeName"
-            attribute2.FixedValue = "tbl_lorvelor_propertiesDataTable"
+            attribute2.FixedValue = "tbl_domotix_propertiesDataTable"
             type.Attributes.Add(attribute2)
             type.Particle = sequence
             Return type
@@ -428,29 +428,29 @@ Public Class ds_lorvelor_property
     '''Represents strongly named DataRow class.
     '''</summary>
     <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Design.TypedDataSetGenerator", "2.0.0.0")>  _
-    Public Class tbl_lorvelor_propertiesRow
+    Public Class tbl_domotix_propertiesRow
         Inherits Global.System.Data.DataRow
         
-        Private tabletbl_lorvelor_properties As tbl_lorvelor_propertiesDataTable
+        Private tabletbl_domotix_properties As tbl_domotix_propertiesDataTable
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Friend Sub New(ByVal rb As Global.System.Data.DataRowBuilder)
             MyBase.New(rb)
-            Me.tabletbl_lorvelor_properties = CType(Me.Table,tbl_lorvelor_propertiesDataTable)
+            Me.tabletbl_domotix_properties = CType(Me.Table,tbl_domotix_propertiesDataTable)
         End Sub
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Property prop_module_name() As String
             Get
                 Try 
-                    Return CType(Me(Me.tabletbl_lorvelor_properties.prop_module_nameColumn),String)
+                    Return CType(Me(Me.tabletbl_domotix_properties.prop_module_nameColumn),String)
                 Catch e As Global.System.InvalidCastException
-                    Throw New Global.System.Data.StrongTypingException("The value for column 'prop_module_name' in table 'tbl_lorvelor_properties' is DBNu"& _ 
+                    Throw New Global.System.Data.StrongTypingException("The value for column 'prop_module_name' in table 'tbl_domotix_properties' is DBNu"& _ 
                             "ll.", e)
                 End Try
             End Get
             Set
-                Me(Me.tabletbl_lorvelor_properties.prop_module_nameColumn) = value
+                Me(Me.tabletbl_domotix_properties.prop_module_nameColumn) = value
             End Set
         End Property
         
@@ -458,13 +458,13 @@ Public Class ds_lorvelor_property
         Public Property prop_name() As String
             Get
                 Try 
-                    Return CType(Me(Me.tabletbl_lorvelor_properties.prop_nameColumn),String)
+                    Return CType(Me(Me.tabletbl_domotix_properties.prop_nameColumn),String)
                 Catch e As Global.System.InvalidCastException
-                    Throw New Global.System.Data.StrongTypingException("The value for column 'prop_name' in table 'tbl_lorvelor_properties' is DBNull.", e)
+                    Throw New Global.System.Data.StrongTypingException("The value for column 'prop_name' in table 'tbl_domotix_properties' is DBNull.", e)
                 End Try
             End Get
             Set
-                Me(Me.tabletbl_lorvelor_properties.prop_nameColumn) = value
+                Me(Me.tabletbl_domotix_properties.prop_nameColumn) = value
             End Set
         End Property
         
@@ -474,42 +474,42 @@ Public Class ds_lorvelor_property
                 If Me.Isprop_keysNull Then
                     Return String.Empty
                 Else
-                    Return CType(Me(Me.tabletbl_lorvelor_properties.prop_keysColumn),String)
+                    Return CType(Me(Me.tabletbl_domotix_properties.prop_keysColumn),String)
                 End If
             End Get
             Set
-                Me(Me.tabletbl_lorvelor_properties.prop_keysColumn) = value
+                Me(Me.tabletbl_domotix_properties.prop_keysColumn) = value
             End Set
         End Property
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Function Isprop_module_nameNull() As Boolean
-            Return Me.IsNull(Me.tabletbl_lorvelor_properties.prop_module_nameColumn)
+            Return Me.IsNull(Me.tabletbl_domotix_properties.prop_module_nameColumn)
         End Function
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Sub Setprop_module_nameNull()
-            Me(Me.tabletbl_lorvelor_properties.prop_module_nameColumn) = Global.System.Convert.DBNull
+            Me(Me.tabletbl_domotix_properties.prop_module_nameColumn) = Global.System.Convert.DBNull
         End Sub
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Function Isprop_nameNull() As Boolean
-            Return Me.IsNull(Me.tabletbl_lorvelor_properties.prop_nameColumn)
+            Return Me.IsNull(Me.tabletbl_domotix_properties.prop_nameColumn)
         End Function
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Sub Setprop_nameNull()
-            Me(Me.tabletbl_lorvelor_properties.prop_nameColumn) = Global.System.Convert.DBNull
+            Me(Me.tabletbl_domotix_properties.prop_nameColumn) = Global.System.Convert.DBNull
         End Sub
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Function Isprop_keysNull() As Boolean
-            Return Me.IsNull(Me.tabletbl_lorvelor_properties.prop_keysColumn)
+            Return Me.IsNull(Me.tabletbl_domotix_properties.prop_keysColumn)
         End Function
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Sub Setprop_keysNull()
-            Me(Me.tabletbl_lorvelor_properties.prop_keysColumn) = Global.System.Convert.DBNull
+            Me(Me.tabletbl_domotix_properties.prop_keysColumn) = Global.System.Convert.DBNull
         End Sub
     End Class
     
@@ -517,22 +517,22 @@ Public Class ds_lorvelor_property
     '''Row event argument class
     '''</summary>
     <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Design.TypedDataSetGenerator", "2.0.0.0")>  _
-    Public Class tbl_lorvelor_propertiesRowChangeEvent
+    Public Class tbl_domotix_propertiesRowChangeEvent
         Inherits Global.System.EventArgs
         
-        Private eventRow As tbl_lorvelor_propertiesRow
+        Private eventRow As tbl_domotix_propertiesRow
         
         Private eventAction As Global.System.Data.DataRowAction
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
-        Public Sub New(ByVal row As tbl_lorvelor_propertiesRow, ByVal action As Global.System.Data.DataRowAction)
+        Public Sub New(ByVal row As tbl_domotix_propertiesRow, ByVal action As Global.System.Data.DataRowAction)
             MyBase.New
             Me.eventRow = row
             Me.eventAction = action
         End Sub
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
-        Public ReadOnly Property Row() As tbl_lorvelor_propertiesRow
+        Public ReadOnly Property Row() As tbl_domotix_propertiesRow
             Get
                 Return Me.eventRow
             End Get

@@ -1,0 +1,17 @@
+Imports System.IO
+
+Public Class cls_cd_drive
+
+    ''' <summary>
+    ''' Root of the first CD drive, such as "D:\"; ":\" when the computer has none.
+    ''' </summary>
+    Public Shared ReadOnly Property cd_drive_letter() As String
+        Get
+            For Each l_drive As DriveInfo In DriveInfo.GetDrives
+                If l_drive.DriveType = DriveType.CDRom Then Return l_drive.Name
+            Next
+            Return ":\"
+        End Get
+    End Property
+
+End Class

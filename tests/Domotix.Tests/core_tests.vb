@@ -1,0 +1,202 @@
+Imports ZalviVo
+Imports DomotixTools
+
+''' <summary>
+''' The jobs of the core libraries (008, 007, 026, 014), through their own classes.
+''' </summary>
+Public Class core_tests
+
+    Public Sub New()
+        test_env.init()
+        If Not cls_binder.h_modules.does_module_exist("test_module") Then
+            cls_binder.discover_modules(Application.StartupPath & "\test_plugins")
+        End If
+    End Sub
+
+    Private Shared Function counter() As Integer
+        Return CType(cls_binder.get_property("test_module", "counter"), DomotixProperties.cls_property_integer).value
+    End Function
+
+    <Fact>
+    Public Sub discovered_plugin_is_created_on_first_use_and_runs_its_method()
+        Dim l_referer = cls_binder.h_modules.get_item_by_name("test_module")
+        Assert.NotNull(l_referer)
+        Dim l_before As Integer = If(l_referer.is_loaded, counter(), 0)
+
+        cls_binder.execute("test_module.add", 5, Nothing)
+
+        Assert.True(l_referer.is_loaded)
+        Assert.Equal(l_before + 5, counter())
+    End Sub
+
+    <Fact>
+    Public Sub bound_target_receives_the_value_then_its_change()
+        Dim l_target As New test_target
+        cls_binder.bind_property_to_src("test_module.counter", l_target)
+        Dim l_value As Integer = CInt(l_target.values("test_module.counter"))
+
+        cls_binder.execute("test_module.add", 2, Nothing)
+
+        Assert.Equal(l_value + 2, CInt(l_target.values("test_module.counter")))
+    End Sub
+
+    <Fact>
+    Public Sub module_event_reaches_the_binder_listeners_and_the_loaded_modules()
+        Dim l_codes As New List(Of String)
+        Dim l_handler As cls_binder.evt_event_raisedEventHandler = Sub(e_event, e_param) l_codes.Add(e_event.module & "." & e_event.code)
+        AddHandler cls_binder.evt_event_raised, l_handler
+        Try
+            cls_binder.execute("test_module.add", 1, Nothing)
+        Finally
+            RemoveHandler cls_binder.evt_event_raised, l_handler
+        End Try
+
+        Assert.Contains("test_module.changed", l_codes)
+        Dim l_module As Object = cls_binder.h_modules.get_item_by_name("test_module").objet
+        Assert.Equal("changed", l_module.last_event.code)
+    End Sub
+
+    <Fact>
+    Public Sub unknown_module_method_or_malformed_source_changes_nothing()
+        Dim l_value As Integer
+        cls_binder.execute("test_module.add", 0, Nothing)
+        l_value = counter()
+
+        cls_binder.execute("no_such_module.add", 1, Nothing)
+        cls_binder.execute("test_module.no_such_method", 1, Nothing)
+        cls_binder.execute("test_module", 1, Nothing)
+        Dim l_target As New test_target
+        cls_binder.bind_property_to_src("counter", l_target)
+        cls_binder.bind_property_to_src("no_such_module.counter", l_target)
+
+        Assert.Equal(l_value, counter())
+        Assert.Empty(l_target.values)
+    End Sub
+
+    <Fact>
+    Public Sub pref_keeps_parameters_across_save_and_a_new_load()
+        Dim l_file As String = Path.Combine(test_env.new_temp_dir, "pref_x.xml")
+        Dim l_pref As New cls_pref(l_file)
+        l_pref.add_parameter("city", "Paris", cls_pref.enum_parameter_type.string, "Ville", "", True, "", "Tous")
+        l_pref.set_param("city", "Lyon")
+        l_pref.save()
+
+        Dim l_reloaded As New cls_pref(l_file)
+        l_reloaded.add_parameter("city", "Paris", cls_pref.enum_parameter_type.string, "Ville", "", True, "", "Tous")
+
+        Assert.Equal("Lyon", l_reloaded.get_param("city"))
+        Assert.Equal("", l_reloaded.get_param("unknown"))
+    End Sub
+
+    <Fact>
+    Public Sub translation_is_read_from_its_file_with_parameters()
+        Dim l_file As String = Path.Combine(test_env.new_temp_dir, "translation_t.xml")
+        File.WriteAllText(l_file, "<translations><translation code='loading'><language lang='francais' value='Chargement de {0}'/></translation></translations>")
+        cls_translation.register_file("test_tr", l_file)
+
+        Assert.Equal("Chargement de meteo", cls_translation.get_translation("test_tr", "loading", "meteo"))
+        Assert.Equal("missing_code", cls_translation.get_translation("test_tr", "missing_code"))
+    End Sub
+
+    <Fact>
+    Public Sub message_goes_from_a_client_to_a_server_communicator()
+        Dim l_server As New DrariNor.cls_tcp_communicator(True, 46661, 46662)
+        Dim l_client As New DrariNor.cls_tcp_communicator(False, 46661, 46662)
+        Dim l_received As DrariNor.cls_tcp_message = Nothing
+        AddHandler l_server.evt_msg_received, Sub(e_msg) l_received = e_msg
+        Try
+            l_server.connect()
+            Threading.Thread.Sleep(500)
+            Dim l_msg As New DrariNor.cls_tcp_message
+            l_msg.to = DrariNor.cls_tools.get_current_ip
+            l_msg.from = l_msg.to
+            l_msg.msg_type = DrariNor.enum_tcp_msg_type.execute_function
+            l_msg.param1 = "navigator.show_screen"
+            l_msg.param2 = "home_menu"
+            Assert.True(l_client.send_msg(l_msg))
+            Dim l_wait As Integer = 0
+            While IsNothing(l_received) And l_wait < 50
+                Threading.Thread.Sleep(100)
+                l_wait += 1
+            End While
+        Finally
+            l_client.Dispose()
+            l_server.Dispose()
+        End Try
+
+        Assert.NotNull(l_received)
+        Assert.Equal(DrariNor.enum_tcp_msg_type.execute_function, l_received.msg_type)
+        Assert.Equal("home_menu", l_received.param2)
+    End Sub
+
+    <Fact>
+    Public Sub disk_explorer_lists_the_folder_it_was_given()
+        Dim l_dir As String = test_env.new_temp_dir
+        Directory.CreateDirectory(Path.Combine(l_dir, "albums"))
+        File.WriteAllText(Path.Combine(l_dir, "song.mp3"), "x")
+        File.WriteAllText(Path.Combine(l_dir, "notes.txt"), "x")
+        Dim l_explorer As New cls_disk_explorer("mp3")
+        l_explorer.add_root_folder(l_dir)
+
+        Dim l_files = l_explorer.get_file_list(l_dir)
+        Dim l_folders = l_explorer.get_folder_list(l_dir)
+
+        Assert.Equal(1, l_explorer.root_folders.Count)
+        Assert.Equal(1, l_files.Count)
+        Assert.EndsWith("song.mp3", l_files(0).path)
+        Assert.Equal(1, l_folders.Count)
+    End Sub
+
+    <Fact>
+    Public Sub remote_action_reaches_the_handler_registered_through_cls_control()
+        Dim l_actions As New List(Of String)
+        ZalviVo.cls_control.add_action_received_handler("test", Sub(e_action) l_actions.Add(e_action))
+        File.WriteAllText(Path.Combine(Application.StartupPath, "keyboard_shortcuts.xml"), "<shortcuts><shortcut modifier='none' key='13' dmtx_remote='remote_btn_ok'/></shortcuts>")
+        Try
+            ZalviVo.cls_control.select_remote("keyboard")
+            Dim l_remote As New MimeTec.cls_keyboard_remote
+            l_remote.init()
+            Assert.True(l_remote.IsHooked(13))
+            Assert.False(l_remote.IsHooked(65))
+            l_remote.finish()
+        Finally
+            ZalviVo.cls_control.remove_action_received_handler("test")
+        End Try
+
+        Assert.Equal(New String() {"remote_btn_ok"}, l_actions.ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub rss_file_is_read_into_cleaned_feeds()
+        Dim l_file As String = Path.Combine(test_env.new_temp_dir, "feed.xml")
+        File.WriteAllText(l_file, "<rss version='2.0'><channel><title>t</title><item><title>Orage &amp;amp; pluie</title><description>&lt;b&gt;Alerte&lt;/b&gt; orange</description><link>http://news.example/1</link></item></channel></rss>")
+        Dim l_feeds As col_feed = Nothing
+        Dim l_done As New Threading.ManualResetEvent(False)
+        Dim l_rss As New cls_rss("news", l_file, 3600)
+        AddHandler l_rss.evt_new_item, Sub(e_sender, e_feeds)
+                                           l_feeds = e_feeds
+                                           l_done.Set()
+                                       End Sub
+
+        Assert.True(l_done.WaitOne(10000))
+        Assert.Equal(1, l_feeds.Count)
+        Assert.Equal("Orage & pluie", l_feeds(0).title)
+        Assert.Equal("Alerte orange", l_feeds(0).descriptin)
+        Assert.Equal("http://news.example/1", l_feeds(0).link)
+    End Sub
+
+    <Fact>
+    Public Sub zip_round_trip_gives_back_the_files()
+        Dim l_src As String = test_env.new_temp_dir
+        Dim l_dst As String = test_env.new_temp_dir
+        File.WriteAllText(Path.Combine(l_src, "skin_info.xml"), "<skin/>")
+        Dim l_zip As String = Path.Combine(test_env.new_temp_dir, "skin.zip")
+
+        Assert.True(cls_zip.zip(l_zip, l_src, ""))
+        Assert.True(cls_zip.unzip(l_zip, l_dst))
+        Assert.False(cls_zip.unzip(Path.Combine(l_dst, "skin_info.xml"), l_dst))
+
+        Assert.Equal("<skin/>", File.ReadAllText(Path.Combine(l_dst, "skin_info.xml")))
+    End Sub
+
+End Class
