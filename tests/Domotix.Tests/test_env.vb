@@ -21,6 +21,38 @@ Public Class test_env
         is_ready = True
     End Sub
 
+    ''' <summary>
+    ''' Port of the web stand-in for this copy of the program: one per checkout, so that two
+    ''' checkouts testing at once each reach their own.
+    ''' </summary>
+    Public Shared ReadOnly Property web_port() As Integer
+        Get
+            Dim l_sum As Integer = 0
+            For Each l_char As Char In Application.StartupPath
+                l_sum = (l_sum * 31 + AscW(l_char)) Mod 1000
+            Next
+            Return 18080 + l_sum
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Starts the web stand-in (bin/stub_web.exe) unless it already listens, and points http_proxy
+    ''' at it, as the README's start command does for the program.
+    ''' </summary>
+    Public Shared Sub start_web()
+        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & web_port)
+        For l_try As Integer = 0 To 50
+            Try
+                Using New Net.Sockets.TcpClient("127.0.0.1", web_port)
+                End Using
+                Exit Sub
+            Catch ex As Exception
+            End Try
+            If l_try = 0 Then Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Application.StartupPath, "stub_web.exe") & """ " & web_port) With {.UseShellExecute = False})
+            Threading.Thread.Sleep(200)
+        Next
+    End Sub
+
     Public Shared Function new_temp_dir() As String
         Dim l_dir As String = Path.Combine(Path.GetTempPath, "dmtx_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(l_dir)
