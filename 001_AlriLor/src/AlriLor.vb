@@ -484,10 +484,10 @@ Public Class cls_dialog_selector
     'permet de selectionner ou de désélectionner un élement de la liste
     Private Sub toggle_selected_item(ByVal e_param As Object, ByVal e_param2 As Object)
         ' Only "0" is treated as unchecked. Any other flag becomes "0".
-        If list.value.current_item.t_info.Item("list_item_checked").ToString = "0" Then
-            list.value.current_item.t_info.Item("list_item_checked") = "1"
+        If list.value.get_current_item().t_info.Item("list_item_checked").ToString = "0" Then
+            list.value.get_current_item().t_info.Item("list_item_checked") = "1"
         Else
-            list.value.current_item.t_info.Item("list_item_checked") = "0"
+            list.value.get_current_item().t_info.Item("list_item_checked") = "0"
         End If
 
         list.update_your_target()

@@ -381,7 +381,7 @@ Public MustInherit Class cls_control
 
     End Sub
 
-    Public Overridable Sub update_my_information(ByVal e_name As String, ByRef e_value As Object)      ' mise à jour des sources de données par des events ou demande directe
+    Public Overridable Sub update_my_information(ByVal e_name As String, ByRef e_value As Object) Implements i_bindable_target.update_my_information      ' mise à jour des sources de données par des events ou demande directe
         ' When the flag is set, a Boolean is stored as "Oui" or "Non", so conditions must compare
         ' against those words.
         If TypeOf e_value Is Boolean And transform_boolean_src_to_text Then

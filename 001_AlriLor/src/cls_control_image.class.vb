@@ -26,6 +26,7 @@ Public Class cls_control_image
     Public transition As DomotixImageTransformer.enum_transition = -1
     Private obj_transition As DomotixImageTransformer.cls_image_transition
     Private img_loaded_path As String
+    Private value_changed As Boolean
   
     Public Property image() As Image
         Get

@@ -233,7 +233,7 @@ Public Class cls_control_listview
                         displayed_data.selected_index = value
                     End If
                 End If
-                If Not IsNothing(displayed_data) Then _current_item.value = displayed_data.get_item(value).t_info
+                If Not IsNothing(displayed_data) Then _current_item.value = displayed_data.item(value).t_info
                 'Exécute le validate si c'est demandé
                 If validate_on_index_change = True Then
                     Me.do_ok()
@@ -249,11 +249,11 @@ Public Class cls_control_listview
                 If data.activated_index > -1 Then
 
                     Dim temp As cls_listview_data
-                    temp = data.get_item(data.selected_index)
-                    displayed_data.set_item(displayed_data.selected_index, displayed_data.get_item(displayed_data.activated_index))
-                    displayed_data.set_item(displayed_data.activated_index, temp)
-                    displayed_data.get_item(displayed_data.selected_index).index = displayed_data.selected_index
-                    displayed_data.get_item(displayed_data.activated_index).index = displayed_data.activated_index
+                    temp = data.item(data.selected_index)
+                    displayed_data.item(displayed_data.selected_index) = displayed_data.item(displayed_data.activated_index)
+                    displayed_data.item(displayed_data.activated_index) = temp
+                    displayed_data.item(displayed_data.selected_index).index = displayed_data.selected_index
+                    displayed_data.item(displayed_data.activated_index).index = displayed_data.activated_index
                     displayed_data.activated_index = displayed_data.selected_index
 
                 End If
@@ -310,7 +310,7 @@ Public Class cls_control_listview
             layouts.get_current_layout.draw(e_g, e_area, current_index, displayed_data, Me.has_focus OrElse hide_selection = False)
             ' select_next_page and select_previous_page read this value, so paging depends on the
             ' last draw. Before any draw it is 0.
-            _displayed_item_count.value = layouts.get_current_layout.displayed_item_count()
+            _displayed_item_count.value = layouts.get_current_layout.displayed_item_count
             ' This is true when more items exist than the layout can show at this size. For
             ' example, 12 items with 5 displayable gives True.
             has_more_pages.value = displayed_data.Count > layouts.get_current_layout.get_displayable_item_count(size)
@@ -588,7 +588,7 @@ Public Class cls_control_listview
                 ' current_item is refreshed here too, because when current_index is not reassigned
                 ' above, the setter does not run and the old item would stay.
                 If Not IsNothing(_current_item) AndAlso displayed_data.Count > current_index Then
-                    _current_item.value = displayed_data.get_item(current_index).t_info
+                    _current_item.value = displayed_data.item(current_index).t_info
                 End If
             End If
 
@@ -639,8 +639,8 @@ Public Class cls_control_listview
                 ' A parameter naming an item field, such as "list_item_text", is replaced by that
                 ' field's value for the current item. A name not present in the item is passed as
                 ' written.
-                If loopo.get_param_value.StartsWith("list_item") AndAlso displayed_data.get_item(current_index).t_info.ContainsKey(test) Then
-                    test = displayed_data.get_item(current_index).t_info(loopo.get_param_value).ToString
+                If loopo.get_param_value.StartsWith("list_item") AndAlso displayed_data.item(current_index).t_info.ContainsKey(test) Then
+                    test = displayed_data.item(current_index).t_info(loopo.get_param_value).ToString
                 End If
 
                 'Vérifie si le parametre veut être remplacé (genre {name})
@@ -653,8 +653,8 @@ Public Class cls_control_listview
                 If match.Success Then
                     If match.Groups.Count >= 2 Then
                         'si la clef correspond à un champ du selection set
-                        If displayed_data.get_item(current_index).t_info.ContainsKey(match.Groups(1).Value) Then
-                            test = test.Replace(match.Groups(0).Value, displayed_data.get_item(current_index).t_info(match.Groups(1).Value).ToString)
+                        If displayed_data.item(current_index).t_info.ContainsKey(match.Groups(1).Value) Then
+                            test = test.Replace(match.Groups(0).Value, displayed_data.item(current_index).t_info(match.Groups(1).Value).ToString)
                         End If
                     End If
 
@@ -684,7 +684,7 @@ Public Class cls_control_listview
                 If loopo.get_param_value.StartsWith("list_item") Then
                     ' Here a list_item parameter is looked up without a ContainsKey test, and the
                     ' parameterless case passes current_index as a Short, not as text.
-                    test = displayed_data.get_item(current_index).t_info(loopo.get_param_value).ToString
+                    test = displayed_data.item(current_index).t_info(loopo.get_param_value).ToString
                 End If
                 cls_navigator.execute_function(loopo, test, Nothing)
             Else
@@ -890,7 +890,7 @@ Public Class cls_control_listview
         ' list_item_type "file", the selection does not change.
         If current_index < displayed_data.Count - 1 Then
             For i = current_index + 1 To displayed_data.Count - 1
-                Dim current_elt As cls_listview_data = displayed_data.get_item(i)
+                Dim current_elt As cls_listview_data = displayed_data.item(i)
                 If current_elt.t_info.ContainsKey("list_item_type") AndAlso current_elt.t_info("list_item_type").ToString = "file" Then
                     current_index = i
                     Return
@@ -900,7 +900,7 @@ Public Class cls_control_listview
 
         'Si rien on cherche à partir du début
         For i = 0 To displayed_data.Count - 1
-            Dim current_elt As cls_listview_data = displayed_data.get_item(i)
+            Dim current_elt As cls_listview_data = displayed_data.item(i)
             If current_elt.t_info.ContainsKey("list_item_type") AndAlso current_elt.t_info("list_item_type").ToString = "file" Then
                 current_index = i
                 Return
@@ -917,7 +917,7 @@ Public Class cls_control_listview
         ' from the end.
         If current_index > 0 Then
             For i = current_index - 1 To 0 Step -1
-                Dim current_elt As cls_listview_data = displayed_data.get_item(i)
+                Dim current_elt As cls_listview_data = displayed_data.item(i)
                 If current_elt.t_info.ContainsKey("list_item_type") AndAlso current_elt.t_info("list_item_type").ToString = "file" Then
                     current_index = i
                     Return
@@ -927,7 +927,7 @@ Public Class cls_control_listview
 
         'Si rien on cherche à partir de la fin
         For i = displayed_data.Count - 1 To 0 Step -1
-            Dim current_elt As cls_listview_data = displayed_data.get_item(i)
+            Dim current_elt As cls_listview_data = displayed_data.item(i)
             If current_elt.t_info.ContainsKey("list_item_type") AndAlso current_elt.t_info("list_item_type").ToString = "file" Then
                 current_index = i
                 Return
@@ -1175,7 +1175,7 @@ Public Class cls_control_listview
                 ' positions still to be tested.
                 For i = displayed_data.Count - 1 To 0 Step -1
                     Dim hidden As Boolean = False
-                    If test.test_item(displayed_data.get_item(i).t_info) = False Then
+                    If test.test_item(displayed_data.item(i).t_info) = False Then
                         displayed_data.RemoveAt(i)
                         hidden = True
                     End If

@@ -122,6 +122,23 @@ Public Class cls_control_program_grid : Inherits cls_control
     Private current_item As cls_property_hashtable
 
     ''' <summary>
+    ''' Creates the containers of the grid's templates (programs, selected program, channels,
+    ''' hours, empty grid) and its lists; the grid takes the focus like a list.
+    ''' </summary>
+    Public Sub New(ByVal e_parent_name As String, ByVal e_name As String, ByRef e_screen As cls_screen)
+        MyBase.New(e_parent_name, e_name, e_screen)
+        normal_controls = New cls_control_container(name, "", e_screen)
+        selected_controls = New cls_control_container(name, "", e_screen)
+        channel_controls = New cls_control_container(name, "", e_screen)
+        hour_controls = New cls_control_container(name, "", e_screen)
+        control_on_empty = New cls_control_container(name, "", e_screen)
+        channel_list = New ArrayList
+        t_areas = New Hashtable
+        can_focus = True
+        interact_on_clic = True
+    End Sub
+
+    ''' <summary>
     ''' Order matters: draw_hours sets hour_count and draw_channels sets channel_count and
     ''' channel_margin, and draw_programs reads both to build and place the program blocks.
     ''' </summary>

@@ -270,6 +270,35 @@ Public Class cls_control_text : Inherits cls_control
         End If
     End Sub
 
+    ''' <summary>
+    ''' Draws the text on one line in the area, cased and aligned as set, moved left by the scroll
+    ''' offset; the shadow goes 2 px right and down under it.
+    ''' </summary>
+    Public Overrides Sub draw(ByVal e_g As System.Drawing.Graphics, ByVal e_area As System.Drawing.Rectangle)
+        If conditions.condition_is_satisfied AndAlso Not IsNothing(Me.text) Then
+            If IsNothing(Me.font) Then Me.font = New Drawing.Font("arial", 24)
+            Select Case Me.text_case
+                Case cls_enumeration.enum_text_case.upper : Me.displayed_text = Me.text.ToUpper
+                Case cls_enumeration.enum_text_case.lower : Me.displayed_text = Me.text.ToLower
+                Case cls_enumeration.enum_text_case.first_maj : Me.displayed_text = StrConv(Me.text, VbStrConv.ProperCase)
+                Case Else : Me.displayed_text = Me.text
+            End Select
+            Me.myposition = New Drawing.Point(e_area.X - Me.offset, e_area.Y)
+            If Me.text_width < e_area.Width Then
+                Select Case Me.textalign
+                    Case cls_enumeration.enum_h_text_align.center : Me.myposition.X = CInt(e_area.X + (e_area.Width - Me.text_width) / 2)
+                    Case cls_enumeration.enum_h_text_align.right : Me.myposition.X = CInt(e_area.Right - Me.text_width)
+                End Select
+            End If
+            Dim l_state As Drawing.Drawing2D.GraphicsState = e_g.Save
+            e_g.SetClip(e_area, Drawing.Drawing2D.CombineMode.Intersect)
+            If Me.shadow Then e_g.DrawString(Me.displayed_text, Me.font, New Drawing.SolidBrush(Me.shadow_color), Me.myposition.X + 2, Me.myposition.Y + 2)
+            e_g.DrawString(Me.displayed_text, Me.font, New Drawing.SolidBrush(Me.color), Me.myposition.X, Me.myposition.Y)
+            e_g.Restore(l_state)
+        End If
+        MyBase.draw(e_g, e_area)
+    End Sub
+
     Public Overrides Sub on_resize() : End Sub
 
     Public Overrides Sub Dispose()

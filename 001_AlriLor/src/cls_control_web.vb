@@ -88,11 +88,11 @@ Public Class cls_control_web
     Private Sub ctrl_web_evt_page_has_change(ByVal e_url As String)
         ' url always follows the browser. The page object and title are only updated after a bound
         ' page has arrived.
-        url.value = ctrl_web.current_url
+        url.value = ctrl_web.get_current_url()
 
         If Not IsNothing(current_page) Then
             current_page.url = url.value
-            title.value = ctrl_web.current_page_title
+            title.value = ctrl_web.get_current_page_title()
             current_page.title = title.value
         End If
     End Sub

@@ -36,7 +36,7 @@ Public Class cls_controls_catalog
             v_control = v_doc.CreateElement("control")
             Dim v_type_att As Xml.XmlAttribute
             v_type_att = v_doc.CreateAttribute("type")
-            v_type_att.Value = v_obj.xml_name
+            v_type_att.Value = v_obj.get_xml_name()
             v_control.Attributes.Append(v_type_att)
             Dim v_prop, v_meth As Xml.XmlNode
             Dim v_properties, v_methods As Xml.XmlNode

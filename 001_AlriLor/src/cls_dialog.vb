@@ -94,7 +94,7 @@ Implements i_dialog, IDisposable
         cls_binder.add_module("dialog_image_selector", GetType(cls_dialog_image_selector), (image_selector), False)
         cls_binder.add_module("dialog_shortcut", GetType(cls_dialog_shortcut), (shortcut), False)
         cls_binder.add_module("dialog_sorter", GetType(cls_dialog_sorter), (sorter), False)
-        cls_binder.add_module("dialog_image_searcher", GetType(cls_dialog_sorter), (image_searcher), False)
+        cls_binder.add_module("dialog_image_searcher", GetType(cls_dialog_image_searcher), (image_searcher), False)
     End Sub
 
 #End Region

@@ -426,13 +426,13 @@ Partial Public Class cls_navigator
                 Dim source_module As String = ""
                 ' Only sources whose first dot-separated segment is "screen" are bound here. A
                 ' name without a dot gets an empty module and is skipped.
-                If (e_ctrl.h_sources.get_item(i).name.IndexOf(".") > -1) Then source_module = e_ctrl.h_sources.get_item(i).name.Substring(0, e_ctrl.h_sources.get_item(i).name.IndexOf("."))
+                If (e_ctrl.h_sources.item(i).name.IndexOf(".") > -1) Then source_module = e_ctrl.h_sources.item(i).name.Substring(0, e_ctrl.h_sources.item(i).name.IndexOf("."))
                 If (source_module = "screen") Then
                     Dim s, s2, s3 As String
                     ' Example: "screen.home.btn1.text" gives s = "home", s3 = "btn1" and s2 =
                     ' "text". Everything after the control name is passed to bind as the property,
                     ' dots included.
-                    s2 = e_ctrl.h_sources.get_item(i).name.Substring(e_ctrl.h_sources.get_item(i).name.IndexOf(".") + 1)
+                    s2 = e_ctrl.h_sources.item(i).name.Substring(e_ctrl.h_sources.item(i).name.IndexOf(".") + 1)
                     's2 doit contenir <screen_name>.<control_name>.property
                     s = s2.Substring(0, s2.IndexOf("."))
                     ' The screen is looked up without loading it, so only controls that already
@@ -596,13 +596,17 @@ Partial Public Class cls_navigator
                     End If
                     ' Invoke runs execute_function on the thread that owns main_form and blocks
                     ' until it returns. So this thread does not overwrite the shared
-                    ' param_call_function array before the call has read it. main_form must
-                    ' already have a window handle here, or Invoke throws.
+                    ' param_call_function array before the call has read it. Before main_form
+                    ' has a window handle, the function runs directly on this thread.
                     param_call_function(0) = f
                     param_call_function(1) = param_value
                     param_call_function(2) = Nothing
                     handler_call_function = New dlg_call_function(AddressOf execute_function)
-                    main_form.Invoke(handler_call_function, param_call_function)
+                    If main_form.InvokeRequired Then
+                        main_form.Invoke(handler_call_function, param_call_function)
+                    Else
+                        execute_function(f, param_value, Nothing)
+                    End If
                 End If
             Next
         End If

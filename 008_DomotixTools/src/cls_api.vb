@@ -15,7 +15,9 @@ Public Class cls_api
 
     Public Delegate Function KeyboardHookDelegate(ByVal Code As Integer, ByVal wParam As Integer, ByRef lParam As Integer) As Integer
 
-    Public Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
+    <DllImport("user32", EntryPoint:="FindWindowA", CharSet:=CharSet.Ansi)> _
+    Private Shared Function FindWindowA(ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
+    End Function
     Public Declare Function ShowWindow Lib "user32" (ByVal hwnd As IntPtr, ByVal nCmdShow As Integer) As Integer
     Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As IntPtr) As Boolean
     Public Declare Function GetForegroundWindow Lib "user32" () As IntPtr
@@ -34,6 +36,14 @@ Public Class cls_api
 
     <DllImport("mscoree.dll", CharSet:=CharSet.Unicode)> _
     Public Shared Function GetCORSystemDirectory(ByVal pbuffer As StringBuilder, ByVal cchBuffer As Integer, ByRef dwlength As Integer) As Integer
+    End Function
+
+    ''' <summary>
+    ''' Window whose class or title is given (Nothing matches any); the names are taken ByRef, as
+    ''' callers written for the Declare form pass them.
+    ''' </summary>
+    Public Shared Function FindWindow(ByRef lpClassName As String, ByRef lpWindowName As String) As IntPtr
+        Return FindWindowA(lpClassName, lpWindowName)
     End Function
 
     ''' <summary>

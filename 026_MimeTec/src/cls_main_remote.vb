@@ -39,4 +39,28 @@ Public Class cls_main_remote
         Next
     End Sub
 
+    ''' <summary>
+    ''' A key pressed or released in a Domotix window, handed to the keyboard remote as its hook
+    ''' hands it; True when the key became an action.
+    ''' </summary>
+    Public Shared Function key_event(ByVal e_key_code As Integer) As Boolean
+        If TypeOf current_remote Is cls_keyboard_remote Then Return CType(current_remote, cls_keyboard_remote).IsHooked(e_key_code)
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' A character typed: raises evt_char_typed, then the remote_btn_char action.
+    ''' </summary>
+    Public Shared Sub char_typed(ByVal e_char As Char)
+        RaiseEvent evt_char_typed(e_char)
+        action_received(enum_action_commands.remote_btn_char.ToString)
+    End Sub
+
+    ''' <summary>
+    ''' Opens the settings of the remote in use (for the USB-UIRT, the form that learns its codes).
+    ''' </summary>
+    Public Shared Sub configure()
+        If Not IsNothing(current_remote) Then current_remote.configure()
+    End Sub
+
 End Class

@@ -30,7 +30,7 @@ Namespace ws_skin
         ''' </summary>
         Public Sub New()
             MyBase.New
-            Me.Url = My.MySettings.Default.Domotix_ws_skin_ws_skin
+            Me.Url = My.MySettings.Default.Lorvelor_ws_skin_ws_skin
             If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
                 Me.UseDefaultCredentials = true
                 Me.useDefaultCredentialsSetExplicitly = false
