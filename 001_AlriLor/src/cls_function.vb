@@ -4,8 +4,9 @@ Imports ZalviVo
 ''' <summary>
 ''' A function that a skin element runs: a module method ("module.method") or a method of a screen
 ''' control ("screen.&lt;screen&gt;.&lt;control&gt;.&lt;method&gt;"), with its parameter formula and
-''' the conditions under which it runs. Condition sources and the {module.property} sources of the
-''' parameter are bound to their modules, so the function always knows their current values.
+''' the conditions under which it runs. Condition sources and the {module.property} (or
+''' {screen.screen.control.property}) sources of the parameter are bound, so the function always
+''' knows their current values.
 ''' </summary>
 Public Class cls_function
     Implements i_bindable_target
@@ -64,7 +65,10 @@ Public Class cls_function
             l_function.conditions.add(l_condition)
             l_function.add_sources(l_condition.expression)
         Next
-        If l_function.h_sources.Count > 0 Then cls_binder.bind_control_to_src(l_function)
+        If l_function.h_sources.Count > 0 Then
+            cls_binder.bind_control_to_src(l_function)
+            cls_navigator.bind_controls_to_screen_source(l_function)
+        End If
         Return l_function
     End Function
 

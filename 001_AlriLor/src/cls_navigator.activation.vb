@@ -77,6 +77,7 @@ Partial Public Class cls_navigator
         If Not dialog_form.Visible Then dialog_form.Show(main_form)
         main_form_move(Nothing, Nothing)
         CType(dialog_form, frm_dialog).handler_current_screen_has_changed()
+        dialog_form.BringToFront()
         dialog_form.Focus()
     End Sub
 

@@ -151,7 +151,6 @@ Public Class core_tests
     Public Sub remote_action_reaches_the_handler_registered_through_cls_control()
         Dim l_actions As New List(Of String)
         ZalviVo.cls_control.add_action_received_handler("test", Sub(e_action) l_actions.Add(e_action))
-        File.WriteAllText(Path.Combine(Application.StartupPath, "keyboard_shortcuts.xml"), "<shortcuts><shortcut modifier='none' key='13' dmtx_remote='remote_btn_ok'/></shortcuts>")
         Try
             ZalviVo.cls_control.select_remote("keyboard")
             Dim l_remote As New MimeTec.cls_keyboard_remote

@@ -1,6 +1,19 @@
 Imports ZalviVo
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+<Assembly: TestCollectionOrderer("Domotix.Tests.collection_orderer", "Domotix.Tests")>
+
+''' <summary>
+''' Runs the test classes in the order of their names, so that the one that quits the program
+''' (zz_quit_tests) comes last.
+''' </summary>
+Public Class collection_orderer
+    Implements ITestCollectionOrderer
+
+    Public Function OrderTestCollections(ByVal e_collections As IEnumerable(Of Abstractions.ITestCollection)) As IEnumerable(Of Abstractions.ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
+        Return e_collections.OrderBy(Function(c) c.DisplayName)
+    End Function
+End Class
 
 ''' <summary>
 ''' Runs the tests as the program runs: its folder (Application.StartupPath, taken by Mono from the
@@ -17,6 +30,7 @@ Public Class test_env
     Public Shared Sub init()
         If is_ready Then Exit Sub
         mono_runtime_set_main_args(1, New String() {Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AlriLor.exe")})
+        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & web_port)
         cls_log.init_log()
         is_ready = True
     End Sub
@@ -36,11 +50,10 @@ Public Class test_env
     End Property
 
     ''' <summary>
-    ''' Starts the web stand-in (bin/stub_web.exe) unless it already listens, and points http_proxy
-    ''' at it, as the README's start command does for the program.
+    ''' Starts the web stand-in (bin/stub_web.exe) unless it already listens; init points
+    ''' http_proxy at it, as the README's start command does for the program.
     ''' </summary>
     Public Shared Sub start_web()
-        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & web_port)
         For l_try As Integer = 0 To 50
             Try
                 Using New Net.Sockets.TcpClient("127.0.0.1", web_port)
@@ -52,6 +65,41 @@ Public Class test_env
             Threading.Thread.Sleep(200)
         Next
     End Sub
+
+    Private Shared program_thread As Threading.Thread
+
+    ''' <summary>
+    ''' Starts the program (main.Main, as AlriLor.exe runs it) on its own thread once, and waits for
+    ''' home_menu; the tests then drive it through its modules, as the skin does.
+    ''' </summary>
+    Public Shared Sub start_program()
+        init()
+        If Not IsNothing(program_thread) Then Exit Sub
+        cls_log.finalize_log()
+        Trace.Listeners.Clear()
+        program_thread = New Threading.Thread(Sub() GetType(AlriLor.cls_navigator).Assembly.GetType("AlriLor.main").GetMethod("Main").Invoke(Nothing, New Object() {New String() {}}))
+        program_thread.SetApartmentState(Threading.ApartmentState.STA)
+        program_thread.IsBackground = True
+        program_thread.Start()
+        wait_for(Function() Not IsNothing(AlriLor.cls_navigator.current_screen) AndAlso AlriLor.cls_navigator.main_form.Visible, 60)
+    End Sub
+
+    Public Shared ReadOnly Property program_has_ended() As Boolean
+        Get
+            Return Not IsNothing(program_thread) AndAlso Not program_thread.IsAlive
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Waits (at most e_seconds) until e_condition holds, and tells whether it did.
+    ''' </summary>
+    Public Shared Function wait_for(ByVal e_condition As Func(Of Boolean), Optional ByVal e_seconds As Integer = 10) As Boolean
+        Dim l_end As Date = Now.AddSeconds(e_seconds)
+        While Not e_condition() And Now < l_end
+            Threading.Thread.Sleep(50)
+        End While
+        Return e_condition()
+    End Function
 
     Public Shared Function new_temp_dir() As String
         Dim l_dir As String = Path.Combine(Path.GetTempPath, "dmtx_" & Guid.NewGuid.ToString("N"))

@@ -1,0 +1,148 @@
+Imports ZalviVo
+Imports AlriLor
+
+''' <summary>
+''' The main program's jobs (001), with the program started as AlriLor.exe starts it and driven
+''' through its modules as the skin and the remote drive them.
+''' </summary>
+Public Class main_program_tests
+
+    Public Sub New()
+        test_env.start_program()
+        If Not IsNothing(cls_navigator.current_dialog) Then cls_navigator.close_dialog(Nothing, Nothing)
+        cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Runs a dialog call on its own thread as a module would, answers it with e_answer once the
+    ''' dialog screen is open, and returns what the call returned.
+    ''' </summary>
+    Private Function answer(Of T)(ByVal e_show As Func(Of T), ByVal e_dialog As String, ByVal e_answer As Action) As T
+        Dim l_task As Threading.Tasks.Task(Of T) = Threading.Tasks.Task.Run(e_show)
+        Assert.True(test_env.wait_for(Function() Not IsNothing(cls_navigator.current_dialog) AndAlso cls_navigator.current_dialog.name = e_dialog), e_dialog & " not opened")
+        Threading.Thread.Sleep(300)
+        e_answer()
+        Assert.True(l_task.Wait(10000), e_dialog & " not answered")
+        Assert.True(test_env.wait_for(Function() IsNothing(cls_navigator.current_dialog)))
+        Return l_task.Result
+    End Function
+
+    ''' <summary>
+    ''' The user's answer to a dialog: module methods run in order, each "module.method|param".
+    ''' </summary>
+    Private Shared Function calls(ByVal ParamArray e_calls As String()) As Action
+        Return Sub()
+                   For Each l_call As String In e_calls
+                       cls_binder.execute(l_call.Substring(0, l_call.IndexOf("|"c)), l_call.Substring(l_call.IndexOf("|"c) + 1), Nothing)
+                   Next
+               End Sub
+    End Function
+
+    <Fact>
+    Public Sub start_shows_home_menu_with_the_modules_loaded()
+        Assert.Equal("home_menu", cls_navigator.current_screen.name)
+        For Each l_module As String In New String() {"navigator", "window", "parameter", "skins", "binder_module", "current_playing", "shortcut", "communication_module", "dialog_yes_no"}
+            Assert.True(cls_binder.h_modules.does_module_exist(l_module), l_module)
+        Next
+        Assert.IsType(Of cls_dialog)(cls_binder.dialog_manager)
+    End Sub
+
+    <Fact>
+    Public Sub navigation_between_screens_controls_and_remote_commands()
+        cls_binder.execute("navigator.show_screen", "parameters", Nothing)
+        Assert.Equal("parameters", cls_navigator.current_screen.name)
+        Dim l_first As AlriLor.cls_control = cls_navigator.current_screen.controls.active_control
+        MimeTec.cls_remote_base.launch_evt_action_received(MimeTec.enum_action_commands.remote_btn_bottom)
+        Assert.NotSame(l_first, cls_navigator.current_screen.controls.active_control)
+        cls_binder.execute("navigator.show_previous_screen", "", Nothing)
+        Assert.Equal("home_menu", cls_navigator.current_screen.name)
+
+        ' events.xml runs navigator.reset_idletime when binder_module raises dmtx_start.
+        cls_navigator.last_function_time.value = "0"
+        cls_binder.h_modules.get_item_by_name("binder_module").objet.raise_event("dmtx_start", "")
+        Assert.NotEqual("0", cls_navigator.last_function_time.value)
+    End Sub
+
+    <Fact>
+    Public Sub each_dialog_returns_what_the_user_chose()
+        Dim l_dialog As i_dialog = cls_binder.dialog_manager
+        Assert.True(answer(Function() l_dialog.show_yes_no("?"), "dialog_yes_no", calls("dialog_yes_no.do_yes|")))
+        Assert.Equal(2, answer(Function() l_dialog.show_choice("?", New ArrayList({"a", "b", "c"})), "dialog_choice", calls("dialog_choice.validate|2")))
+        Assert.Equal(57, answer(Function() l_dialog.show_numeric("?", 0, 100, 5, "%", 1), "dialog_numeric", calls("dialog_numeric.add_number|7", "dialog_numeric.validate|")))
+        Assert.Equal("ab", answer(Function() l_dialog.show_keyboard("?", "a"), "dialog_keyboard", calls("dialog_keyboard.add_char|b", "dialog_keyboard.validate|")))
+        Assert.Equal(Now.Date.AddDays(1), answer(Function() l_dialog.show_date("?", Now), "dialog_date", calls("dialog_date.validate|101")))
+        Assert.Equal(New Date(1, 1, 1, 7, 5, 0), answer(Function() l_dialog.show_hour("?", Now), "dialog_hour", calls("navigator.execute_param|screen.dialog_hour.hour.select_index@7|screen.dialog_hour.minute.select_index@5|dialog_hour.validate")))
+        Assert.Equal(New Object() {"a"}, answer(Function() l_dialog.show_selector("?", New ArrayList({"a", "b"})), "dialog_selector", calls("dialog_selector.toggle_selected_item|", "dialog_selector.validate|")).ToArray)
+        Assert.Equal(New Object() {"x", "y"}, answer(Function() l_dialog.show_sorter("?", New ArrayList({"x", "y"})), "dialog_sorter", calls("dialog_sorter.validate|")).ToArray)
+        Assert.Equal("/tmp", answer(Function() l_dialog.show_directory_selector("?"), "dialog_directory_selector", calls("dialog_directory_selector.validate|/tmp")))
+        Assert.Equal("", answer(Function() l_dialog.show_file_selector("?"), "dialog_file_selector", calls("dialog_file_selector.cancel|")))
+        Assert.Equal("/tmp/a.png", answer(Function() l_dialog.show_image_selector("?"), "dialog_image_selector", calls("dialog_image_selector.validate|/tmp/a.png")))
+        answer(Function() As Boolean
+                   l_dialog.show_info("!")
+                   Return True
+               End Function, "dialog_info", calls("dialog_info.validate|"))
+
+        l_dialog.show_wait("...")
+        Assert.Equal("dialog_wait", cls_navigator.current_dialog.name)
+        l_dialog.close_wait()
+        Assert.Null(cls_navigator.current_dialog)
+
+        l_dialog.show_alert(Nothing, "alerte", 1)
+        Assert.True(test_env.wait_for(Function() cls_navigator.main_form.Controls("Uc_alert").Visible))
+        Assert.True(test_env.wait_for(Function() Not cls_navigator.main_form.Controls("Uc_alert").Visible, 5))
+    End Sub
+
+    <Fact>
+    Public Sub main_window_full_screen_reload_and_osd()
+        cls_binder.execute("window.toggle_fullscreen", "", Nothing)
+        Assert.True(cls_navigator.main_form.is_fullscreen)
+        cls_binder.execute("window.toggle_fullscreen", "", Nothing)
+        Assert.False(cls_navigator.main_form.is_fullscreen)
+
+        Dim l_control As AlriLor.cls_control = cls_navigator.current_screen.controls.active_control
+        cls_navigator.main_form.Invoke(Sub() cls_navigator.main_form.Form1_KeyDown(Nothing, New KeyEventArgs(Keys.F5)))
+        Assert.NotSame(l_control, cls_navigator.current_screen.controls.get_control_by_name(l_control.name))
+
+        cls_binder.execute("navigator.show_osd", "osd;1", Nothing)
+        Assert.True(test_env.wait_for(Function() cls_navigator.main_form.Uc_osd.Visible))
+        Assert.True(test_env.wait_for(Function() Not cls_navigator.main_form.Uc_osd.Visible, 5))
+    End Sub
+
+    <Fact>
+    Public Sub parameters_and_window_place_are_kept_in_pref()
+        Dim l_param As cls_parameter = CType(cls_binder.h_modules.get_item_by_name("parameter").objet, cls_parameter)
+        Dim l_priority As Boolean = l_param.is_launch_high_priority.value
+        cls_binder.execute("parameter.toggle_high_priority", "", Nothing)
+        cls_binder.execute("parameter.select_remote", "keyboard", Nothing)
+        cls_navigator.main_form.Invoke(Sub()
+                                           cls_navigator.main_form.Bounds = New Drawing.Rectangle(10, 20, 800, 600)
+                                           l_param.store_form_position(cls_navigator.main_form)
+                                       End Sub)
+
+        Dim l_pref As New DomotixTools.cls_pref(Path.Combine(Application.StartupPath, "pref/parameter/pref_parameter.xml"))
+        Assert.Equal((Not l_priority).ToString, l_pref.get_param("is_launch_high_priority"))
+        Assert.Equal("keyboard", l_pref.get_param("current_remote"))
+        Assert.Equal("10;20;800;600", l_pref.get_param("window_bounds"))
+        cls_binder.execute("parameter.toggle_high_priority", "", Nothing)
+    End Sub
+
+    <Fact>
+    Public Sub function_parameters_conditions_and_list_filters()
+        Dim l_doc As New Xml.XmlDocument
+        l_doc.LoadXml("<function value='m.f' param='$mypath\x {parameter.current_remote} {list_item_text}'><conditions><condition expression='{parameter.current_remote}' equal='mce'/></conditions></function>")
+        Dim l_function As cls_function = cls_function.create_from_node(l_doc.DocumentElement, "/skin")
+        Assert.Equal("/skin\x keyboard {list_item_text}", l_function.get_param_value())
+        Assert.False(l_function.conditions.condition_is_satisfied)
+
+        Dim l_filter As New col_filter("type = file; genre=rock")
+        Assert.Equal(2, l_filter.Count)
+        Assert.True(l_filter.test_item(New Hashtable From {{"type", "file"}, {"genre", "rock"}}))
+        Assert.False(l_filter.test_item(New Hashtable From {{"type", "file"}}))
+
+        Assert.Equal(0, DomotixTools.cls_calc.compute(Nothing, 600, 800))
+        Assert.Equal(350, DomotixTools.cls_calc.compute("(mywidth - 100) / 2", 600, 800))
+        Assert.Equal(585, DomotixTools.cls_calc.compute("myheight-(10+5)", 600, 800))
+        Assert.Throws(Of FormatException)(Function() DomotixTools.cls_calc.compute("mywidth+", 600, 800))
+    End Sub
+
+End Class
