@@ -13,6 +13,7 @@ Public Class cls_function
 
     Public name As String
     Public param_formule As String = ""
+    Public param2_formule As String = ""
     Public [event] As cls_enumeration.enum_function_event = cls_enumeration.enum_function_event.validate
     Public conditions As New col_condition
     Private xml_dir As String = ""
@@ -49,7 +50,7 @@ Public Class cls_function
     End Function
 
     ''' <summary>
-    ''' Reads &lt;function value="module.method" param="..."&gt;, with optional &lt;condition
+    ''' Reads &lt;function value="module.method" param="..." param2="..."&gt;, with optional &lt;condition
     ''' expression equal reverse/&gt; children (directly or inside &lt;conditions&gt;), as controls
     ''' read theirs.
     ''' </summary>
@@ -58,6 +59,7 @@ Public Class cls_function
         l_function.xml_dir = e_dir
         If Not IsNothing(e_node.Attributes("value")) Then l_function.name = e_node.Attributes("value").Value
         If Not IsNothing(e_node.Attributes("param")) Then l_function.param_formule = e_node.Attributes("param").Value
+        If Not IsNothing(e_node.Attributes("param2")) Then l_function.param2_formule = e_node.Attributes("param2").Value
         l_function.add_sources(l_function.param_formule)
         For Each l_child As XmlNode In e_node.SelectNodes("condition|conditions/condition")
             Dim l_condition As New cls_condition(l_child.Attributes("expression").Value, l_child.Attributes("equal").Value)

@@ -97,6 +97,8 @@ Partial Public Class cls_navigator
 
     Private Shared Sub hide_dialog_form()
         dialog_form.Hide()
+        ' What the dialog changed on the screen under it is drawn again in full.
+        main_form.handler_current_screen_has_changed()
         If Not IsNothing(main_form) AndAlso main_form.Visible Then main_form.Focus()
     End Sub
 

@@ -511,7 +511,7 @@ Partial Public Class cls_navigator
             main_form.Close()
             Dim restarter As String = Application.StartupPath & "\DomotixRestarter.exe"
             If File.Exists(restarter) Then
-                Shell(restarter)
+                Shell(restarter & " " & Process.GetCurrentProcess.Id)
             End If
         End If
     End Sub
@@ -683,8 +683,9 @@ Partial Public Class cls_navigator
 
 
     Public Shared Sub execute_function(ByVal e_function As cls_function, Optional ByVal e_param As Object = Nothing, Optional ByVal e_param2 As Object = Nothing)
-        ' e_param2 defaults to "" so that ToString below can be called on it.
-        If IsNothing(e_param2) Then e_param2 = ""
+        ' e_param2 defaults to the function's second parameter, "" without one, so that ToString
+        ' below can be called on it.
+        If IsNothing(e_param2) Then e_param2 = e_function.param2_formule
         ' Names starting with "screen." go to a screen control, and all others go to the binder. A
         ' non-Nothing e_param takes the place of the function's own parameter formula.
         If e_function.name.StartsWith("screen.") Then

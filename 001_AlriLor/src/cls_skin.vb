@@ -90,6 +90,7 @@ Public Class cls_skin
                 End Try
             Next font_file
         End If
+        e_col_fonts = col_fonts
         Return True
     End Function
 
@@ -98,6 +99,9 @@ Public Class cls_skin
     End Sub
 
     Private Shared Function is_inside_folder(ByVal e_folder As String, ByVal e_path As String) As Boolean
+        ' Both paths are compared with the system's separator, whichever the caller wrote.
+        e_folder = e_folder.Replace("\"c, System.IO.Path.DirectorySeparatorChar)
+        e_path = e_path.Replace("\"c, System.IO.Path.DirectorySeparatorChar)
         Dim base_path As String = System.IO.Path.GetFullPath(e_folder & "\").TrimEnd(System.IO.Path.DirectorySeparatorChar, System.IO.Path.AltDirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar
         Dim full_path As String = System.IO.Path.GetFullPath(e_path).TrimEnd(System.IO.Path.DirectorySeparatorChar, System.IO.Path.AltDirectorySeparatorChar)
         Return full_path.Length >= base_path.Length AndAlso full_path.StartsWith(base_path, StringComparison.OrdinalIgnoreCase)

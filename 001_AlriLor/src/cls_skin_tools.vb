@@ -43,10 +43,10 @@ Public Class cls_skin_tools
 
         If font_name = "" Then font_name = "arial"
         If font_size = "" Then font_size = "12"
-        If Not cls_skin_manager.t_fonts.ContainsKey(font_name) Then
+        If Not cls_skin_manager.t_fonts.ContainsKey(font_name.ToLower) Then
             t = New Drawing.Font(font_name, CSng(font_size), font_style, Drawing.GraphicsUnit.Point, CType(0, Byte))
         Else
-            t = New Drawing.Font(CType(cls_skin_manager.t_fonts(font_name), System.Drawing.FontFamily), CSng(font_size), font_style, Drawing.GraphicsUnit.Point, CType(0, Byte))
+            t = New Drawing.Font(CType(cls_skin_manager.t_fonts(font_name.ToLower), System.Drawing.FontFamily), CSng(font_size), font_style, Drawing.GraphicsUnit.Point, CType(0, Byte))
         End If
         Return t
     End Function

@@ -104,6 +104,9 @@ Public Class frm_gdi_base
     Protected Overrides Sub OnMouseClick(ByVal e As MouseEventArgs)
         MyBase.OnMouseClick(e)
         If IsNothing(get_associated_screen) Then Exit Sub
+        ' The click may open a dialog that waits for the user: the mouse is let go first, so that
+        ' the dialog's window gets the next clicks.
+        Me.Capture = False
         If e.Button = MouseButtons.Right Then
             get_associated_screen.do_option(e.Location + New Size(get_origin))
         Else

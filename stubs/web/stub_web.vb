@@ -24,6 +24,16 @@ Module stub_web
         End While
     End Sub
 
+    ''' <summary>
+    ''' Writes a line to the console, if it is still there.
+    ''' </summary>
+    Private Sub log(ByVal e_line As String)
+        Try
+            Console.WriteLine(e_line)
+        Catch ex As IOException
+        End Try
+    End Sub
+
     Private Sub serve(ByVal e_client As Object)
         Using l_client As TcpClient = CType(e_client, TcpClient)
             Dim l_stream As NetworkStream = l_client.GetStream
@@ -36,7 +46,7 @@ Module stub_web
                 Else
                     l_response = l_site.answer(l_request)
                 End If
-                Console.WriteLine(l_request.method & " " & l_request.url.ToString & " -> " & l_response.status)
+                log(l_request.method & " " & l_request.url.ToString & " -> " & l_response.status)
             Catch ex As Exception
                 l_response = New cls_response(500, "text/plain", ex.Message)
             End Try

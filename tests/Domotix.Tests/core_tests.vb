@@ -100,8 +100,8 @@ Public Class core_tests
 
     <Fact>
     Public Sub message_goes_from_a_client_to_a_server_communicator()
-        Dim l_server As New DrariNor.cls_tcp_communicator(True, test_env.web_port + 30000, test_env.web_port + 30001)
-        Dim l_client As New DrariNor.cls_tcp_communicator(False, test_env.web_port + 30000, test_env.web_port + 30001)
+        Dim l_server As New DrariNor.cls_tcp_communicator(True, test_env.web_port + 1, test_env.web_port + 2)
+        Dim l_client As New DrariNor.cls_tcp_communicator(False, test_env.web_port + 1, test_env.web_port + 2)
         Dim l_received As DrariNor.cls_tcp_message = Nothing
         AddHandler l_server.evt_msg_received, Sub(e_msg) l_received = e_msg
         Try

@@ -1,13 +1,13 @@
 Imports ZalviVo
+Imports AlriLor
 
 ''' <summary>
-''' The main program's network jobs, against the web stand-in.
+''' The main program's network jobs and catalogues, against the web stand-in.
 ''' </summary>
 Public Class main_web_tests
 
     Public Sub New()
-        test_env.init()
-        test_env.start_web()
+        test_env.start_program()
     End Sub
 
     <Fact>
@@ -18,14 +18,87 @@ Public Class main_web_tests
         cls_binder.log_connexion()
         cls_binder.unlog_connexion()
 
-        Dim l_wait As Integer = 0
-        While (Not File.Exists(l_calls) OrElse File.ReadAllText(l_calls).Split(ChrW(10)).Length < 3) And l_wait < 50
-            Threading.Thread.Sleep(100)
-            l_wait += 1
-        End While
-        Dim l_lines As String() = File.ReadAllText(l_calls).Trim.Split(ChrW(10))
-        Assert.Contains(l_lines, Function(l) l.EndsWith(" log"))
-        Assert.Contains(l_lines, Function(l) l.EndsWith(" unlog"))
+        Assert.True(test_env.wait_for(Function() File.Exists(l_calls) AndAlso File.ReadAllText(l_calls).Contains(" log") AndAlso File.ReadAllText(l_calls).Contains(" unlog")))
+    End Sub
+
+    <Fact>
+    Public Sub catalogue_skin_is_listed_then_downloaded_and_unzipped_into_skin()
+        Dim l_skins As cls_skin_manager = CType(cls_binder.h_modules.get_item_by_name("skins").objet, cls_skin_manager)
+        Assert.True(test_env.wait_for(Function() Not IsNothing(l_skins.skins.get_item_by_name("dark"))))
+        Dim l_dark As cls_skin = l_skins.skins.get_item_by_name("dark")
+        Dim l_folder As String = Path.Combine(Application.StartupPath, "skin/dark")
+        If Directory.Exists(l_folder) Then Directory.Delete(l_folder, True)
+
+        Assert.True(l_dark.install(l_skins.skins_folder))
+
+        Assert.True(File.Exists(Path.Combine(l_folder, "skin_info.xml")))
+        Assert.True(File.Exists(Path.Combine(l_folder, "home_menu.xml")))
+    End Sub
+
+    <Fact>
+    Public Sub skins_service_down_or_a_zip_that_is_not_a_skin_changes_nothing()
+        Dim l_skins As cls_skin_manager = CType(cls_binder.h_modules.get_item_by_name("skins").objet, cls_skin_manager)
+        Dim l_count As Integer = l_skins.skins.Count
+        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:1")
+        Try
+            l_skins.load_skins_from_internet()
+        Finally
+            Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & test_env.web_port)
+        End Try
+        Assert.Equal(l_count, l_skins.skins.Count)
+
+        Dim l_bad As New cls_skin
+        l_bad.name = "bad"
+        l_bad.zip_url = "http://images.google.fr/images?q=x"
+        Dim l_task As Threading.Tasks.Task(Of Boolean) = Threading.Tasks.Task.Run(Function() l_bad.install(l_skins.skins_folder))
+        Assert.True(test_env.wait_for(Function() Not IsNothing(cls_navigator.current_dialog) AndAlso cls_navigator.current_dialog.name = "dialog_info"))
+        cls_binder.execute("dialog_info.validate", "", Nothing)
+        Assert.False(l_task.Result)
+        Assert.False(Directory.Exists(Path.Combine(l_skins.skins_folder, "bad")))
+    End Sub
+
+    <Fact>
+    Public Sub catalogue_files_list_the_modules_and_the_controls()
+        For Each l_file As String In New String() {"domotix_methods.xml", "domotix_properties.xml", "domotix_events.xml", "catalog_presentation.xml"}
+            File.Delete(Path.Combine(Application.StartupPath, l_file))
+        Next
+        cls_binder.execute("binder_module.create_catalog", "", Nothing)
+        cls_binder.execute("navigator.create_catalog", "", Nothing)
+
+        Assert.Contains("<f_method_name>show_screen</f_method_name>", File.ReadAllText(Path.Combine(Application.StartupPath, "domotix_methods.xml")))
+        Assert.Contains("prop_name=""current_skin""", File.ReadAllText(Path.Combine(Application.StartupPath, "domotix_properties.xml")))
+        Assert.Contains("<ev_code>dmtx_start</ev_code>", File.ReadAllText(Path.Combine(Application.StartupPath, "domotix_events.xml")))
+        Assert.Contains("type=""listview""", File.ReadAllText(Path.Combine(Application.StartupPath, "catalog_presentation.xml")))
+    End Sub
+
+    <Fact>
+    Public Sub binder_module_shows_version_and_log_and_loads_a_module_by_name()
+        Assert.Equal("2.8.2.3", CType(cls_binder.get_property("binder_module", "version"), DomotixProperties.cls_property_string).value)
+        cls_log.log(cls_log.enum_log_criticity.info, "binder module test line")
+        Assert.Contains("binder module test line", CType(cls_binder.get_property("binder_module", "log"), DomotixProperties.cls_property_string).value)
+
+        If Not cls_binder.h_modules.does_module_exist("test_module") Then cls_binder.discover_modules(Application.StartupPath & "\test_plugins")
+        Dim l_referer As New DomotixModules.cls_module_referer
+        l_referer.name = "binder_test_module"
+        l_referer.module_class = cls_binder.h_modules.get_item_by_name("test_module").module_class
+        l_referer.module_directory = ""
+        l_referer.pref_directory = ""
+        cls_binder.h_modules.add(l_referer)
+
+        cls_binder.execute("binder_module.load_module", "binder_test_module", Nothing)
+
+        Assert.True(l_referer.is_loaded)
+    End Sub
+
+    <Fact>
+    Public Sub image_search_returns_the_chosen_picture()
+        Dim l_task As Threading.Tasks.Task(Of Drawing.Image) = Threading.Tasks.Task.Run(Function() cls_binder.dialog_manager.show_image_searcher("?", "tulipe"))
+        Assert.True(test_env.wait_for(Function() Not IsNothing(cls_navigator.current_dialog) AndAlso cls_navigator.current_dialog.name = "dialog_image_searcher", 20))
+        Threading.Thread.Sleep(300)
+        cls_binder.execute("dialog_image_searcher.validate", "", Nothing)
+
+        Assert.True(l_task.Wait(10000))
+        Assert.Equal(200, l_task.Result.Width)
     End Sub
 
 End Class

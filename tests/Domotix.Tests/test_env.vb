@@ -31,39 +31,48 @@ Public Class test_env
         If is_ready Then Exit Sub
         mono_runtime_set_main_args(1, New String() {Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AlriLor.exe")})
         Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & web_port)
+        ' The test host may have read the default proxy already: it is read again from http_proxy.
+        Net.WebRequest.DefaultWebProxy = Net.WebRequest.GetSystemWebProxy()
         cls_log.init_log()
         is_ready = True
     End Sub
 
+    Private Shared _web_port As Integer
+    Private Shared web_process As Process
+
     ''' <summary>
-    ''' Port of the web stand-in for this copy of the program: one per checkout, so that two
-    ''' checkouts testing at once each reach their own.
+    ''' Port of this test run's own web stand-in: a free one, taken once. The TCP tests use ports
+    ''' above it.
     ''' </summary>
     Public Shared ReadOnly Property web_port() As Integer
         Get
-            Dim l_sum As Integer = 0
-            For Each l_char As Char In Application.StartupPath
-                l_sum = (l_sum * 31 + AscW(l_char)) Mod 1000
-            Next
-            Return 18080 + l_sum
+            If _web_port = 0 Then
+                Dim l_listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+                l_listener.Start()
+                _web_port = CType(l_listener.LocalEndpoint, Net.IPEndPoint).Port
+                l_listener.Stop()
+            End If
+            Return _web_port
         End Get
     End Property
 
     ''' <summary>
-    ''' Starts the web stand-in (bin/stub_web.exe) unless it already listens; init points
+    ''' Starts this run's web stand-in (bin/stub_web.exe), stopped when the tests end; init points
     ''' http_proxy at it, as the README's start command does for the program.
     ''' </summary>
     Public Shared Sub start_web()
-        For l_try As Integer = 0 To 50
-            Try
-                Using New Net.Sockets.TcpClient("127.0.0.1", web_port)
-                End Using
-                Exit Sub
-            Catch ex As Exception
-            End Try
-            If l_try = 0 Then Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Application.StartupPath, "stub_web.exe") & """ " & web_port) With {.UseShellExecute = False})
-            Threading.Thread.Sleep(200)
-        Next
+        If Not IsNothing(web_process) Then Exit Sub
+        web_process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Application.StartupPath, "stub_web.exe") & """ " & web_port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() If Not web_process.HasExited Then web_process.Kill()
+        wait_for(Function()
+                     Try
+                         Using New Net.Sockets.TcpClient("127.0.0.1", web_port)
+                         End Using
+                         Return True
+                     Catch ex As Exception
+                         Return False
+                     End Try
+                 End Function)
     End Sub
 
     Private Shared program_thread As Threading.Thread
@@ -75,6 +84,9 @@ Public Class test_env
     Public Shared Sub start_program()
         init()
         If Not IsNothing(program_thread) Then Exit Sub
+        start_web()
+        ' A catalogue skin installed by an earlier run is removed, so that the program starts as built.
+        If Directory.Exists(Path.Combine(Application.StartupPath, "skin/dark")) Then Directory.Delete(Path.Combine(Application.StartupPath, "skin/dark"), True)
         cls_log.finalize_log()
         Trace.Listeners.Clear()
         program_thread = New Threading.Thread(Sub() GetType(AlriLor.cls_navigator).Assembly.GetType("AlriLor.main").GetMethod("Main").Invoke(Nothing, New Object() {New String() {}}))
