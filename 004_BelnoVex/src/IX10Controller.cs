@@ -71,8 +71,7 @@ namespace BelnoVex
 
   /// <summary>
   /// Device is the house letter followed by the unit number, such as "A3". Command is a number as
-  /// text: "100" means on and "0" means off. A dim value is negative from the CM11 controller but
-  /// 100 minus the amount from the CM15PRO controller.
+  /// text: "100" means on and "0" means off. A dim is minus the amount, a brighten the amount.
   /// </summary>
   public delegate void CommandeReceivedHandler(string Device, string Command);
 

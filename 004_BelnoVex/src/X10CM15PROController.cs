@@ -81,10 +81,10 @@ namespace BelnoVex
             this.mCommandReceived(bszParm1.ToString(), "0");
             break;
           case "dim":
-            // Dim is reported as 100 minus the amount, so dim 30 gives "70", while bright passes
+            // Dim is reported as minus the amount, so dim 30 gives "-30", while bright passes
             // the amount unchanged. A non-numeric amount makes Convert.ToInt32 throw, and nothing
             // here catches it.
-            int level = 100 - Convert.ToInt32(bszParm3.ToString());
+            int level = -Convert.ToInt32(bszParm3.ToString());
             this.mCommandReceived(bszParm1.ToString(), level.ToString());
             break;
           case "bright":

@@ -48,6 +48,7 @@ Public Class cls_comp_exe_action : Inherits cls_component_exe_base
         txt_res = ZalviVo.cls_binder.dialog_manager.show_keyboard("Commande", obj_component_manager.get_component_data(Me, "cmd"))
         If txt_res <> "" Then
             obj_component_manager.set_component_data(Me, "cmd", txt_res)
+            configure_component = True
         End If
 
     End Function

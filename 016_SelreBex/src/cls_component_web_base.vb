@@ -47,6 +47,7 @@ Public Class cls_comp_web_action : Inherits cls_component_web_base
         txt_res = ZalviVo.cls_binder.dialog_manager.show_keyboard("Url", obj_component_manager.get_component_data(Me, "url"))
         If txt_res <> "" Then
             obj_component_manager.set_component_data(Me, "url", txt_res)
+            configure_component = True
         End If
 
     End Function
@@ -120,11 +121,13 @@ Public Class cls_comp_web_lamp : Inherits cls_component_web_base
         txt_res = ZalviVo.cls_binder.dialog_manager.show_keyboard("Url ON", obj_component_manager.get_component_data(Me, "url_on"))
         If txt_res <> "" Then
             obj_component_manager.set_component_data(Me, "url_on", txt_res)
+            configure_component = True
         End If
 
         txt_res = ZalviVo.cls_binder.dialog_manager.show_keyboard("Url OFF", obj_component_manager.get_component_data(Me, "url_off"))
         If txt_res <> "" Then
             obj_component_manager.set_component_data(Me, "url_off", txt_res)
+            configure_component = True
         End If
 
     End Function

@@ -80,8 +80,6 @@ Public Class domotique
 
         'init obj component manager
         obj_component_manager = New cls_component_manager(pref_directory & "data_domotique.xml", System.Windows.Forms.Application.StartupPath & "\")
-        AddHandler obj_component_manager.evt_component_list_has_change, AddressOf obj_component_manager_evt_component_list_has_change
-        AddHandler obj_component_manager.evt_room_list_has_change, AddressOf obj_component_manager_evt_room_list_has_change
         ' Shared field, so every component reaches this same manager. It is set before load_data
         ' runs.
         cls_component_base.obj_component_manager = obj_component_manager
@@ -210,6 +208,7 @@ Public Class domotique
             'Input du nom de la piece
             l_room_name = ZalviVo.cls_binder.dialog_manager.show_keyboard("Modifier le nom de la pièce", obj_room.name)
             If l_room_name = "" Then Exit Sub
+            obj_room.name = l_room_name
             obj_component_manager.edit_room(obj_room)
         End If
     End Sub
@@ -229,12 +228,12 @@ Public Class domotique
         list_room.clear()
 
         ' A fixed "Scénarios" entry with num -1 is placed first. Its filter selects component rows
-        ' whose list_item_room_id is "scenario".
+        ' whose list_item_room_id is "-1", as the scenarios give.
         l_data = New ZalviVo.DomotixProperties.cls_listview_data
         l_data.t_info.Add("list_item_name", "Scénarios")
         l_data.t_info.Add("list_item_num", "-1")
         l_data.t_info.Add("list_item_type", "scenario")
-        l_data.t_info.Add("list_item_component_filter", "list_item_room_id=scenario")
+        l_data.t_info.Add("list_item_component_filter", "list_item_room_id=-1")
         list_room.add_item(l_data)
 
         For Each obj_room In obj_component_manager.rooms
