@@ -20,6 +20,7 @@ Public Class rss
     Private obj_search As cls_rss_searcher
     Private ds As xsd_rss
     Private xml_path As String
+    Private shown_rss_num As String
 
     Public Sub New(ByVal e_module_directory As String, ByVal e_pref_directory As String)
         MyBase.new("rss", e_module_directory, e_pref_directory)
@@ -91,11 +92,11 @@ Public Class rss
     End Sub
 
     ''' <summary>
-    ''' Redisplays the messages of the stream that raised the event, replacing whatever message
-    ''' list was shown.
+    ''' Redisplays the messages of the stream that raised the event when it is the one shown, or
+    ''' when none is shown yet.
     ''' </summary>
     Private Sub handlers_new_msg(ByVal e_rss_num As String, ByVal obj As DomotixTools.col_feed)
-        show_rss_msg(e_rss_num, Nothing)
+        If shown_rss_num = "" Or shown_rss_num = e_rss_num Then show_rss_msg(e_rss_num, Nothing)
     End Sub
 
     ''' <summary>
@@ -156,14 +157,17 @@ Public Class rss
         If Not IsNumeric(e_param) Then Return
         Dim num As Integer = CInt(e_param)
         Dim row As xsd_rss.tbl_rssRow = ds.tbl_rss.FindByrss_num(num)
-        row.rss_name = cls_binder.dialog_manager.show_keyboard("Nom du flux:", row.rss_name)
-        If row.rss_name = "" Then Return
-        row.rss_url = cls_binder.dialog_manager.show_keyboard("Url du flux:", row.rss_url)
-        If row.rss_url = "" Then Return
+        Dim name As String = cls_binder.dialog_manager.show_keyboard("Nom du flux:", row.rss_name)
+        If name = "" Then Return
+        Dim url As String = cls_binder.dialog_manager.show_keyboard("Url du flux:", row.rss_url)
+        If url = "" Then Return
+        row.rss_name = name
+        row.rss_url = url
         ds.AcceptChanges()
         ds.WriteXml(xml_path)
         ' Dropping the old stream makes create_rss_list build a new one with the edited URL.
         If h_streams.ContainsKey(row.rss_num) Then
+            RemoveHandler CType(h_streams.Item(row.rss_num), cls_rss).evt_new_item, AddressOf handlers_new_msg
             h_streams.Item(row.rss_num) = Nothing
             h_streams.Remove(row.rss_num)
         End If
@@ -177,6 +181,7 @@ Public Class rss
         ' empty but still refreshes the target.
         list_messages.clear()
         Dim num As Integer = CInt(e_param)
+        shown_rss_num = num.ToString
         If h_streams.ContainsKey(num) Then
             Dim stream As cls_rss = h_streams.Item(num)
 
@@ -280,6 +285,7 @@ Public Class rss
             ' Stored as the text "True" or "False", which is the form declare_properties
             ' compares against when reading it back.
             pref.set_param("alert_on_new_rss", IIf(alert_on_new_rss.value, "True", "False"))
+            pref.save()
         End If
     End Sub
 End Class

@@ -26,7 +26,7 @@ Public Class cls_meteo
         ' e_folder is joined without a separator, so it must end with one.
         xml_country_path = e_folder & "meteo_countries.xml"
 
-        Select Case DomotixTools.cls_translation.language.ToLower
+        Select Case DomotixTools.cls_translation.get_language.ToLower
             Case "francais"
                 url_prefix = "fr"
             Case "espanol"
