@@ -2,14 +2,14 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The plug-ins rss (013), meteo (029) and horoscope (032), loaded from bin/plugins as the program
-''' loads them, against the web stand-in.
+''' The plug-ins rss (013), meteo (029) and horoscope (032), found in bin/plugins by the started
+''' program, against the web stand-in.
 ''' </summary>
 Public Class info_plugins
     Public Shared Sub init()
         test_env.init()
         test_env.start_web()
-        If Not cls_binder.h_modules.does_module_exist("meteo") Then cls_binder.discover_modules(Application.StartupPath & "\plugins")
+        test_env.start_program()
     End Sub
 
     ''' <summary>
@@ -44,18 +44,23 @@ End Class
 
 ''' <summary>
 ''' Answers the module's dialogs from queues filled by the test, as a user would, and keeps the
-''' messages it was shown.
+''' messages it was shown; the program's dialogs come back at Dispose.
 ''' </summary>
 Public Class dialog_answers
-    Implements i_dialog
+    Implements i_dialog, IDisposable
 
     Public keyboard As New Queue(Of String)
     Public choices As New Queue(Of Integer)
     Public yes_no As New Queue(Of Boolean)
     Public infos As New List(Of String)
+    Private program_dialog As i_dialog = cls_binder.dialog_manager
 
     Public Sub New()
         cls_binder.dialog_manager = Me
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        cls_binder.dialog_manager = program_dialog
     End Sub
 
     Public Function show_keyboard(ByVal e_msg As String, ByVal e_default_value As String) As String Implements i_dialog.show_keyboard
@@ -111,12 +116,18 @@ Public Class dialog_answers
 End Class
 
 Public Class rss_tests
-    Private dialog As New dialog_answers
+    Implements IDisposable
+    Private dialog As dialog_answers
     Private Const garden_url As String = "http://www.garden-news.example/rss.xml"
 
     Public Sub New()
         info_plugins.init()
         info_plugins.restart("rss", True)
+        dialog = New dialog_answers
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        dialog.Dispose()
     End Sub
 
     Private Shared Function feeds() As List(Of Hashtable)
@@ -222,11 +233,17 @@ Public Class rss_tests
 End Class
 
 Public Class meteo_tests
-    Private dialog As New dialog_answers
+    Implements IDisposable
+    Private dialog As dialog_answers
 
     Public Sub New()
         info_plugins.init()
         info_plugins.restart("meteo", True)
+        dialog = New dialog_answers
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        dialog.Dispose()
     End Sub
 
     Private Shared Function forecasts(ByVal e_code As String) As List(Of Hashtable)
