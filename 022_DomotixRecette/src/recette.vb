@@ -135,7 +135,7 @@ Public Class recette
     End Sub
 
     Public Overrides Sub create_objects()
-        obj_receipt_lib = New cls_bd_recette(module_directory)
+        obj_receipt_lib = New cls_bd_recette(module_directory, pref_directory)
     End Sub
 
     ''' <summary>
@@ -149,10 +149,12 @@ Public Class recette
         Select Case find_url_mode
             Case "search" 'lancer une recherche
                 l_list = obj_receipt_lib.search(find_url_param)
+                current_category.value = "Résultats pour """ + find_url_param + """"
             Case "favorites" 'activer les favoris
                 l_list = obj_receipt_lib.get_favorites
             Case "browse"
                 l_list = obj_receipt_lib.get_receipts_for_category(find_url_param)
+                current_category.value = find_url_param
         End Select
 
         ' Cleared once the query returns, before the list is rebuilt, so the flag drops while the

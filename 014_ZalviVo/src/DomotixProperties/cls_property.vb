@@ -13,6 +13,23 @@ Namespace DomotixProperties
     Public index As Integer
     Public t_info As Hashtable
     ''' <summary>
+    ''' Keys of a recipe's fields (022 recette).
+    ''' </summary>
+    Public Const C_LIST_ITEM_NUM As String = "list_item_num"
+    Public Const C_LIST_ITEM_COST As String = "list_item_cost"
+    Public Const C_LIST_ITEM_DIFFICULTY As String = "list_item_difficulty"
+    Public Const C_LIST_ITEM_EXPLANATION As String = "list_item_explanation"
+    Public Const C_LIST_ITEM_INGREDIENTS As String = "list_item_ingredients"
+    Public Const C_LIST_ITEM_NAME As String = "list_item_name"
+    Public Const C_LIST_ITEM_NOTE As String = "list_item_note"
+    Public Const C_LIST_ITEM_SUMMARY As String = "list_item_summary"
+    Public Const C_LIST_ITEM_TIME_BURN As String = "list_item_time_burn"
+    Public Const C_LIST_ITEM_TIME_PAUSE As String = "list_item_time_pause"
+    Public Const C_LIST_ITEM_TIME_PREPARE As String = "list_item_time_prepare"
+    Public Const C_LIST_ITEM_IMAGE As String = "list_item_image"
+    Public Const C_LIST_ITEM_PERSON_COUNT As String = "list_item_person_count"
+    Public Const C_LIST_ITEM_IS_FAVORITE As String = "list_item_is_favorite"
+    ''' <summary>
     ''' The first value stored under a key wins; later adds with the same key are ignored, not
     ''' overwritten.
     ''' </summary>
