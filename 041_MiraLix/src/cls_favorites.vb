@@ -66,6 +66,7 @@ Public Class cls_favorites
             Dim obj_result As New cls_result
             obj_result.duration = ro.fav_duration
             ' Each thumbnail is fetched again on every call.
+            obj_result.image_url = ro.fav_img_url
             obj_result.image = cls_http.instance.get_picture(ro.fav_img_url, False)
             obj_result.rank = ro.fav_rank
             obj_result.title = ro.fav_title

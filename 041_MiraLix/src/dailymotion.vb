@@ -177,7 +177,7 @@ Partial Public Class dailymotion
         ''' </summary>
         Private Function listview_data_to_result(ByVal e_elt As cls_listview_data) As cls_result
             Dim re As New cls_result
-            re.date = e_elt.t_info("list_item_date").ToString
+            re.date = CStr(e_elt.t_info("list_item_date"))
             re.duration = e_elt.t_info("list_item_duration").ToString
             re.image_url = e_elt.t_info("list_item_image_url").ToString
             ' DirectCast throws if the stored value is neither Nothing nor an Image.

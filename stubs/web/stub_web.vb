@@ -36,7 +36,11 @@ Module stub_web
                 Else
                     l_response = l_site.answer(l_request)
                 End If
-                Console.WriteLine(l_request.method & " " & l_request.url.ToString & " -> " & l_response.status)
+                ' The console may be gone (the tests that started the stand-in have ended).
+                Try
+                    Console.WriteLine(l_request.method & " " & l_request.url.ToString & " -> " & l_response.status)
+                Catch ex As IOException
+                End Try
             Catch ex As Exception
                 l_response = New cls_response(500, "text/plain", ex.Message)
             End Try
