@@ -126,7 +126,9 @@ Public MustInherit Class cls_film_search_base
             result.duration = row.mov_duration
         End If
 
-        result.image = DomotixTools.cls_image.byte_array_to_img(row.mov_image)
+        If Not row.Ismov_imageNull Then
+            result.image = DomotixTools.cls_image.byte_array_to_img(row.mov_image)
+        End If
 
         result.num = row.mov_num
 

@@ -124,7 +124,7 @@ Partial Public Class cls_film_search_fr
         Loop Until l_date.DayOfWeek = DayOfWeek.Wednesday
       Case enum_cinema_week.next
         Do
-          l_date = l_date.AddDays(-1)
+          l_date = l_date.AddDays(1)
         Loop Until l_date.DayOfWeek = DayOfWeek.Wednesday
     End Select
 

@@ -10,7 +10,7 @@ Public Class cls_film_search_manager
 
     'création de la source
     Select Case e_language
-      Case cls_translation.enum_languages.esp
+      Case cls_translation.enum_languages.espanol
         Me.current_source = New cls_film_search_es(e_directory)
       Case Else
         Me.current_source = New cls_film_search_fr(e_directory)
