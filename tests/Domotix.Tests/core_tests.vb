@@ -100,8 +100,8 @@ Public Class core_tests
 
     <Fact>
     Public Sub message_goes_from_a_client_to_a_server_communicator()
-        Dim l_server As New DrariNor.cls_tcp_communicator(True, 46661, 46662)
-        Dim l_client As New DrariNor.cls_tcp_communicator(False, 46661, 46662)
+        Dim l_server As New DrariNor.cls_tcp_communicator(True, test_env.web_port + 30000, test_env.web_port + 30001)
+        Dim l_client As New DrariNor.cls_tcp_communicator(False, test_env.web_port + 30000, test_env.web_port + 30001)
         Dim l_received As DrariNor.cls_tcp_message = Nothing
         AddHandler l_server.evt_msg_received, Sub(e_msg) l_received = e_msg
         Try
@@ -151,7 +151,6 @@ Public Class core_tests
     Public Sub remote_action_reaches_the_handler_registered_through_cls_control()
         Dim l_actions As New List(Of String)
         ZalviVo.cls_control.add_action_received_handler("test", Sub(e_action) l_actions.Add(e_action))
-        File.WriteAllText(Path.Combine(Application.StartupPath, "keyboard_shortcuts.xml"), "<shortcuts><shortcut modifier='none' key='13' dmtx_remote='remote_btn_ok'/></shortcuts>")
         Try
             ZalviVo.cls_control.select_remote("keyboard")
             Dim l_remote As New MimeTec.cls_keyboard_remote
