@@ -6,14 +6,20 @@ Imports ZalviVo.DomotixProperties
 ''' of the web stand-in.
 ''' </summary>
 Public Class cinema_tests
+    Implements IDisposable
     Private dialog As New info2_dialog
+    Private program_dialog As i_dialog
 
     Public Sub New()
-        test_env.init()
+        test_env.start_program()
         test_env.start_web()
         Environment.SetEnvironmentVariable("TEMP", Path.GetTempPath)
-        If Not cls_binder.h_modules.does_module_exist("cinema") Then cls_binder.discover_modules(Application.StartupPath & "\plugins\038_LanbeDor")
+        program_dialog = cls_binder.dialog_manager
         cls_binder.dialog_manager = dialog
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        cls_binder.dialog_manager = program_dialog
     End Sub
 
     Private Shared Function list(ByVal e_name As String) As col_listview_data

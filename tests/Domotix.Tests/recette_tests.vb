@@ -5,12 +5,18 @@ Imports ZalviVo.DomotixProperties
 ''' The recipe plug-in (022 recette) as the program loads it, with its shipped recipes.
 ''' </summary>
 Public Class recette_tests
+    Implements IDisposable
     Private dialog As New info2_dialog
+    Private program_dialog As i_dialog
 
     Public Sub New()
-        test_env.init()
-        If Not cls_binder.h_modules.does_module_exist("recette") Then cls_binder.discover_modules(Application.StartupPath & "\plugins\022_DomotixRecette")
+        test_env.start_program()
+        program_dialog = cls_binder.dialog_manager
         cls_binder.dialog_manager = dialog
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        cls_binder.dialog_manager = program_dialog
     End Sub
 
     ''' <summary>
