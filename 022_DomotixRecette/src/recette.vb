@@ -152,6 +152,7 @@ Public Class recette
                 current_category.value = "Résultats pour """ + find_url_param + """"
             Case "favorites" 'activer les favoris
                 l_list = obj_receipt_lib.get_favorites
+                current_category.value = cls_translation.get_translation(module_name, "favorites")
             Case "browse"
                 l_list = obj_receipt_lib.get_receipts_for_category(find_url_param)
                 current_category.value = find_url_param

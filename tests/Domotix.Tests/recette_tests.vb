@@ -81,6 +81,7 @@ Public Class recette_tests
         cls_binder.execute("recette.add_to_favorites", 3, Nothing)
         cls_binder.execute("recette.add_to_favorites", 3, Nothing)
         Assert.Equal({"Boeuf bourguignon", "Mousse au chocolat"}, names(run("show_favorites")))
+        Assert.Equal("Favoris", CType(cls_binder.get_property("recette", "current_category"), cls_property_string).value)
         Assert.Equal("1", run("select_category", "Desserts")(0).get_info(cls_listview_data.C_LIST_ITEM_IS_FAVORITE))
 
         cls_binder.execute("recette.remove_from_favorites", 3, Nothing)
