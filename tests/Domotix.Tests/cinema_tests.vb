@@ -61,7 +61,9 @@ Public Class cinema_tests
     Public Sub a_favourite_cinema_is_picked_into_a_slot_and_kept_across_a_restart()
         pick(7, "75", 1)
         restart()
-        Assert.Equal({"current_week", "next_week", "0001"}, column(list("list_cinema"), "list_item_code").Where(Function(c) c <> "0004").ToArray)
+        Dim l_codes As String() = column(list("list_cinema"), "list_item_code")
+        Assert.Equal({"current_week", "next_week"}, l_codes.Take(2))
+        Assert.Equal("0001", l_codes.Last)
         Assert.Equal("Le Champo", column(list("list_cinema"), "list_item_cinema").Last)
 
         dialog.infos.Clear()

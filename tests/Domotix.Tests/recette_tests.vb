@@ -75,8 +75,9 @@ Public Class recette_tests
 
     <Fact>
     Public Sub favourites_are_added_listed_removed_and_kept_across_a_restart()
-        cls_binder.execute("recette.remove_from_favorites", 3, Nothing)
-        cls_binder.execute("recette.remove_from_favorites", 5, Nothing)
+        For Each l_item As cls_listview_data In run("show_favorites").Cast(Of cls_listview_data).ToArray
+            cls_binder.execute("recette.remove_from_favorites", l_item.get_info(cls_listview_data.C_LIST_ITEM_NUM), Nothing)
+        Next
         cls_binder.execute("recette.add_to_favorites", 5, Nothing)
         cls_binder.execute("recette.add_to_favorites", 3, Nothing)
         cls_binder.execute("recette.add_to_favorites", 3, Nothing)
