@@ -108,4 +108,28 @@ Public Class cinema_tests
         Assert.Empty(list("list_trailers"))
     End Sub
 
+    <Fact>
+    Public Sub in_spanish_the_films_towns_and_cinemas_come_from_the_spanish_site()
+        DomotixTools.cls_translation.language = DomotixTools.cls_translation.enum_languages.espanol
+        restart()
+        Try
+            Assert.Equal({"El gran viaje", "Cosmos 2050"}, column(films("current_week"), "list_item_title").Select(Function(t) t.Trim))
+            Assert.Equal({"La última marea"}, column(films("next_week"), "list_item_title").Select(Function(t) t.Trim))
+
+            dialog.choices.Clear()
+            For Each l_choice As Integer In {5, 12, 0, 1}
+                dialog.choices.Enqueue(l_choice)
+            Next
+            cls_binder.execute("cinema.set_cinemas", Nothing, Nothing)
+            Dim l_film As cls_listview_data = films("302").Cast(Of cls_listview_data).Single
+            Assert.Equal("Cine Doré", CType(cls_binder.get_property("cinema", "current_cinema"), cls_property_string).value)
+            Assert.Equal({"Cosmos 2050", "Ana León", "2008", "128 min."}, {l_film.get_info("list_item_title").ToString.Trim, l_film.get_info("list_item_director"), l_film.get_info("list_item_year").ToString, l_film.get_info("list_item_duration")})
+            Assert.Equal("Tomás García, Lea Mora", l_film.get_info("list_item_actors"))
+            Assert.Equal(120, CType(l_film.get_info("list_item_img"), Drawing.Image).Width)
+        Finally
+            DomotixTools.cls_translation.language = DomotixTools.cls_translation.enum_languages.francais
+            restart()
+        End Try
+    End Sub
+
 End Class

@@ -96,7 +96,7 @@ Public Class allocine
     ''' <summary>
     ''' A 120x160 JPEG poster: a colour taken from the title, with the title written on it.
     ''' </summary>
-    Private Shared Function poster(ByVal e_title As String) As Byte()
+    Friend Shared Function poster(ByVal e_title As String) As Byte()
         Using l_bitmap As New Bitmap(120, 160), l_graphics As Graphics = Graphics.FromImage(l_bitmap), l_stream As New MemoryStream
             Dim l_hash As Integer = e_title.GetHashCode And &HFFFFFF
             l_graphics.Clear(Color.FromArgb(32 + (l_hash And &H7F), 32 + ((l_hash >> 8) And &H7F), 32 + ((l_hash >> 16) And &H7F)))
