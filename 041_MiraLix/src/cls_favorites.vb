@@ -65,8 +65,8 @@ Public Class cls_favorites
         For Each ro As xsd_favorites.tbl_favoritesRow In ds.tbl_favorites.Rows
             Dim obj_result As New cls_result
             obj_result.duration = ro.fav_duration
-            ' Each thumbnail is fetched again on every call.
             obj_result.image_url = ro.fav_img_url
+            ' Each thumbnail is fetched again on every call.
             obj_result.image = cls_http.instance.get_picture(ro.fav_img_url, False)
             obj_result.rank = ro.fav_rank
             obj_result.title = ro.fav_title

@@ -79,6 +79,7 @@ Public Class dailymotion_tests
         Assert.Equal("04:00", l_favorites(0).get_info("list_item_duration"))
         Assert.Equal("1", l_favorites(0).get_info("list_item_favorite"))
 
+        dialog.infos.Clear()
         cls_binder.execute("dailymotion.delete_favorite", l_url_bears, Nothing)
         Assert.Empty(run("browse_category", "favorites"))
         Assert.Contains("La vidéo a bien été supprimée des favoris", dialog.infos)
