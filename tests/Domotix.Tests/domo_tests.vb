@@ -66,8 +66,10 @@ End Class
 ''' of the web stand-in.
 ''' </summary>
 Public Class domo_tests
+    Implements IDisposable
 
     Private Shared dialog As New domo_dialog
+    Private program_dialog As i_dialog = cls_binder.dialog_manager
     Private Shared types As String() = {"X10 AM12", "X10 AW12", "X10 LM12", "X10 LM15", "X10 LW12", "X10 SW10", "X10 SWM1P", "EXE ACTION", "WEB ACTION", "WEB LAMP", "WEB STORE"}
 
     ''' <summary>
@@ -77,6 +79,7 @@ Public Class domo_tests
     Public Sub New()
         test_env.init()
         test_env.start_web()
+        program_dialog = cls_binder.dialog_manager
         cls_binder.dialog_manager = dialog
         dialog.answers.Clear()
         If Not cls_binder.h_modules.does_module_exist("test_module") Then cls_binder.discover_modules(Application.StartupPath & "\test_plugins")
@@ -311,4 +314,7 @@ Public Class domo_tests
         Assert.Equal(75, unit("E1"))
     End Sub
 
+    Public Sub Dispose() Implements IDisposable.Dispose
+        cls_binder.dialog_manager = program_dialog
+    End Sub
 End Class
