@@ -152,7 +152,7 @@ namespace DomotixAutoShutdown
 			}
 		}
 
-		public void set_action_to_perform(object e_param, object e_param2)
+		private static ArrayList get_actions()
 		{
 			ArrayList list = new ArrayList();
 
@@ -160,15 +160,23 @@ namespace DomotixAutoShutdown
 			list.Add("Mettre en veille l'ordinateur");
 			list.Add("Quitter Domotix");
 			list.Add("Simplement me prévenir");
+			return list;
+		}
+
+		public void set_action_to_perform(object e_param, object e_param2)
+		{
+			ArrayList list = get_actions();
 
 			int n = cls_binder.dialog_manager.show_choice("Action à réaliser", list);
 
-			// A negative index means no choice was made. action_to_perform_id itself is not saved,
-			// so it starts at 0 (shutdown) whatever the displayed text shows.
+			// A negative index means no choice was made. The chosen id is saved, so the action and
+			// the text shown stay the same after a restart.
 			if (n >= 0)
 			{
 				this.action_to_perform_id = n;
 				this.action_to_perform.value = list[n].ToString();
+				pref.set_param("action_to_perform", n.ToString());
+				pref.save();
 			}
 		}
 
@@ -276,6 +284,11 @@ namespace DomotixAutoShutdown
 			auto_shutdown_delay.value = Conversions.ToInteger(pref.get_param("auto_shutdown_delay"));
 			enable_screensaver.value = Operators.CompareString(pref.get_param("enable_screensaver"), "True", false) == 0;
 			screensaver_delay.value = Conversions.ToInteger(pref.get_param("screensaver_delay"));
+			if (pref.get_param("action_to_perform") != "")
+			{
+				action_to_perform_id = Conversions.ToInteger(pref.get_param("action_to_perform"));
+				action_to_perform.value = get_actions()[action_to_perform_id].ToString();
+			}
 		}
 
 		public override void create_objects()
@@ -285,9 +298,10 @@ namespace DomotixAutoShutdown
 			base.create_objects();
 
 			pref.add_parameter("enable_auto_shutdown", "False", DomotixTools.cls_pref.enum_parameter_type.boolean, "Activer la fermeture automatique sur inactivite", "", false, "", "Tous");
-			pref.add_parameter("auto_shutdown_delay", "120", DomotixTools.cls_pref.enum_parameter_type.boolean, "Delai d'inactivite avant fermeture", "", false, "", "Tous");
+			pref.add_parameter("auto_shutdown_delay", "120", DomotixTools.cls_pref.enum_parameter_type.integer, "Delai d'inactivite avant fermeture", "", false, "", "Tous");
 			pref.add_parameter("enable_screensaver", "False", DomotixTools.cls_pref.enum_parameter_type.boolean, "Activer l'economiseur d'écran", "", false, "", "Tous");
-			pref.add_parameter("screensaver_delay", "5", DomotixTools.cls_pref.enum_parameter_type.boolean, "Delai d'inactivite avant d'afficher l'economiseur d'ecran", "", false, "", "Tous");
+			pref.add_parameter("action_to_perform", "", DomotixTools.cls_pref.enum_parameter_type.integer, "Action planifiee", "", false, "", "Tous");
+			pref.add_parameter("screensaver_delay", "5", DomotixTools.cls_pref.enum_parameter_type.integer, "Delai d'inactivite avant d'afficher l'economiseur d'ecran", "", false, "", "Tous");
 
 			pref.save();
 		}

@@ -74,6 +74,7 @@ Public Class domotix_starter_optimizer : Inherits cls_module
         ' The path is quoted so that folders with spaces reach ngen as one argument.
         Dim proc_info As System.Diagnostics.ProcessStartInfo = New System.Diagnostics.ProcessStartInfo(build_info.ToString & "ngen.exe", """" & e_file_path & """")
         proc_info.WindowStyle = ProcessWindowStyle.Hidden
+        cls_log.log(cls_log.enum_log_criticity.debug, proc_info.FileName & " " & proc_info.Arguments)
         Dim proc As System.Diagnostics.Process
         Try
 
@@ -102,6 +103,7 @@ Public Class domotix_starter_optimizer : Inherits cls_module
 
         Dim proc_info As System.Diagnostics.ProcessStartInfo = New System.Diagnostics.ProcessStartInfo(build_info.ToString & "ngen.exe", " /delete """ & (module_name) & """")
         proc_info.WindowStyle = ProcessWindowStyle.Hidden
+        cls_log.log(cls_log.enum_log_criticity.debug, proc_info.FileName & " " & proc_info.Arguments)
         Dim proc As System.Diagnostics.Process
         Try
 

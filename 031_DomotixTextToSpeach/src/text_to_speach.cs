@@ -223,7 +223,7 @@ namespace DomotixTextToSpeach
             // These defaults are registered before any read; get_param calls elsewhere assume
             // these keys exist.
             pref.add_parameter("voice_index", "0", cls_pref.enum_parameter_type.integer, "Index de la voix à utiliser", "", true, "", "Tous");
-            pref.add_parameter("enable", "True", cls_pref.enum_parameter_type.integer, "Activer la voix ?", "", true, "", "Tous");
+            pref.add_parameter("speak_dialog", "True", cls_pref.enum_parameter_type.boolean, "Activer la voix ?", "", true, "", "Tous");
             pref.add_parameter("speed", "-1", cls_pref.enum_parameter_type.integer, "Vitesse d'élocution (-10 à 10)", "", true, "", "Tous");
             pref.add_parameter("volume", "100", cls_pref.enum_parameter_type.integer, "Volume d'élocution (0 à 100)", "", true, "", "Tous");
 

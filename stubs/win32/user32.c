@@ -1,6 +1,7 @@
 /* Stand-in for user32.dll, built into libuser32.so beside the program: there are no Windows
    windows here, so every window lookup finds none and every window call fails as it does on
    Windows for a missing window. Registered messages and hooks are kept as Windows keeps them. */
+#define _GNU_SOURCE
 #include <string.h>
 #include <stdlib.h>
 
@@ -39,3 +40,21 @@ int SetWindowsHookExA(int id, void *proc, void *module, int thread) { return pro
 int SetWindowsHookEx(int id, void *proc, void *module, int thread) { return SetWindowsHookExA(id, proc, module, thread); }
 int UnhookWindowsHookEx(int hook) { return hook > 0 && hook <= hook_count; }
 int CallNextHookEx(int hook, int code, long wparam, long lparam) { return 0; }
+
+/* The machine is not turned off: the request is appended to power_requests.txt beside this
+   library. */
+#include <dlfcn.h>
+#include <stdio.h>
+int ExitWindowsEx(unsigned int flags, unsigned int reason)
+{
+    Dl_info info;
+    char path[4096];
+    FILE *f;
+    if (!dladdr((void *)ExitWindowsEx, &info) || !info.dli_fname) return 0;
+    snprintf(path, sizeof path, "%s", info.dli_fname);
+    strcpy(strrchr(path, '/') ? strrchr(path, '/') + 1 : path, "power_requests.txt");
+    if (!(f = fopen(path, "a"))) return 0;
+    fprintf(f, "ExitWindowsEx flags=0x%x\n", flags);
+    fclose(f);
+    return 1;
+}

@@ -1,0 +1,337 @@
+Imports ZalviVo
+Imports ZalviVo.DomotixProperties
+
+''' <summary>
+''' A dialog manager that answers from a queue (default: no, cancel, "") and keeps each request.
+''' </summary>
+Public Class misc_dialog
+    Implements i_dialog
+    Public answers As New Queue(Of Object)
+    Public calls As New List(Of String)
+
+    Private Function answer(ByVal e_call As String, ByVal e_default As Object) As Object
+        SyncLock calls
+            calls.Add(e_call)
+        End SyncLock
+        Return If(answers.Count > 0, answers.Dequeue, e_default)
+    End Function
+
+    Public Function show_yes_no(ByVal e_msg As String) As Boolean Implements i_dialog.show_yes_no
+        Return answer("yes_no:" & e_msg, False)
+    End Function
+    Public Sub show_wait(ByVal e_msg As String) Implements i_dialog.show_wait
+        answer("wait:" & e_msg, Nothing)
+    End Sub
+    Public Sub close_wait() Implements i_dialog.close_wait
+        answer("close_wait", Nothing)
+    End Sub
+    Public Function show_choice(ByVal e_msg As String, ByVal e_choices As ArrayList) As Integer Implements i_dialog.show_choice
+        Return answer("choice:" & e_msg, -1)
+    End Function
+    Public Function show_numeric(ByVal e_msg As String, ByVal e_min As Integer, ByVal e_max As Integer, ByVal e_default_value As Integer, ByVal e_unity As String, ByVal e_step As Integer) As Integer Implements i_dialog.show_numeric
+        Return answer("numeric:" & e_msg, 0)
+    End Function
+    Public Sub show_info(ByVal e_msg As String) Implements i_dialog.show_info
+        answer("info:" & e_msg, Nothing)
+    End Sub
+    Public Function show_keyboard(ByVal e_msg As String, ByVal e_default_value As String) As String Implements i_dialog.show_keyboard
+        Return answer("keyboard:" & e_msg, "")
+    End Function
+    Public Sub show_alert(ByVal e_img As Drawing.Image, ByVal e_msg As String, ByVal e_delay As Integer) Implements i_dialog.show_alert
+        answer("alert:" & e_msg, Nothing)
+    End Sub
+    Public Function show_date(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_date
+        Return answer("date:" & e_msg, e_default_value)
+    End Function
+    Public Function show_hour(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_hour
+        Return answer("hour:" & e_msg, e_default_value)
+    End Function
+    Public Function show_selector(ByVal e_msg As String, ByVal e_choices As ArrayList, Optional ByVal e_selected_items As ArrayList = Nothing) As ArrayList Implements i_dialog.show_selector
+        Return answer("selector:" & e_msg, New ArrayList)
+    End Function
+    Public Function show_directory_selector(ByVal e_msg As String) As String Implements i_dialog.show_directory_selector
+        Return answer("directory:" & e_msg, "")
+    End Function
+    Public Function show_file_selector(ByVal e_msg As String) As String Implements i_dialog.show_file_selector
+        Return answer("file:" & e_msg, "")
+    End Function
+    Public Function show_image_selector(ByVal e_msg As String) As String Implements i_dialog.show_image_selector
+        Return answer("image:" & e_msg, "")
+    End Function
+    Public Function show_shortcut(ByVal e_msg As String, ByVal e_default_shortcut As String) As String Implements i_dialog.show_shortcut
+        Return answer("shortcut:" & e_msg, "")
+    End Function
+    Public Sub show_sound() Implements i_dialog.show_sound
+        answer("sound", Nothing)
+    End Sub
+    Public Function show_sorter(ByVal e_msg As String, ByVal e_values As ArrayList) As ArrayList Implements i_dialog.show_sorter
+        Return answer("sorter:" & e_msg, e_values)
+    End Function
+    Public Function show_image_searcher(ByVal e_msg As String, ByVal e_keyword As String) As Drawing.Image Implements i_dialog.show_image_searcher
+        Return answer("image_searcher:" & e_msg, Nothing)
+    End Function
+End Class
+
+''' <summary>
+''' The navigator's idle clock, as the main program's navigator offers it.
+''' </summary>
+Public Class misc_navigator
+    Inherits DomotixModules.cls_module
+    Public Sub New()
+        MyBase.New("navigator", "", "")
+    End Sub
+    Public Overrides Sub declare_methods(ByRef e_methods As DomotixMethods.col_methods)
+    End Sub
+    Public Overrides Sub declare_properties(ByRef e_properties As col_properties)
+        e_properties.add(New cls_property_string("last_function_time", module_name) With {.value = Environment.TickCount.ToString})
+    End Sub
+End Class
+
+Public Class misc_env
+    Public Shared dialog As New misc_dialog
+
+    ''' <summary>
+    ''' The plug-in module as the program finds it under plugins/, with its preferences cleared
+    ''' before its first load, and the answering dialog manager in place.
+    ''' </summary>
+    Public Shared Function load_plugin(ByVal e_name As String) As Object
+        test_env.init()
+        cls_binder.dialog_manager = dialog
+        dialog.answers.Clear()
+        dialog.calls.Clear()
+        If Not cls_binder.h_modules.does_module_exist(e_name) Then cls_binder.discover_modules(Application.StartupPath & "\plugins")
+        If Not cls_binder.h_modules.get_item_by_name(e_name).is_loaded Then
+            Dim l_pref As String = Path.Combine(Application.StartupPath, "pref", e_name)
+            If Directory.Exists(l_pref) Then Directory.Delete(l_pref, True)
+        End If
+        Return cls_binder.h_modules.get_item_by_name(e_name).objet
+    End Function
+
+    ''' <summary>
+    ''' A second instance of a loaded module over the same folders, as after a restart.
+    ''' </summary>
+    Public Shared Function reload(ByVal e_name As String) As Object
+        Dim l_referer = cls_binder.h_modules.get_item_by_name(e_name)
+        Return Activator.CreateInstance(l_referer.module_class, New Object() {l_referer.module_directory, l_referer.pref_directory})
+    End Function
+
+    Public Shared Function prop(ByVal e_module As String, ByVal e_name As String) As Object
+        Return CObj(cls_binder.get_property(e_module, e_name)).value
+    End Function
+
+    Public Shared Function wait_for(ByVal e_condition As Func(Of Boolean), Optional ByVal e_seconds As Integer = 10) As Boolean
+        Dim l_end As Date = Now.AddSeconds(e_seconds)
+        While Not e_condition() And Now < l_end
+            Threading.Thread.Sleep(100)
+            Application.DoEvents()
+        End While
+        Return e_condition()
+    End Function
+End Class
+
+''' <summary>
+''' The autoshutdown plug-in (025) with the built-in domotix_computer module; the clock is driven
+''' by firing the module's own timer at once.
+''' </summary>
+Public Class autoshutdown_tests
+    Private ReadOnly dialog As misc_dialog = misc_env.dialog
+    Private ReadOnly power_file As String
+
+    Public Sub New()
+        misc_env.load_plugin("autoshutdown")
+        If Not cls_binder.h_modules.does_module_exist("navigator") Then cls_binder.add_module("navigator", GetType(misc_navigator), New misc_navigator, True)
+        If Not cls_binder.h_modules.does_module_exist("current_playing") Then cls_binder.add_module("current_playing", GetType(cls_current_playing), New cls_current_playing, True)
+        If Not cls_binder.h_modules.does_module_exist("domotix_computer") Then cls_binder.add_module("domotix_computer", GetType(DomotixOsLink.domotix_computer), New DomotixOsLink.domotix_computer, True)
+        power_file = Path.Combine(Application.StartupPath, "power_requests.txt")
+        File.Delete(power_file)
+    End Sub
+
+    ''' <summary>
+    ''' Fires the module's timer now, with no later period, and waits for e_condition.
+    ''' </summary>
+    Private Shared Function tick(ByVal e_condition As Func(Of Boolean), Optional ByVal e_module As Object = Nothing) As Boolean
+        If IsNothing(e_module) Then e_module = cls_binder.h_modules.get_item_by_name("autoshutdown").objet
+        Dim l_timer As Threading.Timer = e_module.GetType.GetField("tim", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(e_module)
+        l_timer.Change(0, Threading.Timeout.Infinite)
+        Return misc_env.wait_for(e_condition, 5)
+    End Function
+
+    Private Function power_requests() As String
+        Return If(File.Exists(power_file), File.ReadAllText(power_file), "")
+    End Function
+
+    Private Shared Sub set_idle_minutes(ByVal e_minutes As Integer)
+        CType(cls_binder.get_property("navigator", "last_function_time"), cls_property_string).value = (Environment.TickCount - e_minutes * 60000).ToString
+    End Sub
+
+    <Fact>
+    Public Sub scheduled_action_warns_then_runs_at_zero()
+        dialog.answers.Enqueue(5)
+        cls_binder.execute("autoshutdown.set_remaining_minutes", "", Nothing)
+        dialog.answers.Enqueue(1)
+        cls_binder.execute("autoshutdown.set_action_to_perform", "", Nothing)
+        dialog.answers.Enqueue(True)
+        cls_binder.execute("autoshutdown.toggle_enable", "", Nothing)
+        Assert.True(misc_env.prop("autoshutdown", "is_enabled"))
+        Assert.Equal("Mettre en veille l'ordinateur", misc_env.prop("autoshutdown", "action_to_perform"))
+
+        Assert.True(tick(Function() dialog.calls.Exists(Function(c) c.StartsWith("alert:Mise en veille du PC dans 4 min"))))
+        Assert.Equal("", power_requests)
+
+        CType(cls_binder.get_property("autoshutdown", "shutdown_date"), cls_property_date).value = Now.AddSeconds(-1)
+        Assert.True(tick(Function() power_requests() <> ""))
+        Assert.Equal("SetSuspendState hibernate=0" & vbLf, power_requests)
+        Assert.False(misc_env.prop("autoshutdown", "is_enabled"))
+    End Sub
+
+    <Fact>
+    Public Sub computer_is_shut_down_only_after_the_idle_delay()
+        dialog.answers.Enqueue(True)
+        cls_binder.execute("autoshutdown.toggle_enable_autoshutdown", "", Nothing)
+        dialog.answers.Enqueue(10)
+        cls_binder.execute("autoshutdown.specify_auto_shutdown_delay", "", Nothing)
+        Try
+            set_idle_minutes(9)
+            tick(Function() False, Nothing)
+            Assert.Equal("", power_requests)
+
+            set_idle_minutes(11)
+            Assert.True(tick(Function() power_requests() <> ""))
+            Assert.StartsWith("ExitWindowsEx", power_requests)
+        Finally
+            dialog.answers.Enqueue(False)
+            cls_binder.execute("autoshutdown.toggle_enable_autoshutdown", "", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub screensaver_starts_after_the_idle_delay_unless_playing_forbids_sleep()
+        Dim l_events As New List(Of String)
+        Dim l_handler As cls_binder.evt_event_raisedEventHandler = Sub(e_event, e_param) l_events.Add(e_event.module & "." & e_event.code)
+        AddHandler cls_binder.evt_event_raised, l_handler
+        cls_binder.execute("autoshutdown.enable_screensaver.set_to_true", "", Nothing)
+        dialog.answers.Enqueue(5)
+        cls_binder.execute("autoshutdown.specify_screensaver_delay", "", Nothing)
+        Try
+            set_idle_minutes(6)
+            cls_current_playing.enable_sleep.value = False
+            tick(Function() False)
+            Assert.DoesNotContain("autoshutdown.start_screensaver", l_events)
+
+            cls_current_playing.enable_sleep.value = True
+            Assert.True(tick(Function() l_events.Contains("autoshutdown.start_screensaver")))
+        Finally
+            RemoveHandler cls_binder.evt_event_raised, l_handler
+            cls_binder.execute("autoshutdown.enable_screensaver.set_to_false", "", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub chosen_action_and_delays_are_kept_across_a_restart()
+        dialog.answers.Enqueue(1)
+        cls_binder.execute("autoshutdown.set_action_to_perform", "", Nothing)
+        dialog.answers.Enqueue(15)
+        cls_binder.execute("autoshutdown.specify_auto_shutdown_delay", "", Nothing)
+
+        Dim l_again As Object = misc_env.reload("autoshutdown")
+        Try
+            Assert.Equal("Mettre en veille l'ordinateur", l_again.properties.get_item_from_name("action_to_perform").value)
+            Assert.Equal(15, l_again.properties.get_item_from_name("auto_shutdown_delay").value)
+            CType(l_again.properties.get_item_from_name("is_enabled"), cls_property_boolean).value = True
+            Assert.True(tick(Function() power_requests() <> "", l_again))
+            Assert.StartsWith("SetSuspendState", power_requests)
+        Finally
+            l_again.Dispose()
+        End Try
+    End Sub
+End Class
+
+''' <summary>
+''' The start-up optimiser (027): with no ngen.exe in the framework folder here, each command it
+''' runs is seen in the log.
+''' </summary>
+Public Class starter_optimizer_tests
+    <Fact>
+    Public Sub ngen_runs_for_each_assembly_of_the_program_behind_the_wait_dialog()
+        misc_env.load_plugin("domotix_starter_optimizer")
+        Dim l_log As New Text.StringBuilder
+        Dim l_length As Integer = -1
+        Dim l_handler As cls_log.evt_log_has_changeEventHandler = Sub(e_log)
+                                                                      If l_length >= 0 Then l_log.Append(e_log.Substring(l_length))
+                                                                      l_length = e_log.Length
+                                                                  End Sub
+        Dim l_files As Integer = Directory.GetFiles(Application.StartupPath, "*.dll", SearchOption.AllDirectories).Length + Directory.GetFiles(Application.StartupPath, "*.exe", SearchOption.AllDirectories).Length
+        AddHandler cls_log.evt_log_has_change, l_handler
+        Try
+            cls_log.log(cls_log.enum_log_criticity.info, "test")
+            cls_binder.execute("domotix_starter_optimizer.apply_optimization", "", Nothing)
+            Dim l_applied As String = l_log.ToString
+            l_log.Length = 0
+            cls_binder.execute("domotix_starter_optimizer.remove_optimization", "", Nothing)
+
+            Dim l_ngen As String = "debug : /usr/lib/mono/4.5/ngen.exe "
+            Assert.Equal(l_files, Text.RegularExpressions.Regex.Matches(l_applied, l_ngen & " /delete """).Count)
+            Assert.Equal(l_files, Text.RegularExpressions.Regex.Matches(l_applied, l_ngen & """" & Application.StartupPath).Count)
+            Assert.Equal(l_files, Text.RegularExpressions.Regex.Matches(l_log.ToString, l_ngen & " /delete """).Count)
+            Assert.Equal(0, Text.RegularExpressions.Regex.Matches(l_log.ToString, l_ngen & """").Count)
+        Finally
+            RemoveHandler cls_log.evt_log_has_change, l_handler
+        End Try
+        Assert.Equal(New String() {"wait:Optimisation des composants...", "close_wait", "wait:Suppression des optimisations...", "close_wait"}, misc_env.dialog.calls.ToArray)
+    End Sub
+End Class
+
+''' <summary>
+''' The speech plug-in (031): espeak-ng speaks into bin/speech_output.wav, measured with sox.
+''' </summary>
+Public Class text_to_speach_tests
+    Private ReadOnly speech As Object = misc_env.load_plugin("text_to_speach")
+
+    ''' <summary>
+    ''' Speaks e_text, lets it be heard for e_stop_after seconds (all of it when 0) and returns
+    ''' how long the sound heard lasts.
+    ''' </summary>
+    Private Function speak(ByVal e_text As String, Optional ByVal e_stop_after As Integer = 0) As Double
+        Dim l_wave As String = Path.Combine(Application.StartupPath, "speech_output.wav")
+        File.Delete(l_wave)
+        cls_binder.execute("text_to_speach.speak", e_text, Nothing)
+        Dim l_thread As Threading.Thread = speech.GetType.GetField("t", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(speech)
+        If e_stop_after > 0 AndAlso Not l_thread.Join(e_stop_after * 1000) Then cls_binder.execute("text_to_speach.stop", "", Nothing)
+        Assert.True(l_thread.Join(60000))
+        Dim l_sox As Process = Process.Start(New ProcessStartInfo("soxi", "-D """ & l_wave & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Return Double.Parse(l_sox.StandardOutput.ReadToEnd, Globalization.CultureInfo.InvariantCulture)
+    End Function
+
+    <Fact>
+    Public Sub text_is_spoken_and_stop_cuts_it_short()
+        Assert.InRange(speak("Bonjour, le film commence."), 1.0, 5.0)
+        Assert.InRange(speak(String.Join(", ", Linq.Enumerable.Repeat("le film commence dans une minute", 20)), 2), 1.5, 4.0)
+    End Sub
+
+    <Fact>
+    Public Sub chosen_speed_and_voice_apply_and_are_kept_across_a_restart()
+        misc_env.dialog.answers.Enqueue(4)
+        cls_binder.execute("text_to_speach.select_speed", "", Nothing)
+        cls_binder.execute("text_to_speach.stop", "", Nothing)
+        Dim l_fast As Double = speak("Bonjour, le film commence.")
+        misc_env.dialog.answers.Enqueue(0)
+        cls_binder.execute("text_to_speach.select_speed", "", Nothing)
+        misc_env.dialog.answers.Enqueue(2)
+        cls_binder.execute("text_to_speach.select_voice", "", Nothing)
+        cls_binder.execute("text_to_speach.stop", "", Nothing)
+        Assert.True(speak("Bonjour, le film commence.") > l_fast * 1.5)
+
+        Dim l_again As Object = misc_env.reload("text_to_speach")
+        Assert.Equal("Très lent", l_again.properties.get_item_from_name("speed").value)
+        Assert.Equal(misc_env.prop("text_to_speach", "voice"), l_again.properties.get_item_from_name("voice").value)
+        Assert.NotEqual("", misc_env.prop("text_to_speach", "voice"))
+    End Sub
+
+    <Fact>
+    Public Sub speak_dialog_switch_is_on_first_and_kept_across_a_restart()
+        Assert.True(misc_env.prop("text_to_speach", "speak_dialog"))
+        cls_binder.execute("text_to_speach.speak_dialog.toggle_value", "", Nothing)
+
+        Assert.False(misc_env.reload("text_to_speach").properties.get_item_from_name("speak_dialog").value)
+    End Sub
+End Class
