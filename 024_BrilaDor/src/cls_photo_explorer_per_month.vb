@@ -20,7 +20,7 @@ Public Class cls_photo_explorer_per_month
         ' The root level lists months only and holds no pictures of its own.
         If Not IsNothing(e_current_path) AndAlso e_current_path <> "" Then
             Dim obj_Date As Date
-            obj_Date = Date.Parse(e_current_path)
+            obj_Date = Date.Parse(e_current_path, Globalization.CultureInfo.InvariantCulture)
             Return obj_lib.get_picture_for_period(obj_Date.Year, obj_Date.Month)
         Else
             Return New col_explorer_item
@@ -33,7 +33,7 @@ Public Class cls_photo_explorer_per_month
         If IsNothing(e_path) OrElse e_path.Length = 0 Then Return False
         If IsDate(e_path) Then
             Dim d As Date
-            d = Date.Parse(e_path)
+            d = Date.Parse(e_path, Globalization.CultureInfo.InvariantCulture)
             ' More than 50 pictures in the month counts as a long load. Exactly 50 does not.
             If obj_lib.get_file_nb_for_period(d.Year, d.Month) > 50 Then
                 Return True
@@ -58,14 +58,14 @@ Public Class cls_photo_explorer_per_month
                 Dim obj_Date As Date
                 For i = 0 To col_dates.Count - 1
                     obj_Item = New cls_explorer_item
-                    obj_Date = Date.Parse(col_dates(i).ToString())
+                    obj_Date = Date.Parse(col_dates(i).ToString(), Globalization.CultureInfo.InvariantCulture)
                     obj_Item.type = enum_explorer_item_type.folder
-                    ' The label is the year, then the current culture's month name from MonthName.
-                    obj_Item.text = obj_Date.Year & " - " & MonthName(obj_Date.Month)
-                    ' The path is the date's ToString. get_file_list and
-                    ' does_list_loading_gonna_be_long parse it back with Date.Parse, so both
-                    ' directions use the current culture's date format.
-                    obj_Item.path = obj_Date.ToString()
+                    ' The label is the year, then the current culture's month name from MonthName,
+                    ' then the number of pictures of the month.
+                    obj_Item.text = obj_Date.Year & " - " & MonthName(obj_Date.Month) & " (" & obj_lib.get_file_nb_for_period(obj_Date.Year, obj_Date.Month) & ")"
+                    ' The path is the date as yyyy-MM-dd, which get_file_list and
+                    ' does_list_loading_gonna_be_long parse back whatever the culture.
+                    obj_Item.path = obj_Date.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
                     col_temp.add(obj_Item)
                 Next
         End Select

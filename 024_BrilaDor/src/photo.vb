@@ -79,8 +79,8 @@ Public Class photo
         If dialog_manager.show_yes_no("Etes vous sur de vouloir réinitialiser la base ?") Then
             obj_lib.reset_db()
             ' The emptied base is refilled by a new analysis of the configured folders.
-            init_and_launch_analyse()
             obj_indexer.clear_scan_date()
+            init_and_launch_analyse()
             dialog_manager.show_info("La base de données a été réinitialisée.")
             photo_explorer.update_your_target()
         End If
@@ -144,7 +144,7 @@ Public Class photo
         Dim i As Byte
         For i = 1 To k_directory_count
             If pref.get_param("picture_dir" & i) <> "" Then
-                obj_explorer.obj_photo_explorer.root_folder = pref.get_param("picture_dir" & i)
+                obj_explorer.obj_photo_explorer.add_root_folder(pref.get_param("picture_dir" & i))
             End If
         Next
         ' When no folder is configured, partitions, desktop, removable drives and CD-ROM are
@@ -313,7 +313,7 @@ Public Class photo
     '---------------------------------------------------------------------------------------------------------------------------
     Private WithEvents obj_indexer As cls_photo_file_indexer
     Private obj_lib As cls_photo_lib
-    Private Const k_extensions = ";jpg;jpeg;gif;bmp;tiff;png"
+    Private Const k_extensions = ";jpg;jpeg;gif;bmp;tiff;png;"
     Private Sub init_and_launch_analyse()
         ' The indexer roots are cleared first so removed folders are no longer analysed. Only
         ' non-empty slots are added back.
@@ -323,7 +323,7 @@ Public Class photo
             Dim s_param As String
             s_param = pref.get_param("picture_dir" & i)
             If s_param <> "" AndAlso Not IsNothing(s_param) Then
-                obj_indexer.root_folder = s_param
+                obj_indexer.add_root_folder(s_param)
             End If
         Next
         obj_indexer.analyse()

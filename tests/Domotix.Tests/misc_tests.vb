@@ -335,3 +335,82 @@ Public Class text_to_speach_tests
         Assert.False(misc_env.reload("text_to_speach").properties.get_item_from_name("speak_dialog").value)
     End Sub
 End Class
+
+''' <summary>
+''' The photo plug-in (024) over a folder of small pictures made here: a.jpg and b.png of March
+''' 2021, c.jpg and sub/d.jpg of July 2022.
+''' </summary>
+Public Class photo_tests
+    Private Shared folder As String
+    Private ReadOnly explorer As i_explorer
+
+    Public Sub New()
+        misc_env.load_plugin("photo")
+        explorer = misc_env.prop("photo", "photo_explorer")
+        If Not IsNothing(folder) Then Exit Sub
+        folder = test_env.new_temp_dir
+        Directory.CreateDirectory(Path.Combine(folder, "sub"))
+        For Each l_picture As String In New String() {"a.jpg 2021-03-10", "b.png 2021-03-20", "c.jpg 2022-07-01", "sub/d.jpg 2022-07-02"}
+            Dim l_file As String = Path.Combine(folder, l_picture.Split(" "c)(0))
+            Using l_image As New Drawing.Bitmap(40, 20)
+                l_image.Save(l_file, If(l_file.EndsWith("png"), Drawing.Imaging.ImageFormat.Png, Drawing.Imaging.ImageFormat.Jpeg))
+            End Using
+            File.SetLastWriteTime(l_file, Date.Parse(l_picture.Split(" "c)(1), Globalization.CultureInfo.InvariantCulture))
+        Next
+        misc_env.dialog.answers.Enqueue(0)
+        misc_env.dialog.answers.Enqueue(folder)
+        cls_binder.execute("photo.set_directories", "", Nothing)
+        Assert.True(misc_env.wait_for(Function() misc_env.dialog.calls.Contains("alert:4 nouveau(x) fichier(s) photo indexé(s)")))
+    End Sub
+
+    Private Function names(ByVal e_items As col_explorer_item) As String
+        Dim l_names As New List(Of String)
+        For Each l_item As cls_explorer_item In e_items
+            l_names.Add(Path.GetFileNameWithoutExtension(l_item.path))
+        Next
+        l_names.Sort()
+        Return String.Join(",", l_names)
+    End Function
+
+    <Fact>
+    Public Sub chosen_folder_is_indexed_and_browsed_by_folder_and_by_month()
+        Assert.Equal("disk,month", String.Join(",", Linq.Enumerable.Select(explorer.root_folders.Cast(Of cls_explorer_item), Function(i) i.path)))
+        Dim l_root As cls_explorer_item = explorer.get_folder_list("disk")(0)
+        Assert.Equal("a,b,c", names(explorer.get_file_list(l_root.path)))
+        Assert.Equal("d", names(explorer.get_file_list(explorer.get_folder_list(l_root.path)(0).path)))
+
+        Dim l_months As col_explorer_item = explorer.get_folder_list("month")
+        Assert.Equal(New String() {"month\2022-07-01", "month\2021-03-01"}, Linq.Enumerable.Select(l_months.Cast(Of cls_explorer_item), Function(i) i.path).Take(2).ToArray)
+        Assert.Equal("2021 - " & MonthName(3) & " (2)", l_months(1).text)
+        Assert.Equal("a,b", names(explorer.get_file_list(l_months(1).path)))
+    End Sub
+
+    <Fact>
+    Public Sub picture_is_shown_then_rotated_on_disk()
+        Dim l_file As String = Path.Combine(folder, "sub/d.jpg")
+        cls_binder.execute("photo.show_picture", l_file, Nothing)
+        Assert.True(misc_env.wait_for(Function() Not IsNothing(misc_env.prop("photo", "current_picture"))))
+        cls_binder.execute("photo.set_picture_for_rotation", "", Nothing)
+        Dim l_previews As col_listview_data = CType(cls_binder.get_property("photo", "list_rotation"), cls_property_list).value
+        Assert.Equal(4, l_previews.Count)
+        Assert.Equal("90", l_previews(1).t_info("list_item_angle"))
+
+        cls_binder.execute("photo.apply_rotation", "90", Nothing)
+
+        Using l_image As Drawing.Image = Drawing.Image.FromFile(l_file)
+            Assert.Equal(New Drawing.Size(20, 40), l_image.Size)
+        End Using
+        Assert.True(misc_env.wait_for(Function() misc_env.prop("photo", "current_picture") IsNot Nothing AndAlso misc_env.prop("photo", "current_picture").Height = 40))
+        Assert.Equal("close_wait", misc_env.dialog.calls.Last)
+    End Sub
+
+    <Fact>
+    Public Sub reset_db_indexes_the_folders_again()
+        misc_env.dialog.calls.Clear()
+        misc_env.dialog.answers.Enqueue(True)
+        cls_binder.execute("photo.reset_db", "", Nothing)
+
+        Assert.True(misc_env.wait_for(Function() misc_env.dialog.calls.Contains("alert:4 nouveau(x) fichier(s) photo indexé(s)")))
+        Assert.Equal("a,b", names(explorer.get_file_list("month\2021-03-01")))
+    End Sub
+End Class
