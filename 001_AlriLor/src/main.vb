@@ -128,6 +128,7 @@ Module main
         '''''''''''''''''''''''''''''''''''''''''''''
         cls_binder.add_module("binder_module", GetType(ZalviVo.cls_binder_module), New ZalviVo.cls_binder_module, True)
         cls_binder.add_module("current_playing", GetType(ZalviVo.cls_current_playing), New ZalviVo.cls_current_playing, True)
+        cls_binder.add_module("domotix_computer", GetType(domotix_computer), New domotix_computer, True)
         cls_binder.add_module("shortcut", GetType(AlriLor.cls_send_shortcut), New AlriLor.cls_send_shortcut(), True)
         ' End
         '''''''''''''''''''''''''''''''''''''''''''''

@@ -73,14 +73,16 @@ Public Class misc_dialog
 End Class
 
 ''' <summary>
-''' The navigator's idle clock, as the main program's navigator offers it.
+''' Stands for the navigator while the program must not quit: its idle clock and quit_domotix.
 ''' </summary>
 Public Class misc_navigator
     Inherits DomotixModules.cls_module
+    Public quit_calls As Integer
     Public Sub New()
         MyBase.New("navigator", "", "")
     End Sub
     Public Overrides Sub declare_methods(ByRef e_methods As DomotixMethods.col_methods)
+        e_methods.add("quit_domotix", Sub(p1, p2) quit_calls += 1, "", "")
     End Sub
     Public Overrides Sub declare_properties(ByRef e_properties As col_properties)
         e_properties.add(New cls_property_string("last_function_time", module_name) With {.value = Environment.TickCount.ToString})
@@ -89,23 +91,28 @@ End Class
 
 Public Class misc_env
     Public Shared dialog As New misc_dialog
+    Private Shared program_dialog As i_dialog
 
     ''' <summary>
-    ''' The plug-in module as the program finds it under plugins/, with its preferences cleared
-    ''' before its first load, and the answering dialog manager in place.
+    ''' The plug-in module as the started program found it under plugins/, with its preferences
+    ''' cleared before its first load, and the answering dialog manager in place until restore.
     ''' </summary>
     Public Shared Function load_plugin(ByVal e_name As String) As Object
-        test_env.init()
+        test_env.start_program()
+        If Not cls_binder.dialog_manager Is dialog Then program_dialog = cls_binder.dialog_manager
         cls_binder.dialog_manager = dialog
         dialog.answers.Clear()
         dialog.calls.Clear()
-        If Not cls_binder.h_modules.does_module_exist(e_name) Then cls_binder.discover_modules(Application.StartupPath & "\plugins")
         If Not cls_binder.h_modules.get_item_by_name(e_name).is_loaded Then
             Dim l_pref As String = Path.Combine(Application.StartupPath, "pref", e_name)
             If Directory.Exists(l_pref) Then Directory.Delete(l_pref, True)
         End If
         Return cls_binder.h_modules.get_item_by_name(e_name).objet
     End Function
+
+    Public Shared Sub restore()
+        cls_binder.dialog_manager = program_dialog
+    End Sub
 
     ''' <summary>
     ''' A second instance of a loaded module over the same folders, as after a restart.
@@ -118,15 +125,6 @@ Public Class misc_env
     Public Shared Function prop(ByVal e_module As String, ByVal e_name As String) As Object
         Return CObj(cls_binder.get_property(e_module, e_name)).value
     End Function
-
-    Public Shared Function wait_for(ByVal e_condition As Func(Of Boolean), Optional ByVal e_seconds As Integer = 10) As Boolean
-        Dim l_end As Date = Now.AddSeconds(e_seconds)
-        While Not e_condition() And Now < l_end
-            Threading.Thread.Sleep(100)
-            Application.DoEvents()
-        End While
-        Return e_condition()
-    End Function
 End Class
 
 ''' <summary>
@@ -134,14 +132,12 @@ End Class
 ''' by firing the module's own timer at once.
 ''' </summary>
 Public Class autoshutdown_tests
+    Implements IDisposable
     Private ReadOnly dialog As misc_dialog = misc_env.dialog
     Private ReadOnly power_file As String
 
     Public Sub New()
         misc_env.load_plugin("autoshutdown")
-        If Not cls_binder.h_modules.does_module_exist("navigator") Then cls_binder.add_module("navigator", GetType(misc_navigator), New misc_navigator, True)
-        If Not cls_binder.h_modules.does_module_exist("current_playing") Then cls_binder.add_module("current_playing", GetType(cls_current_playing), New cls_current_playing, True)
-        If Not cls_binder.h_modules.does_module_exist("domotix_computer") Then cls_binder.add_module("domotix_computer", GetType(DomotixOsLink.domotix_computer), New DomotixOsLink.domotix_computer, True)
         power_file = Path.Combine(Application.StartupPath, "power_requests.txt")
         File.Delete(power_file)
     End Sub
@@ -153,8 +149,12 @@ Public Class autoshutdown_tests
         If IsNothing(e_module) Then e_module = cls_binder.h_modules.get_item_by_name("autoshutdown").objet
         Dim l_timer As Threading.Timer = e_module.GetType.GetField("tim", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(e_module)
         l_timer.Change(0, Threading.Timeout.Infinite)
-        Return misc_env.wait_for(e_condition, 5)
+        Return test_env.wait_for(e_condition, 5)
     End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        misc_env.restore()
+    End Sub
 
     Private Function power_requests() As String
         Return If(File.Exists(power_file), File.ReadAllText(power_file), "")
@@ -186,10 +186,14 @@ Public Class autoshutdown_tests
 
     <Fact>
     Public Sub computer_is_shut_down_only_after_the_idle_delay()
+        Dim l_referer = cls_binder.h_modules.get_item_by_name("navigator")
+        Dim l_program_navigator = l_referer.objet
+        Dim l_navigator As New misc_navigator
         dialog.answers.Enqueue(True)
         cls_binder.execute("autoshutdown.toggle_enable_autoshutdown", "", Nothing)
         dialog.answers.Enqueue(10)
         cls_binder.execute("autoshutdown.specify_auto_shutdown_delay", "", Nothing)
+        l_referer.objet = l_navigator
         Try
             set_idle_minutes(9)
             tick(Function() False, Nothing)
@@ -198,7 +202,9 @@ Public Class autoshutdown_tests
             set_idle_minutes(11)
             Assert.True(tick(Function() power_requests() <> ""))
             Assert.StartsWith("ExitWindowsEx", power_requests)
+            Assert.Equal(1, l_navigator.quit_calls)
         Finally
+            l_referer.objet = l_program_navigator
             dialog.answers.Enqueue(False)
             cls_binder.execute("autoshutdown.toggle_enable_autoshutdown", "", Nothing)
         End Try
@@ -251,6 +257,11 @@ End Class
 ''' runs is seen in the log.
 ''' </summary>
 Public Class starter_optimizer_tests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        misc_env.restore()
+    End Sub
     <Fact>
     Public Sub ngen_runs_for_each_assembly_of_the_program_behind_the_wait_dialog()
         misc_env.load_plugin("domotix_starter_optimizer")
@@ -285,6 +296,11 @@ End Class
 ''' The speech plug-in (031): espeak-ng speaks into bin/speech_output.wav, measured with sox.
 ''' </summary>
 Public Class text_to_speach_tests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        misc_env.restore()
+    End Sub
     Private ReadOnly speech As Object = misc_env.load_plugin("text_to_speach")
 
     ''' <summary>
@@ -341,6 +357,11 @@ End Class
 ''' 2021, c.jpg and sub/d.jpg of July 2022.
 ''' </summary>
 Public Class photo_tests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        misc_env.restore()
+    End Sub
     Private Shared folder As String
     Private ReadOnly explorer As i_explorer
 
@@ -360,7 +381,7 @@ Public Class photo_tests
         misc_env.dialog.answers.Enqueue(0)
         misc_env.dialog.answers.Enqueue(folder)
         cls_binder.execute("photo.set_directories", "", Nothing)
-        Assert.True(misc_env.wait_for(Function() misc_env.dialog.calls.Contains("alert:4 nouveau(x) fichier(s) photo indexé(s)")))
+        Assert.True(test_env.wait_for(Function() misc_env.dialog.calls.Contains("alert:4 nouveau(x) fichier(s) photo indexé(s)")))
     End Sub
 
     Private Function names(ByVal e_items As col_explorer_item) As String
@@ -389,7 +410,7 @@ Public Class photo_tests
     Public Sub picture_is_shown_then_rotated_on_disk()
         Dim l_file As String = Path.Combine(folder, "sub/d.jpg")
         cls_binder.execute("photo.show_picture", l_file, Nothing)
-        Assert.True(misc_env.wait_for(Function() Not IsNothing(misc_env.prop("photo", "current_picture"))))
+        Assert.True(test_env.wait_for(Function() Not IsNothing(misc_env.prop("photo", "current_picture"))))
         cls_binder.execute("photo.set_picture_for_rotation", "", Nothing)
         Dim l_previews As col_listview_data = CType(cls_binder.get_property("photo", "list_rotation"), cls_property_list).value
         Assert.Equal(4, l_previews.Count)
@@ -400,7 +421,7 @@ Public Class photo_tests
         Using l_image As Drawing.Image = Drawing.Image.FromFile(l_file)
             Assert.Equal(New Drawing.Size(20, 40), l_image.Size)
         End Using
-        Assert.True(misc_env.wait_for(Function() misc_env.prop("photo", "current_picture") IsNot Nothing AndAlso misc_env.prop("photo", "current_picture").Height = 40))
+        Assert.True(test_env.wait_for(Function() misc_env.prop("photo", "current_picture") IsNot Nothing AndAlso misc_env.prop("photo", "current_picture").Height = 40))
         Assert.Equal("close_wait", misc_env.dialog.calls.Last)
     End Sub
 
@@ -410,7 +431,7 @@ Public Class photo_tests
         misc_env.dialog.answers.Enqueue(True)
         cls_binder.execute("photo.reset_db", "", Nothing)
 
-        Assert.True(misc_env.wait_for(Function() misc_env.dialog.calls.Contains("alert:4 nouveau(x) fichier(s) photo indexé(s)")))
+        Assert.True(test_env.wait_for(Function() misc_env.dialog.calls.Contains("alert:4 nouveau(x) fichier(s) photo indexé(s)")))
         Assert.Equal("a,b", names(explorer.get_file_list("month\2021-03-01")))
     End Sub
 End Class
