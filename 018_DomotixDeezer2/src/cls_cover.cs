@@ -32,7 +32,7 @@ namespace DomotixDeezer2
             {
                 // Artist and album go into the query unencoded, joined by a literal space.
                 t_url = "http://www3.fnac.com/search/quick.do?text=" + e_artist + " " + e_album + "+&category=audio";
-                t_html = DomotixTools.cls_http.instance().get_url(t_url);
+                t_html = DomotixTools.cls_http.get_url(t_url);
                 //'rechercher la premiere image
                 t_regex = "http://multimedia.fnac.com/multimedia/images_produits/([^/]*)/(\\d)/(\\d)/(\\d)/(\\d\\d\\d\\d\\d\\d\\d\\d\\d\\d\\d\\d\\d)....";
                 o_regex = new Regex(t_regex, RegexOptions.IgnoreCase);
@@ -45,7 +45,7 @@ namespace DomotixDeezer2
                     // Rewrites the thumbnail path to the ZoomPE folder and swaps gif for jpg, so a
                     // larger picture is fetched.
                     t_tag = t_tag.Replace("gif", "jpg").Replace("/petites/", "/ZoomPE/").Replace("/grandes/", "/ZoomPE/").Replace("/grandes110/", "/ZoomPE/");
-                    o_image = DomotixTools.cls_http.instance().get_picture(t_tag, false);
+                    o_image = DomotixTools.cls_http.get_picture(t_tag, false);
                 }
 
                 // The Google search runs only when the first site gave no image, either because
@@ -70,7 +70,7 @@ namespace DomotixDeezer2
                         }
                         t_url = "http://images.google.fr/images?q=cd " + t_title + "&svnum=10&hl=fr&lr=&sa=G&imgsz=large|xlarge";
                     }
-                    t_html = DomotixTools.cls_http.instance().get_url(t_url);
+                    t_html = DomotixTools.cls_http.get_url(t_url);
 
                     //'rechercher la premiere image
                     t_regex = "http([^\"]*).jpg";
@@ -83,7 +83,7 @@ namespace DomotixDeezer2
                         // ".jpg" plus 4 characters drops anything after the extension.
                         i_fin = t_tag.IndexOf(".jpg") + 4;
                         t_tag = t_tag.Substring(0, i_fin);
-                        o_image = DomotixTools.cls_http.instance().get_picture(t_tag, false);
+                        o_image = DomotixTools.cls_http.get_picture(t_tag, false);
                     }
                 }
             }

@@ -180,8 +180,36 @@ namespace DomotixDeezer2
                 return;
             }
             current_pos = i_pos;
-            play(playlist.value.get_item(current_pos).get_info("list_item_id"), null);
+            play(playlist.value[current_pos].get_info("list_item_id"), null);
 
+        }
+
+        /// <summary>
+        /// Plays the song whose id is e_param, the one at current_pos in the playlist: the player
+        /// page (model_deezer.html, its {id} replaced) is written to deezer.html and opened in the
+        /// control, which then watches for the song's end, and the song is shown as now playing
+        /// with its cover looked for. Without an id, the song at current_pos is played.
+        /// </summary>
+        public override void play(object e_param, object e_param2)
+        {
+            if (Information.IsNumeric(e_param) == false)
+            {
+                play_from_playlist(current_pos, null);
+                return;
+            }
+            base.play(e_param, e_param2);
+            System.IO.File.WriteAllText(html_path, html_model.Replace("{id}", e_param.ToString()));
+            object o_url = html_path;
+            ctrl.Navigate2(o_url);
+            ctrl.enable_progress();
+            cls_listview_data o_data = playlist.value[current_pos];
+            current_title.value = Conversions.ToString(o_data.get_info("list_item_title"));
+            current_author.value = Conversions.ToString(o_data.get_info("list_item_artist"));
+            current_album.value = Conversions.ToString(o_data.get_info("list_item_album"));
+            is_pause.value = false;
+            is_stop.value = false;
+            is_playing.value = true;
+            launch_picture_thread();
         }
 
         /// <summary>
@@ -239,7 +267,7 @@ namespace DomotixDeezer2
             if (is_playing.value == true)
             {
                 object o_url = ctrl_web.no_page_url;
-                ctrl.Navigate2(ref o_url);
+                ctrl.Navigate2(o_url);
             }
             is_pause.value = false;
             is_playing.value = false;

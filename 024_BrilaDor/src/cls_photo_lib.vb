@@ -40,6 +40,7 @@ Public Class cls_photo_lib
     ''' A picture already in the library keeps its month; only its thumbnail is made again.
     ''' </summary>
     Public Sub add_image(ByVal e_path As String)
+        e_path = system_path(e_path)
         SyncLock ds
             If IsNothing(ds.tbl_photo.FindBypict_path(e_path)) Then
                 Dim l_row As xsd_photo.tbl_photoRow = ds.tbl_photo.Newtbl_photoRow
@@ -52,7 +53,17 @@ Public Class cls_photo_lib
         thumb(Function() obj_vignette.create_thumb(e_path))
     End Sub
 
+    ''' <summary>
+    ''' Each picture under one path: where the system's separator is not "\", each "\" becomes it
+    ''' and doubled separators are collapsed.
+    ''' </summary>
+    Private Shared Function system_path(ByVal e_path As String) As String
+        If Path.DirectorySeparatorChar = "\"c Then Return e_path
+        Return e_path.Replace("\", Path.DirectorySeparatorChar).Replace(Path.DirectorySeparatorChar & Path.DirectorySeparatorChar, Path.DirectorySeparatorChar)
+    End Function
+
     Public Sub delete_thumb(ByVal e_path As String)
+        e_path = system_path(e_path)
         thumb(Function()
                   obj_vignette.delete_thumb(e_path)
                   Return Nothing

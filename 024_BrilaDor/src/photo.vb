@@ -167,7 +167,8 @@ Public Class photo
     Private Sub show_picture(ByVal e_param As Object, ByVal e_param2 As Object)
         ' A path that does not exist is ignored, and the current picture stays as it is.
         If File.Exists(e_param.ToString) Then
-            current_picture_path = e_param.ToString
+            ' The picture is loaded and saved by GDI+, which takes the path as the system writes it.
+            current_picture_path = e_param.ToString.Replace("\", Path.DirectorySeparatorChar)
             ' A load still running for an earlier selection is stopped, so it cannot replace the
             ' newer picture. Any error from stopping it is ignored.
             If Not IsNothing(t) Then

@@ -95,18 +95,21 @@ Public Class misc_env
 
     ''' <summary>
     ''' The plug-in module as the started program found it under plugins/, with its preferences
-    ''' cleared before its first load, and the answering dialog manager in place until restore.
+    ''' cleared (then seeded by e_seed) before it is loaded, and the answering dialog manager in
+    ''' place until restore.
     ''' </summary>
-    Public Shared Function load_plugin(ByVal e_name As String) As Object
+    Public Shared Function load_plugin(ByVal e_name As String, Optional ByVal e_seed As Action(Of String) = Nothing) As Object
+        test_env.init()
+        If Not cls_binder.h_modules.does_module_exist(e_name) OrElse Not cls_binder.h_modules.get_item_by_name(e_name).is_loaded Then
+            Dim l_pref As String = Path.Combine(Application.StartupPath, "pref", e_name)
+            If Directory.Exists(l_pref) Then Directory.Delete(l_pref, True)
+            If Not IsNothing(e_seed) Then e_seed(Directory.CreateDirectory(l_pref).FullName)
+        End If
         test_env.start_program()
         If Not cls_binder.dialog_manager Is dialog Then program_dialog = cls_binder.dialog_manager
         cls_binder.dialog_manager = dialog
         dialog.answers.Clear()
         dialog.calls.Clear()
-        If Not cls_binder.h_modules.get_item_by_name(e_name).is_loaded Then
-            Dim l_pref As String = Path.Combine(Application.StartupPath, "pref", e_name)
-            If Directory.Exists(l_pref) Then Directory.Delete(l_pref, True)
-        End If
         Return cls_binder.h_modules.get_item_by_name(e_name).objet
     End Function
 
@@ -433,5 +436,57 @@ Public Class photo_tests
 
         Assert.True(test_env.wait_for(Function() misc_env.dialog.calls.Contains("alert:4 nouveau(x) fichier(s) photo indexé(s)")))
         Assert.Equal("a,b", names(explorer.get_file_list("month\2021-03-01")))
+    End Sub
+End Class
+
+''' <summary>
+''' The Deezer player plug-in (018), with a playlist saved by an earlier run; its song library is
+''' a Jet database, which can't be opened here.
+''' </summary>
+Public Class deezer_tests
+    Implements IDisposable
+
+    Public Sub New()
+        misc_env.load_plugin("deezer", Sub(e_dir) File.WriteAllText(Path.Combine(e_dir, "playlist.xml"), "<ds_playlist>" & _
+            "<tbl_playlist><title>Vent du nord</title><artist>Les Marmottes</artist><album>Sommets</album><id>11</id></tbl_playlist>" & _
+            "<tbl_playlist><title>Minuit</title><artist>Clara Nuit</artist><album>Lune rousse</album><id>12</id></tbl_playlist>" & _
+            "<tbl_playlist><title>Vagues</title><artist>Trio Azur</artist><album>Sur la plage</album><id>13</id></tbl_playlist></ds_playlist>"))
+        test_env.start_web()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        cls_binder.execute("deezer.stop", "", Nothing)
+        misc_env.restore()
+    End Sub
+
+    <Fact>
+    Public Sub songs_of_the_playlist_play_in_the_player_page_with_next_previous_and_stop()
+        Dim l_player As Object = misc_env.prop("deezer", "deezer_ctrl")
+        cls_binder.execute("deezer.play_from_playlist", "1", Nothing)
+        Assert.Equal("Minuit", misc_env.prop("deezer", "current_title"))
+        Assert.Equal("Clara Nuit", misc_env.prop("deezer", "current_author"))
+        Assert.True(misc_env.prop("deezer", "is_playing"))
+        Assert.EndsWith("deezer.html", l_player.get_current_url())
+        Assert.Contains("idSong=12&", l_player.Document.html)
+
+        cls_binder.execute("deezer.next", "", Nothing)
+        Assert.Equal("Vagues", misc_env.prop("deezer", "current_title"))
+        cls_binder.execute("deezer.next", "", Nothing)
+        Assert.Equal("Vent du nord", misc_env.prop("deezer", "current_title"))
+        cls_binder.execute("deezer.previous", "", Nothing)
+        Assert.Equal("Vagues", misc_env.prop("deezer", "current_title"))
+
+        cls_binder.execute("deezer.stop", "", Nothing)
+        Assert.True(misc_env.prop("deezer", "is_stop"))
+        Assert.False(misc_env.prop("deezer", "is_playing"))
+        Assert.EndsWith("nopage.html", l_player.get_current_url())
+    End Sub
+
+    <Fact>
+    Public Sub cover_of_the_song_played_comes_from_the_shop()
+        cls_binder.execute("deezer.play_from_playlist", "0", Nothing)
+
+        Assert.True(test_env.wait_for(Function() Not IsNothing(misc_env.prop("deezer", "current_cover")), 30))
+        Assert.Equal(New Drawing.Size(200, 200), misc_env.prop("deezer", "current_cover").Size)
     End Sub
 End Class
