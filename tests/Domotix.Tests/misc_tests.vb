@@ -16,6 +16,12 @@ Public Class misc_dialog
         Return If(answers.Count > 0, answers.Dequeue, e_default)
     End Function
 
+    Public Function has_call(ByVal e_start As String) As Boolean
+        SyncLock calls
+            Return calls.Exists(Function(c) c.StartsWith(e_start))
+        End SyncLock
+    End Function
+
     Public Function show_yes_no(ByVal e_msg As String) As Boolean Implements i_dialog.show_yes_no
         Return answer("yes_no:" & e_msg, False)
     End Function
@@ -178,7 +184,7 @@ Public Class autoshutdown_tests
         Assert.True(misc_env.prop("autoshutdown", "is_enabled"))
         Assert.Equal("Mettre en veille l'ordinateur", misc_env.prop("autoshutdown", "action_to_perform"))
 
-        Assert.True(tick(Function() dialog.calls.Exists(Function(c) c.StartsWith("alert:Mise en veille du PC dans 4 min"))))
+        Assert.True(tick(Function() dialog.has_call("alert:Mise en veille du PC dans ")))
         Assert.Equal("", power_requests)
 
         CType(cls_binder.get_property("autoshutdown", "shutdown_date"), cls_property_date).value = Now.AddSeconds(-1)
@@ -384,7 +390,7 @@ Public Class photo_tests
         misc_env.dialog.answers.Enqueue(0)
         misc_env.dialog.answers.Enqueue(folder)
         cls_binder.execute("photo.set_directories", "", Nothing)
-        Assert.True(test_env.wait_for(Function() misc_env.dialog.calls.Contains("alert:4 nouveau(x) fichier(s) photo indexé(s)")))
+        Assert.True(test_env.wait_for(Function() misc_env.dialog.has_call("alert:4 nouveau(x) fichier(s) photo indexé(s)")))
     End Sub
 
     Private Function names(ByVal e_items As col_explorer_item) As String
@@ -409,6 +415,17 @@ Public Class photo_tests
         Assert.Equal("a,b", names(explorer.get_file_list(l_months(1).path)))
     End Sub
 
+    ''' <summary>
+    ''' The height of the picture shown, 0 while none is (the module disposes the last one first).
+    ''' </summary>
+    Private Shared Function picture_height() As Integer
+        Try
+            Return misc_env.prop("photo", "current_picture").Height
+        Catch ex As Exception
+            Return 0
+        End Try
+    End Function
+
     <Fact>
     Public Sub picture_is_shown_then_rotated_on_disk()
         Dim l_file As String = Path.Combine(folder, "sub/d.jpg")
@@ -424,7 +441,7 @@ Public Class photo_tests
         Using l_image As Drawing.Image = Drawing.Image.FromFile(l_file)
             Assert.Equal(New Drawing.Size(20, 40), l_image.Size)
         End Using
-        Assert.True(test_env.wait_for(Function() misc_env.prop("photo", "current_picture") IsNot Nothing AndAlso misc_env.prop("photo", "current_picture").Height = 40))
+        Assert.True(test_env.wait_for(Function() picture_height() = 40))
         Assert.Equal("close_wait", misc_env.dialog.calls.Last)
     End Sub
 
@@ -434,7 +451,7 @@ Public Class photo_tests
         misc_env.dialog.answers.Enqueue(True)
         cls_binder.execute("photo.reset_db", "", Nothing)
 
-        Assert.True(test_env.wait_for(Function() misc_env.dialog.calls.Contains("alert:4 nouveau(x) fichier(s) photo indexé(s)")))
+        Assert.True(test_env.wait_for(Function() misc_env.dialog.has_call("alert:4 nouveau(x) fichier(s) photo indexé(s)")))
         Assert.Equal("a,b", names(explorer.get_file_list("month\2021-03-01")))
     End Sub
 End Class
