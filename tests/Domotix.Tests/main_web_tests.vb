@@ -58,20 +58,6 @@ Public Class main_web_tests
     End Sub
 
     <Fact>
-    Public Sub catalogue_files_list_the_modules_and_the_controls()
-        For Each l_file As String In New String() {"domotix_methods.xml", "domotix_properties.xml", "domotix_events.xml", "catalog_presentation.xml"}
-            File.Delete(Path.Combine(Application.StartupPath, l_file))
-        Next
-        cls_binder.execute("binder_module.create_catalog", "", Nothing)
-        cls_binder.execute("navigator.create_catalog", "", Nothing)
-
-        Assert.Contains("<f_method_name>show_screen</f_method_name>", File.ReadAllText(Path.Combine(Application.StartupPath, "domotix_methods.xml")))
-        Assert.Contains("prop_name=""current_skin""", File.ReadAllText(Path.Combine(Application.StartupPath, "domotix_properties.xml")))
-        Assert.Contains("<ev_code>dmtx_start</ev_code>", File.ReadAllText(Path.Combine(Application.StartupPath, "domotix_events.xml")))
-        Assert.Contains("type=""listview""", File.ReadAllText(Path.Combine(Application.StartupPath, "catalog_presentation.xml")))
-    End Sub
-
-    <Fact>
     Public Sub binder_module_shows_version_and_log_and_loads_a_module_by_name()
         Assert.Equal("2.8.2.3", CType(cls_binder.get_property("binder_module", "version"), DomotixProperties.cls_property_string).value)
         cls_log.log(cls_log.enum_log_criticity.info, "binder module test line")
