@@ -34,6 +34,9 @@ Public Class cls_pop3
             ' streamreader
             RdStrm = New StreamReader(Server.GetStream())
 
+            ' le serveur salue en premier
+            RdStrm.ReadLine()
+
         Catch e As Exception
 
             log(enum_log_criticity.error, "Impossible de se connecter au serveur POP: " & e.Message)
@@ -185,7 +188,8 @@ Public Class cls_pop3
             line = RdStrm.ReadLine()
 
             If line.Substring(0, 4) <> "-ERR" Then
-
+                ' the "+OK" status line is not part of the message
+                line = RdStrm.ReadLine()
                 ' Read each line until we get to the '.' terminator, then quit
                 While line <> "."
                     message += line & ControlChars.CrLf

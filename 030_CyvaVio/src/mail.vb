@@ -92,7 +92,7 @@ Private Sub set_pop(ByVal e_param As Object, ByVal e_param2 As Object)
 End Sub
 
 Private Sub set_port(ByVal e_param As Object, ByVal e_param2 As Object)
-    port.value = cls_binder.dialog_manager.show_numeric("Serveur Pop", 0, 999, port.value, "", 1)
+    port.value = cls_binder.dialog_manager.show_numeric("Serveur Pop", 0, 65535, port.value, "", 1)
     save_pref()
     connect(Nothing, Nothing)
 End Sub
@@ -100,6 +100,7 @@ End Sub
 Private Sub empty_db(ByVal e_param As Object, ByVal e_param2 As Object)
     If cls_binder.dialog_manager.show_yes_no("Etes vous sur de vouloir vider la base de données ?") Then
         obj_lib.empty_db()
+        load_messages()
         cls_binder.dialog_manager.show_info("La base de données a été réinitialisée avec succès !")
     End If
 End Sub
@@ -133,7 +134,8 @@ Public Sub connect(ByVal e_param As Object, ByVal e_param2 As Object)
         End Try
 
         ' A due time of 0 runs the first check at once. The period is in ms: 300 s gives 300000.
-        ' An interval above 2147483 s overflows and throws here.
+        ' An interval above 2147483 s overflows and throws here. A former timer stops first.
+        If Not IsNothing(tim) Then tim.Dispose()
         tim = New Threading.Timer(timerDelegate, Nothing, 0, int_time * 1000)
     End If
 End Sub
@@ -237,21 +239,20 @@ Private Sub timer_Tick(ByVal state As Object)
             is_downloading_mail = True
 
             Me.state.value = "Vérification des messages..."
-            ' A negative result means failure; otherwise messages 1 to i are fetched, using POP3's
-            ' 1-based numbering.
+            ' A negative result means failure; otherwise messages i down to 1 are fetched, newest
+            ' first, using POP3's 1-based numbering.
             Dim i As Integer = obj_pop.Connect(pop.value, login.value, password.value, port.value)
             If i > -1 Then
 
                 Dim j As Integer
                 Dim msg As cls_msg
-                For j = 1 To i
+                For j = i To 1 Step -1
 
                     Me.state.value = "Récupération des messages (" & j & " / " & i & ")"
                     msg = cls_msg.CreateFromText(obj_pop.GetMessage(j))
 
                     If obj_lib.mail_exists(msg) Then
-                        ' Stops at the first stored message, so later messages are not fetched
-                        ' during this tick.
+                        ' Stops at the first stored message: the older ones are stored too.
                         Exit For
                     Else
                         msg.set_attachment_list()

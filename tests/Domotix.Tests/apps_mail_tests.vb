@@ -1,0 +1,114 @@
+Imports ZalviVo
+Imports ZalviVo.DomotixProperties
+
+''' <summary>
+''' The mail plug-in (030) against the POP3 stand-in (bin/stub_pop3.exe), serving bin/pop3_test.
+''' </summary>
+Public Class apps_mail_tests
+
+    Private dialog As apps_dialog
+    Private Shared mailbox As String = Path.Combine(Application.StartupPath, "pop3_test")
+    Private Shared pop3_port As Integer = test_env.web_port + 1020
+
+    Public Sub New()
+        dialog = apps_env.init("mail")
+        Directory.CreateDirectory(mailbox)
+        For Each l_file As String In Directory.GetFiles(mailbox)
+            File.Delete(l_file)
+        Next
+        File.WriteAllText(Path.Combine(mailbox, "account.txt"), "domotix" & vbLf & "secret" & vbLf)
+        File.Copy(Path.Combine(Application.StartupPath, "pop3_data/1.eml"), Path.Combine(mailbox, "1.eml"))
+        Try
+            Using New Net.Sockets.TcpClient("127.0.0.1", pop3_port)
+            End Using
+        Catch ex As Exception
+            Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Application.StartupPath, "stub_pop3.exe") & """ " & pop3_port & " """ & mailbox & """") With {.UseShellExecute = False})
+            Threading.Thread.Sleep(1500)
+        End Try
+        dialog.answers.Enqueue(True)
+        cls_binder.execute("mail.empty_db", Nothing, Nothing)
+    End Sub
+
+    Private Function state() As String
+        Return CType(apps_env.prop("mail", "state"), cls_property_string).value
+    End Function
+
+    Private Function messages() As col_listview_data
+        Return CType(apps_env.prop("mail", "list_message"), cls_property_list).value
+    End Function
+
+    ''' <summary>
+    ''' Sets the account as the user does and waits for the fetch that the last setting starts
+    ''' (the password is cleared first, so that no earlier setting starts one).
+    ''' </summary>
+    Private Sub configure(ByVal e_password As String)
+        For Each l_answer As Object In New Object() {"127.0.0.1", pop3_port, "domotix", e_password}
+            dialog.answers.Enqueue(l_answer)
+        Next
+        CType(apps_env.prop("mail", "password"), cls_property_string).value = ""
+        CType(apps_env.prop("mail", "state"), cls_property_string).value = ""
+        For Each l_method As String In New String() {"set_pop", "set_port", "set_login", "set_password"}
+            cls_binder.execute("mail." & l_method, Nothing, Nothing)
+        Next
+        Assert.True(apps_env.wait_for(Function() state() = "Mise à jour terminée" Or state() = "Communication avec le serveur impossible !"))
+    End Sub
+
+    <Fact>
+    Public Sub account_is_kept_and_each_fetch_brings_only_new_mail()
+        Dim l_events As New List(Of String)
+        Dim l_handler As cls_binder.evt_event_raisedEventHandler = Sub(e_event, e_param) l_events.Add(e_event.module & "." & e_event.code)
+        AddHandler cls_binder.evt_event_raised, l_handler
+        Try
+            configure("secret")
+            Assert.Equal(1, messages.Count)
+            Assert.Equal(1, CType(apps_env.prop("mail", "new_message_count"), cls_property_integer).value)
+            Assert.Contains("mail.new_mail", l_events)
+            Assert.Contains("Nouveau message de Alice <alice@mail.example>", dialog.shown)
+
+            File.WriteAllText(Path.Combine(mailbox, "2.eml"), "Message-ID: <2@mail.example>" & vbLf & "From: bob@mail.example" & vbLf & "Subject: Dîner" & vbLf & vbLf & "A ce soir." & vbLf)
+            CType(apps_env.prop("mail", "state"), cls_property_string).value = ""
+            cls_binder.execute("mail.connect", Nothing, Nothing)
+            Assert.True(apps_env.wait_for(Function() state() = "Mise à jour terminée"))
+        Finally
+            RemoveHandler cls_binder.evt_event_raised, l_handler
+        End Try
+        Assert.Equal(2, messages.Count)
+        Assert.Equal("Dîner", messages(1).t_info("list_item_subject"))
+        Assert.Contains("A ce soir.", CStr(messages(1).t_info("list_item_body")))
+
+        Dim l_pref As New DomotixTools.cls_pref(Path.Combine(Application.StartupPath, "pref/mail/pref_mail.xml"))
+        Assert.Equal("127.0.0.1", l_pref.get_param("pop"))
+        Assert.Equal(pop3_port.ToString, l_pref.get_param("port"))
+        Assert.Equal("secret", l_pref.get_param("password"))
+    End Sub
+
+    <Fact>
+    Public Sub wrong_password_fetches_nothing_and_says_so()
+        configure("wrong")
+
+        Assert.Equal("Communication avec le serveur impossible !", state)
+        Assert.Equal(0, messages.Count)
+    End Sub
+
+    <Fact>
+    Public Sub read_message_saves_its_attachment_then_marks_it_read_and_empties_the_store()
+        configure("secret")
+        Dim l_num As Object = messages(0).t_info("list_item_num")
+
+        cls_binder.execute("mail.fill_attachment_list", l_num, Nothing)
+        Dim l_attachments As col_listview_data = CType(apps_env.prop("mail", "list_attachment"), cls_property_list).value
+        Assert.Equal(1, l_attachments.Count)
+        Assert.Equal("plage.jpg" & vbLf & "montagne.jpg" & vbLf, File.ReadAllText(CStr(l_attachments(0).t_info("list_item_path"))))
+        Assert.Contains("voici la liste", CStr(messages(0).t_info("list_item_body")))
+
+        messages.selected_index = 0
+        cls_binder.execute("mail.mark_as_read", l_num, Nothing)
+        Assert.Equal("1", messages(0).t_info("list_item_read"))
+        Assert.Equal(0, CType(apps_env.prop("mail", "new_message_count"), cls_property_integer).value)
+
+        dialog.answers.Enqueue(True)
+        cls_binder.execute("mail.empty_db", Nothing, Nothing)
+        Assert.Equal(0, messages.Count)
+    End Sub
+
+End Class
