@@ -43,9 +43,9 @@ Public Class cls_calendar_data
     Public Function get_rdv_for_date(ByVal e_date As DateTime) As ArrayList
         'on récupere tous les rdv du jour concerné
         Dim l_date_filter As String
-        ' The filter text uses the current culture's short date format, and the time of day in
+        ' The filter holds the date as an invariant #MM/dd/yyyy# literal, and the time of day in
         ' e_date is dropped, so every appointment on that day matches.
-        l_date_filter = "cal_date = '" & e_date.ToShortDateString & "'"
+        l_date_filter = "cal_date = " & date_literal(e_date)
         Dim r_row As xsd_calendar.tbl_calendarRow
         Dim r_rows() As System.Data.DataRow
 
@@ -59,12 +59,18 @@ Public Class cls_calendar_data
     Public Function get_date_rdv_count(ByVal e_date As DateTime) As Integer
         'on récupere tous les rdv du jour concerné
         Dim l_date_filter As String
-        l_date_filter = "cal_date = '" & e_date.ToShortDateString & "'"
+        l_date_filter = "cal_date = " & date_literal(e_date)
         Dim r_rows() As System.Data.DataRow
         r_rows = Me.tbl_calendar.Select(l_date_filter)
         Return r_rows.Length
     End Function
-    Private Sub save()
+    ''' <summary>
+    ''' A date as a filter literal, the same in every culture.
+    ''' </summary>
+    Private Shared Function date_literal(ByVal e_date As DateTime) As String
+        Return "#" & e_date.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture) & "#"
+    End Function
+    Public Sub save()
         ' Pending edits are committed so that row states match what is written; every change
         ' rewrites the whole file.
         Me.AcceptChanges()
@@ -91,9 +97,9 @@ Public Class cls_calendar_data
         Catch ex As Exception
             cls_log.log(cls_log.enum_log_criticity.error, "Impossible de récupérre les infos sur le rdv no " & e_cal_num)
         End Try
-        ' Only the time is kept, as a short time string in cal_heure; the date part of e_cal_hour
-        ' is ignored because the date is stored in cal_date.
-        r_row.cal_heure = e_cal_hour.ToShortTimeString
+        ' Only the time is kept, as "HH:mm" in cal_heure; the date part of e_cal_hour is ignored
+        ' because the date is stored in cal_date.
+        r_row.cal_heure = e_cal_hour.ToString("HH:mm")
         r_row.cal_notified = False
         Me.save()
         Return r_row
@@ -190,7 +196,7 @@ Public Class cls_calendar_data
     Public Sub delete_from_date(ByVal e_date As DateTime)
         'on récupere tous les rdv du jour concerné
         Dim l_date_filter As String
-        l_date_filter = "cal_date = '" & e_date.ToShortDateString & "'"
+        l_date_filter = "cal_date = " & date_literal(e_date)
         Dim r_row As xsd_calendar.tbl_calendarRow
         Dim r_rows() As System.Data.DataRow
         r_rows = Me.tbl_calendar.Select(l_date_filter)
@@ -205,7 +211,7 @@ Public Class cls_calendar_data
         Dim l_filter As String
         ' Only appointments from today onward with reminders enabled and not yet sent are
         ' returned; past appointments are left out even if their reminder never went out.
-        l_filter = "cal_date >= '" & DateTime.Now.Date & "' and cal_notification_enabled = true and cal_notified = false"
+        l_filter = "cal_date >= " & date_literal(DateTime.Now.Date) & " and cal_notification_enabled = true and cal_notified = false"
         Dim r_row As xsd_calendar.tbl_calendarRow
         Dim r_rows() As System.Data.DataRow
         Dim ra_result As New ArrayList

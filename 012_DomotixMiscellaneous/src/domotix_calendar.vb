@@ -88,7 +88,7 @@ Public Class domotix_calendar
         current_month_name.value = MonthName(current_month.value)
 
         'ici, on connait le mois courant. On recupere donc le premier jour du mois
-        Dim l_day As Date = Convert.ToDateTime("01/" & current_month.value & "/" & current_year.value)
+        Dim l_day As New Date(current_year.value, current_month.value, 1)
 
         'on remonte à lundi 
         If l_day.DayOfWeek = DayOfWeek.Sunday Then
@@ -229,6 +229,7 @@ Public Class domotix_calendar
         l_calendar_row.cal_category = "misc"
 
         obj_calendar.tbl_calendar.Rows.Add(l_calendar_row)
+        obj_calendar.save()
         set_current_rdv(l_calendar_row)
         ' The shown count is always the number of rdv for today, not for the date just added.
         current_day_rdv_count.value = obj_calendar.get_date_rdv_count(Date.Now.Date)

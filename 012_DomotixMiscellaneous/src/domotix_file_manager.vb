@@ -60,7 +60,7 @@ Public Class domotix_file_manager
         If IO.File.Exists(copy_src.value) Then
             Try
                 dialog_manager.show_wait(DomotixTools.cls_translation.get_translation("domotix_file_manager", "copy_in_progress"))
-                IO.File.Copy(copy_src.value, e_param.ToString)
+                IO.File.Copy(copy_src.value, IO.Path.Combine(e_param.ToString, IO.Path.GetFileName(copy_src.value)))
             Catch ex As Exception
                 dialog_manager.show_info(DomotixTools.cls_translation.get_translation("domotix_file_manager", "unable_to_copy_file"))
             End Try
@@ -69,7 +69,7 @@ Public Class domotix_file_manager
         If IO.Directory.Exists(copy_src.value) Then
             dialog_manager.show_wait(DomotixTools.cls_translation.get_translation("domotix_file_manager", "copy_in_progress"))
             Try
-                DomotixTools.cls_files.CopyDirectory(copy_src.value, e_param.ToString())
+                DomotixTools.cls_files.CopyDirectory(copy_src.value, IO.Path.Combine(e_param.ToString(), IO.Path.GetFileName(copy_src.value.TrimEnd("\"c, "/"c))))
             Catch ex As Exception
                 dialog_manager.show_info(DomotixTools.cls_translation.get_translation("domotix_file_manager", "unable_to_copy_folder"))
             End Try

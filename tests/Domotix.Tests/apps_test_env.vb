@@ -92,6 +92,16 @@ Public Class apps_env
         Return l_dialog
     End Function
 
+    ''' <summary>
+    ''' Drops the module as the program does when it quits; the next use creates it again from its
+    ''' files, as a new start of the program does.
+    ''' </summary>
+    Public Shared Sub restart(ByVal e_module As String)
+        Dim l_referer = cls_binder.h_modules.get_item_by_name(e_module)
+        l_referer.objet.Dispose()
+        l_referer.objet = Nothing
+    End Sub
+
     Public Shared Function prop(ByVal e_module As String, ByVal e_name As String) As Object
         Return cls_binder.get_property(e_module, e_name)
     End Function
