@@ -24,7 +24,7 @@ Public Class frm_update
         Dim proc As System.Diagnostics.Process
         Dim list As System.Diagnostics.Process()
 
-        list = System.Diagnostics.Process.GetProcessesByName("Domotix")
+        list = System.Diagnostics.Process.GetProcessesByName("AlriLor")
 
         ' Queries again after each pass and only leaves once no Domotix process remains.
         Do Until list.Length <= 0
@@ -38,7 +38,7 @@ Public Class frm_update
                     tw.WriteLine(Date.Now & " - Impossible de killer le process domotix : " & ex.Message)
                 End Try
             Next
-            list = System.Diagnostics.Process.GetProcessesByName("Domotix")
+            list = System.Diagnostics.Process.GetProcessesByName("AlriLor")
         Loop
 
         tw.WriteLine(Date.Now & " - Domotix a bien été tué :)")
@@ -51,7 +51,7 @@ Public Class frm_update
         tw.WriteLine(Date.Now & " - fin de la copie")
 
         Dim exe As String
-        exe = Application.StartupPath() & "\..\domotix.exe"
+        exe = Application.StartupPath() & "\..\AlriLor.exe"
         tw.WriteLine(Date.Now & " - relance domotix situé la: " & exe)
         ' Quotes keep Shell from splitting a path that contains spaces.
         Shell("""" & exe & """")

@@ -42,6 +42,7 @@ Public Class domotix_update
                 End If
                 System.IO.Directory.CreateDirectory(str_update_folder)
             Catch ex As Exception
+                cls_binder.dialog_manager.close_wait()
                 cls_binder.dialog_manager.show_info("Impossible de créer le répertoire pour les maj : " + ex.Message)
                 Return
             End Try
@@ -54,6 +55,7 @@ Public Class domotix_update
                     Throw New Exception
                 End If
             Catch ex As Exception
+                cls_binder.dialog_manager.close_wait()
                 cls_binder.dialog_manager.show_info("Impossible de télécharger les fichiers pour la mise à jour !")
                 Return
             End Try
@@ -64,12 +66,13 @@ Public Class domotix_update
                 System.IO.Directory.CreateDirectory(str_folder)
             End If
             If Not DomotixTools.cls_zip.unzip(str_zip, str_folder) Then
+                cls_binder.dialog_manager.close_wait()
                 cls_binder.dialog_manager.show_info("Impossible d'extraire les fichires pour la mise à jour")
                 Return
             End If
 
             cls_binder.dialog_manager.close_wait()
-            Dim str_command As String = """" + str_update_folder + "DomotixUpdator.exe"
+            Dim str_command As String = """" + str_update_folder + "DomotixUpdator.exe"""
             Shell(str_command, AppWinStyle.MinimizedFocus)
             cls_binder.execute("navigator.quit_domotix", "", Nothing)
         End If
@@ -130,7 +133,7 @@ Public Class domotix_update
             v_main = v_beta
         End If
         If Not IsNothing(v_stable) And Not IsNothing(v_beta) Then
-            If (v_stable.version > v_beta.version) Then
+            If (New Version(v_stable.version) > New Version(v_beta.version)) Then
                 v_main = v_stable
             Else
                 v_main = v_beta
@@ -139,7 +142,7 @@ Public Class domotix_update
 
 
         If Not IsNothing(v_main) Then
-            If v_main.version > str_version Then
+            If New Version(v_main.version) > New Version(str_version) Then
                 update_available.value = True
                 update_description.value = v_main.description
                 update_version.value = v_main.version + " (" + v_main.type + ")"

@@ -7,10 +7,11 @@ Imports ZalviVo.DomotixProperties
 Public Class apps_file_manager_tests
 
     Private dialog As apps_dialog
-    Private root As String = Path.Combine(Application.StartupPath, "apps_fm") & "/"
+    Private root As String
 
     Public Sub New()
         dialog = apps_env.init("domotix_file_manager")
+        root = Path.Combine(Application.StartupPath, "apps_fm") & "/"
         If Directory.Exists(root) Then Directory.Delete(root, True)
         Directory.CreateDirectory(root & "src/sub")
         Directory.CreateDirectory(root & "dest")

@@ -7,11 +7,13 @@ Imports ZalviVo.DomotixProperties
 Public Class apps_mail_tests
 
     Private dialog As apps_dialog
-    Private Shared mailbox As String = Path.Combine(Application.StartupPath, "pop3_test")
-    Private Shared pop3_port As Integer = test_env.web_port + 1020
+    Private mailbox As String
+    Private pop3_port As Integer
 
     Public Sub New()
         dialog = apps_env.init("mail")
+        mailbox = Path.Combine(Application.StartupPath, "pop3_test")
+        pop3_port = test_env.web_port + 1020
         Directory.CreateDirectory(mailbox)
         For Each l_file As String In Directory.GetFiles(mailbox)
             File.Delete(l_file)

@@ -20,9 +20,12 @@ Public Class apps_dialog
     Public Function show_yes_no(ByVal e_msg As String) As Boolean Implements i_dialog.show_yes_no
         Return CBool(answer(e_msg))
     End Function
+    Public waiting As Boolean
     Public Sub show_wait(ByVal e_msg As String) Implements i_dialog.show_wait
+        waiting = True
     End Sub
     Public Sub close_wait() Implements i_dialog.close_wait
+        waiting = False
     End Sub
     Public Function show_choice(ByVal e_msg As String, ByVal e_choices As ArrayList) As Integer Implements i_dialog.show_choice
         Return CInt(answer(e_msg))

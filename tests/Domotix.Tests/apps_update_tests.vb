@@ -1,0 +1,62 @@
+Imports ZalviVo
+Imports ZalviVo.DomotixProperties
+
+''' <summary>
+''' The update plug-in (012 domotix_update) against the update service of the web stand-in, which
+''' offers the running version as stable and 2.10.0.1 as beta; and the updater (010) it starts.
+''' </summary>
+Public Class apps_update_tests
+
+    Private dialog As apps_dialog
+
+    Public Sub New()
+        dialog = apps_env.init("domotix_update")
+        test_env.start_web()
+        cls_binder.add_module("binder_module", GetType(cls_binder_module), New cls_binder_module, True)
+    End Sub
+
+    Private Function update_available() As Boolean
+        Return CType(apps_env.prop("domotix_update", "update_available"), cls_property_boolean).value
+    End Function
+
+    Private Sub check(ByVal e_beta As Boolean)
+        cls_binder.execute("domotix_update.enable_beta_update.set_to_" & e_beta.ToString.ToLower, Nothing, Nothing)
+        cls_binder.execute("domotix_update.check_update", Nothing, Nothing)
+    End Sub
+
+    <Fact>
+    Public Sub check_finds_the_beta_only_when_enabled_and_the_setting_is_kept()
+        check(False)
+        Threading.Thread.Sleep(2000)
+        Assert.False(update_available)
+
+        check(True)
+        Assert.True(apps_env.wait_for(AddressOf update_available))
+        Assert.Equal("2.10.0.1 (beta)", CType(apps_env.prop("domotix_update", "update_version"), cls_property_string).value)
+        Assert.Equal("Bêta : calendrier et courrier revus", CType(apps_env.prop("domotix_update", "update_description"), cls_property_string).value)
+
+        apps_env.restart("domotix_update")
+        Assert.True(CType(apps_env.prop("domotix_update", "enable_beta_update"), cls_property_boolean).value)
+        Assert.True(CType(apps_env.prop("domotix_update", "enable_stable_update"), cls_property_boolean).value)
+    End Sub
+
+    <Fact>
+    Public Sub update_downloads_and_unzips_the_version_then_starts_the_updater()
+        Dim l_folder As String = Path.Combine(Application.StartupPath, "update") & "/"
+        check(True)
+        Assert.True(apps_env.wait_for(AddressOf update_available))
+
+        cls_binder.execute("domotix_update.update", Nothing, Nothing)
+
+        Assert.False(dialog.waiting)
+        Assert.Equal("Domotix 2.10.0.1 (beta)" & vbLf, File.ReadAllText(l_folder & "files/update_note.txt"))
+        Assert.True(apps_env.wait_for(Function() File.Exists(l_folder & "update_log.txt")))
+        For Each l_process As String In Directory.GetDirectories("/proc")
+            Try
+                If File.ReadAllText(l_process & "/cmdline").Contains(l_folder.TrimEnd("/"c) & "\DomotixUpdator.exe") Then Process.GetProcessById(CInt(Path.GetFileName(l_process))).Kill()
+            Catch ex As Exception
+            End Try
+        Next
+    End Sub
+
+End Class
