@@ -135,7 +135,7 @@ Public Class cls_program
             ' is gone.
             If hook_application Then
                 cls_keyboard_remote.unhook_external_application(window_handle)
-                cls_control.action_received_handler -= "prog"
+                cls_control.remove_action_received_handler("prog")
             End If
 
             'wait some times to be sure foreground is domotix
