@@ -69,13 +69,13 @@ Public Class cls_program
 
         cls_binder.execute("navigator.hide_domotix", Nothing, Nothing)
 
-        Dim path_dir As String = path.Substring(0, path.LastIndexOf("\"))
+        Dim path_dir As String = System.IO.Path.GetDirectoryName(path)
 
         Dim proc As New Process()
         With proc.StartInfo
             .FileName = path
             .UseShellExecute = False
-            .WorkingDirectory = path.Substring(0, path.LastIndexOf("\"))
+            .WorkingDirectory = path_dir
         End With
         proc.Start()
 
@@ -125,16 +125,19 @@ Public Class cls_program
             End If
 
 
-            ' Block until no window with this title is found, meaning the program has closed.
+            ' Block until no window with this title is found, meaning the program has closed. The
+            ' handle is kept for the unhook below.
+            Dim hooked_handle As IntPtr = window_handle
             While Not window_handle.Equals(IntPtr.Zero)
                 window_handle = cls_api.FindWindow(Nothing, window_name)
                 Application.DoEvents()
+                System.Threading.Thread.Sleep(200)
             End While
 
             ' Detach in the reverse order of attaching, so no command is sent after the window
             ' is gone.
             If hook_application Then
-                cls_keyboard_remote.unhook_external_application(window_handle)
+                cls_keyboard_remote.unhook_external_application(hooked_handle)
                 cls_control.remove_action_received_handler("prog")
             End If
 
@@ -398,7 +401,7 @@ error_no_shortcut:
             With proc.StartInfo
                 .FileName = path
                 .UseShellExecute = False
-                .WorkingDirectory = path.Substring(0, path.LastIndexOf("\"))
+                .WorkingDirectory = System.IO.Path.GetDirectoryName(path)
             End With
             proc.Start()
             System.Threading.Thread.Sleep(5000)

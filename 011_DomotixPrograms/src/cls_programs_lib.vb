@@ -8,8 +8,8 @@ Public Class cls_programs_lib
 
     Private programs_directory As String
     ''' <summary>
-    ''' Keyed by program name. Hashtable.Add throws ArgumentException on a duplicate name, and
-    ''' enumeration order is not defined.
+    ''' Keyed by program name; a duplicate name replaces the former entry, and enumeration order
+    ''' is not defined.
     ''' </summary>
     Public t_programs As Hashtable
 
@@ -108,8 +108,8 @@ Public Class cls_programs_lib
             If path_file.EndsWith(".xml") Then
                 new_program = cls_program.create_program_from_xml_file(path_file)
                 new_program.fill_shortcut_list()
-                ' Two files with the same name element make Add throw and stop the load.
-                t_programs.Add(new_program.name, new_program)
+                ' Of two files with the same name element, the last one read is kept.
+                t_programs(new_program.name) = new_program
             End If
         Next
 
@@ -173,9 +173,8 @@ Public Class cls_programs_lib
 
         r_new.fill_shortcut_list()
 
-        ' The name must not already be in t_programs, or Add throws after the file has been
-        ' written.
-        t_programs.Add(r_new.name, r_new)
+        ' A program of the same name is replaced, as its file was.
+        t_programs(r_new.name) = r_new
 
         Return r_new
     End Function

@@ -54,8 +54,9 @@ Public Class programs
     Public Sub New(ByVal e_directory As String, ByVal e_pref_directory As String)
         MyBase.New("programs", e_directory, e_pref_directory)
         ' This is shared by every cls_program and is set here, once per module instance, from the
-        ' module directory with the executable name appended.
-        cls_program.DomotixProgramsWaiterPath = e_directory & "DomotixProgramsWaiter.exe"
+        ' module directory with the executable name appended, as a full path in the system's form
+        ' (the waiter finds its own files beside it).
+        cls_program.DomotixProgramsWaiterPath = IO.Path.GetFullPath(e_directory & "DomotixProgramsWaiter.exe")
     End Sub
 
 

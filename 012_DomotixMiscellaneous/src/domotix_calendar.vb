@@ -407,8 +407,9 @@ Public Class domotix_calendar
             ' appointments already over. The check runs once a minute, so an alert can come up to
             ' a minute late.
             If l_date < Date.Now Then
-                cls_binder.dialog_manager.show_info(cls_translation.get_translation(module_name, "alert_notification", l_calendar_row.cal_date.ToShortDateString, l_calendar_row.cal_heure, l_calendar_row.cal_subject))
+                ' Marked first: the next tick comes while the alert waits for the user.
                 obj_calendar.set_notified_rdv(l_calendar_row.cal_num)
+                cls_binder.dialog_manager.show_info(cls_translation.get_translation(module_name, "alert_notification", l_calendar_row.cal_date.ToShortDateString, l_calendar_row.cal_heure, l_calendar_row.cal_subject))
             End If
         Next
     End Sub

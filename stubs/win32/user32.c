@@ -1,21 +1,121 @@
 /* Stand-in for user32.dll, built into libuser32.so beside the program: there are no Windows
-   windows here, so every window lookup finds none and every window call fails as it does on
-   Windows for a missing window. Registered messages and hooks are kept as Windows keeps them. */
+   windows here. The calls on a window (find one by its title, raise it and give it the focus,
+   read which has the focus, put it inside another, move it) answer from the X display, through
+   libX11 loaded at run time, a handle being the X window id; with no display they fail as Windows
+   does for a missing window, and so do the other window calls. Registered messages and hooks are
+   kept as Windows keeps them. */
 #include <string.h>
 #include <stdlib.h>
+#include <dlfcn.h>
+
+typedef unsigned long XID;
+static void *dpy;
+static XID (*x_root)(void *);
+static int (*x_query_tree)(void *, XID, XID *, XID *, XID **, unsigned int *);
+static int (*x_fetch_name)(void *, XID, char **);
+static int (*x_free)(void *);
+static int (*x_raise)(void *, XID);
+static int (*x_set_focus)(void *, XID, int, unsigned long);
+static int (*x_get_focus)(void *, XID *, int *);
+static int (*x_reparent)(void *, XID, XID, int, int);
+static int (*x_move_resize)(void *, XID, int, int, unsigned int, unsigned int);
+static int (*x_sync)(void *, int);
+static void *(*x_error_handler)(void *);
+
+static int ignore_error(void *display, void *event) { return 0; }
+
+/* The display of $DISPLAY, opened once; 0 when there is none. */
+static int x_open(void)
+{
+    void *x11, *(*open_display)(const char *);
+    if (dpy) return 1;
+    if (!(x11 = dlopen("libX11.so.6", RTLD_LAZY))) return 0;
+    x_root = dlsym(x11, "XDefaultRootWindow"); x_query_tree = dlsym(x11, "XQueryTree");
+    x_fetch_name = dlsym(x11, "XFetchName"); x_free = dlsym(x11, "XFree"); x_raise = dlsym(x11, "XRaiseWindow");
+    x_set_focus = dlsym(x11, "XSetInputFocus"); x_get_focus = dlsym(x11, "XGetInputFocus");
+    x_reparent = dlsym(x11, "XReparentWindow"); x_move_resize = dlsym(x11, "XMoveResizeWindow");
+    x_sync = dlsym(x11, "XSync"); x_error_handler = dlsym(x11, "XSetErrorHandler");
+    open_display = dlsym(x11, "XOpenDisplay");
+    dpy = open_display(0);
+    return dpy != 0;
+}
+
+/* Waits for the display to carry out the requests; a window gone meanwhile is no error. */
+static void x_flush(void)
+{
+    void *previous = x_error_handler(ignore_error);
+    x_sync(dpy, 0);
+    x_error_handler(previous);
+}
+
+static XID find_titled(XID window, const char *title)
+{
+    XID root, parent, *children = 0, found = 0;
+    unsigned int count = 0, i;
+    char *name;
+    if (!x_query_tree(dpy, window, &root, &parent, &children, &count)) return 0;
+    for (i = 0; i < count && !found; i++) {
+        name = 0;
+        if (x_fetch_name(dpy, children[i], &name) && name) {
+            if (strcmp(name, title) == 0) found = children[i];
+            x_free(name);
+        }
+        if (!found) found = find_titled(children[i], title);
+    }
+    if (children) x_free(children);
+    return found;
+}
 
 static char *messages[0x3FFF];
 static int message_count = 0;
 static int hook_count = 0;
 
-void *FindWindowA(const char *class_name, const char *window_name) { return 0; }
+/* Only a title is looked for; a class name alone finds no window here. */
+void *FindWindowA(const char *class_name, const char *window_name)
+{
+    void *previous;
+    XID found;
+    if (!window_name || !*window_name || !x_open()) return 0;
+    previous = x_error_handler(ignore_error);
+    found = find_titled(x_root(dpy), window_name);
+    x_sync(dpy, 0);
+    x_error_handler(previous);
+    return (void *)found;
+}
 void *FindWindowW(const void *class_name, const void *window_name) { return 0; }
-void *FindWindow(const char *class_name, const char *window_name) { return 0; }
+void *FindWindow(const char *class_name, const char *window_name) { return FindWindowA(class_name, window_name); }
 int ShowWindow(void *hwnd, int cmd) { return 0; }
-int SetForegroundWindow(void *hwnd) { return 0; }
-void *GetForegroundWindow(void) { return 0; }
-void *SetParent(void *child, void *parent) { return 0; }
-int MoveWindow(void *hwnd, int x, int y, int w, int h, int repaint) { return 0; }
+int SetForegroundWindow(void *hwnd)
+{
+    if (!hwnd || !x_open()) return 0;
+    x_raise(dpy, (XID)hwnd);
+    x_set_focus(dpy, (XID)hwnd, 2, 0);
+    x_flush();
+    return 1;
+}
+void *GetForegroundWindow(void)
+{
+    XID focus = 0;
+    int revert;
+    if (!x_open()) return 0;
+    x_get_focus(dpy, &focus, &revert);
+    return focus > 1 ? (void *)focus : 0;
+}
+/* Returns the former parent (taken as the root window), as Windows does. */
+void *SetParent(void *child, void *parent)
+{
+    if (!child || !parent || !x_open()) return 0;
+    x_reparent(dpy, (XID)child, (XID)parent, 0, 0);
+    x_flush();
+    return (void *)x_root(dpy);
+}
+int MoveWindow(void *hwnd, int x, int y, int w, int h, int repaint)
+{
+    if (!hwnd || w <= 0 || h <= 0 || !x_open()) return 0;
+    x_move_resize(dpy, (XID)hwnd, x, y, w, h);
+    x_flush();
+    return 1;
+}
 long SendMessageA(void *hwnd, int msg, long wparam, long lparam) { return 0; }
 int GetWindowLongA(void *hwnd, int index) { return 0; }
 int SetWindowLongA(void *hwnd, int index, int value) { return 0; }

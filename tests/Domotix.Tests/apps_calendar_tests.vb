@@ -17,6 +17,7 @@ Public Class apps_calendar_tests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Threading.Thread.CurrentThread.CurrentCulture = culture
+        dialog.Dispose()
     End Sub
 
     Private Function int_value(ByVal e_name As String) As Integer

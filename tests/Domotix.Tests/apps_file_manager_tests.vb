@@ -5,6 +5,7 @@ Imports ZalviVo.DomotixProperties
 ''' The file manager plug-in (012 domotix_file_manager) on a folder of its own, bin/apps_fm.
 ''' </summary>
 Public Class apps_file_manager_tests
+    Implements IDisposable
 
     Private dialog As apps_dialog
     Private root As String
@@ -67,6 +68,10 @@ Public Class apps_file_manager_tests
         cls_binder.execute("domotix_file_manager.delete", root & "dest/c.txt", Nothing)
         Assert.False(File.Exists(root & "dest/c.txt"))
         Assert.DoesNotContain(dialog.shown, Function(l_msg) l_msg.StartsWith("Impossible"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        dialog.Dispose()
     End Sub
 
 End Class

@@ -5,6 +5,7 @@ Imports ZalviVo.DomotixProperties
 ''' The mail plug-in (030) against the POP3 stand-in (bin/stub_pop3.exe), serving bin/pop3_test.
 ''' </summary>
 Public Class apps_mail_tests
+    Implements IDisposable
 
     Private dialog As apps_dialog
     Private mailbox As String
@@ -111,6 +112,15 @@ Public Class apps_mail_tests
         dialog.answers.Enqueue(True)
         cls_binder.execute("mail.empty_db", Nothing, Nothing)
         Assert.Equal(0, messages.Count)
+    End Sub
+
+    ''' <summary>
+    ''' The account is dropped, so that the program started by later tests polls no mailbox.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        dialog.Dispose()
+        apps_env.restart("mail")
+        Directory.Delete(Path.Combine(Application.StartupPath, "pref/mail"), True)
     End Sub
 
 End Class

@@ -5,9 +5,17 @@ Imports ZalviVo
 ''' queued answer; what is shown is kept in shown.
 ''' </summary>
 Public Class apps_dialog
-    Implements i_dialog
+    Implements i_dialog, IDisposable
 
     Public answers As New Queue(Of Object)
+    Private previous As i_dialog = cls_binder.dialog_manager
+
+    ''' <summary>
+    ''' Gives the dialogs back to the one answering before (the main program's, once started).
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If cls_binder.dialog_manager Is Me Then cls_binder.dialog_manager = previous
+    End Sub
     Public shown As New List(Of String)
 
     Private Function answer(ByVal e_msg As String) As Object

@@ -4,8 +4,10 @@ Imports ZalviVo.DomotixProperties
 ''' <summary>
 ''' The update plug-in (012 domotix_update) against the update service of the web stand-in, which
 ''' offers the running version as stable and 2.10.0.1 as beta; and the updater (010) it starts.
+''' The update quits the program: this class runs (by its name) before any class starts it.
 ''' </summary>
-Public Class apps_update_tests
+Public Class apps_download_update_tests
+    Implements IDisposable
 
     Private dialog As apps_dialog
 
@@ -57,6 +59,10 @@ Public Class apps_update_tests
             Catch ex As Exception
             End Try
         Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        dialog.Dispose()
     End Sub
 
 End Class
