@@ -88,7 +88,7 @@ Public Class domotix_calendar
         current_month_name.value = MonthName(current_month.value)
 
         'ici, on connait le mois courant. On recupere donc le premier jour du mois
-        Dim l_day As Date = Convert.ToDateTime("01/" & current_month.value & "/" & current_year.value)
+        Dim l_day As New Date(current_year.value, current_month.value, 1)
 
         'on remonte à lundi 
         If l_day.DayOfWeek = DayOfWeek.Sunday Then
@@ -229,6 +229,7 @@ Public Class domotix_calendar
         l_calendar_row.cal_category = "misc"
 
         obj_calendar.tbl_calendar.Rows.Add(l_calendar_row)
+        obj_calendar.save()
         set_current_rdv(l_calendar_row)
         ' The shown count is always the number of rdv for today, not for the date just added.
         current_day_rdv_count.value = obj_calendar.get_date_rdv_count(Date.Now.Date)
@@ -406,8 +407,9 @@ Public Class domotix_calendar
             ' appointments already over. The check runs once a minute, so an alert can come up to
             ' a minute late.
             If l_date < Date.Now Then
-                cls_binder.dialog_manager.show_info(cls_translation.get_translation(module_name, "alert_notification", l_calendar_row.cal_date.ToShortDateString, l_calendar_row.cal_heure, l_calendar_row.cal_subject))
+                ' Marked first: the next tick comes while the alert waits for the user.
                 obj_calendar.set_notified_rdv(l_calendar_row.cal_num)
+                cls_binder.dialog_manager.show_info(cls_translation.get_translation(module_name, "alert_notification", l_calendar_row.cal_date.ToShortDateString, l_calendar_row.cal_heure, l_calendar_row.cal_subject))
             End If
         Next
     End Sub
