@@ -80,7 +80,11 @@ Public Class cdaudio
 
                 If IO.Directory.Exists(music_repository) Then
                     Dim filename As String
-                    For Each filename In IO.Directory.GetFiles(music_repository, "*.cda")
+                    ' Listed in track order, as the drive lists them, so that the CDDB titles land on
+                    ' their tracks.
+                    Dim l_files As String() = IO.Directory.GetFiles(music_repository, "*.cda")
+                    Array.Sort(l_files)
+                    For Each filename In l_files
                         ' Turns "D:\Track01.cda" into "Track01". Replace is case-sensitive, so a
                         ' name ending in ".CDA" keeps its extension.
                         Dim file_title As String = filename.Substring(filename.LastIndexOf("\") + 1)
@@ -155,9 +159,9 @@ Public Class cdaudio
             current_author.value = obj_cddb.cdEntry.Artist
 
             ' On va renseigner la liste avec les infos fournies par cddb
-            For t_track_cpt = 0 To obj_cddb.cdEntry.NumberOfTracks
+            For t_track_cpt = 0 To obj_cddb.cdEntry.NumberOfTracks - 1
                 ' On récupere l'item en cours
-                p_list_item_datas = list_tracks.value.get_item(t_track_cpt)
+                p_list_item_datas = list_tracks.value.item(t_track_cpt)
                 If Not IsNothing(p_list_item_datas) Then
                     ' On set le nom de la track
                     p_list_item_datas.t_info("list_item_name") = obj_cddb.cdEntry.Tracks(t_track_cpt).Title
@@ -191,8 +195,26 @@ Public Class cdaudio
         list_tracks.select_previous(Nothing, Nothing)
         play(Nothing, Nothing)
     End Sub
+    ''' <summary>
+    ''' Plays the selected track; on the track that was paused, playing goes on from there.
+    ''' </summary>
+    Public Overrides Sub play(ByVal e_param, ByVal e_param2)
+        Dim l_track As cls_listview_data = list_tracks.value.get_current_item()
+        If IsNothing(l_track) Then Exit Sub
+        If is_pause.value AndAlso last_played_index = list_tracks.value.selected_index Then
+            audio_player.pause()
+            Exit Sub
+        End If
+        MyBase.play(e_param, e_param2)
+        If Not audio_player.play(l_track.t_info("list_item_path").ToString) Then Exit Sub
+        last_played_index = list_tracks.value.selected_index
+        current_title.value = l_track.t_info("list_item_name").ToString
+        cls_current_playing.set_current_source(Me)
+        raise_event("cd_audio_start", current_title.value)
+    End Sub
     Public Overrides Sub [stop](ByVal e_param, ByVal e_param2)
         audio_player.stop()
+
         raise_event("cd_audio_stop", "")
     End Sub
     Public Overrides Sub pause(ByVal e_param, ByVal e_param2)
@@ -214,7 +236,7 @@ Public Class cdaudio
         ' one of the three flags True.
         If Not IsNothing(is_pause) Then
             Select Case e_state
-                Case WellaVik.cls_audio_player.enum_play_state.UNDEFINED
+                Case WellaVik.cls_audio_player.enum_play_state.unknown
                     ' On ne sait pas qui fait quoi, donc on change rien!
                 Case WellaVik.cls_audio_player.enum_play_state.Stopped
                     is_pause.value = False
@@ -224,7 +246,7 @@ Public Class cdaudio
                     is_pause.value = False
                     is_playing.value = True
                     is_stop.value = False
-                Case WellaVik.cls_audio_player.enum_play_state.Paused
+                Case WellaVik.cls_audio_player.enum_play_state.pause
                     is_pause.value = True
                     is_playing.value = False
                     is_stop.value = False
@@ -272,12 +294,16 @@ Public Class cdaudio
     End Sub
 
     Private Sub cd_audio_inserted_evt_value_has_changed() Handles cd_audio_inserted.evt_value_has_changed
-        ' On removal, playback stops and album, author, cover and title are cleared.
+        ' On removal, playback stops, the tracks go and album, author, cover and title are cleared.
         If cd_audio_inserted.value Then
             update_cd_audio_tracks(Nothing, Nothing)
         Else
             [stop](Nothing, Nothing)
+            list_tracks.clear()
+
+            list_tracks.update_your_target()
             current_album.value = ""
+
             current_author.value = ""
             current_cover.value = Nothing
             current_title.value = ""

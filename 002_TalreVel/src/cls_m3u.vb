@@ -21,7 +21,11 @@ Public Class cls_m3u
                     ElseIf s.Chars(0) = "\" Then
                         ' A path starting at the root, with no drive, is put on drive c:.
                         ret.Add("c:" & s)
+                    ElseIf s.Chars(0) = "/" Then
+                        ' A full path where the file system's root is "/".
+                        ret.Add(s)
                     Else
+
                         'C'est un chemin relatif
                         ret.Add(d & "\" & s)
                     End If

@@ -120,7 +120,7 @@ Public Class cls_rip_cd
 
         l_album_path = cls_binder.dialog_manager.show_directory_selector(cls_translation.get_translation("music", "destination_folder"))
 
-        If IsNothing(l_album_path) OrElse l_album_path = "nothing" Then
+        If IsNothing(l_album_path) OrElse l_album_path = "" Then
 
             cls_binder.dialog_manager.show_info(cls_translation.get_translation("music", "error_destination_directory_required"))
             Exit Sub

@@ -141,9 +141,7 @@ Public Class music
 
         'on verifie que l'objet existe afin d'éviter d'alourdir la liste
         If System.IO.File.Exists(l_path) = True Then
-            ' The existence check uses the path without the "disk\" prefix, but the playlist
-            ' receives the string as it came in, prefix included.
-            obj_playlist.add_item_in_playlist(e_param.ToString)
+            obj_playlist.add_item_in_playlist(l_path)
         End If
 
         If System.IO.Directory.Exists(l_path) Then
@@ -292,9 +290,55 @@ Public Class music
         music_explorer.update_your_target()
     End Sub
 
+    ''' <summary>
+    ''' The player's transport, then the music folders, the playlist (with its list commands),
+    ''' seeking and the random switch.
+    ''' </summary>
+    Public Overrides Sub declare_methods(ByRef e_methods As DomotixMethods.col_methods)
+        MyBase.declare_methods(e_methods)
+        e_methods.add("set_directories", AddressOf set_directories, "Choisir les dossiers de musique", "Aucun")
+        e_methods.add("check_directories_exist", AddressOf check_directories_exist, "Demander les dossiers s'il n'y en a pas", "Aucun")
+        e_methods.add("reinit_db", AddressOf reinit_db, "Réindexer la musique", "Aucun")
+        e_methods.add("add_item_in_playlist", AddressOf add_item_in_playlist, "Ajouter un fichier ou un dossier à la playlist", "Chemin")
+        e_methods.add("add_folder_in_playlist", AddressOf add_folder_in_playlist, "Remplacer la playlist par un dossier", "Chemin")
+        e_methods.add("set_current_progress", AddressOf set_current_progress, "Avancer jusqu'a", "Pourcentage")
+        e_methods.add("small_forward", AddressOf small_forward, "Avancer de 5 secondes", "Aucun")
+        e_methods.add("big_forward", AddressOf big_forward, "Avancer de 20 secondes", "Aucun")
+        e_methods.add("small_backward", AddressOf small_backward, "Reculer de 5 secondes", "Aucun")
+        e_methods.add("big_backward", AddressOf big_backward, "Reculer de 20 secondes", "Aucun")
+        e_methods.add("clear_playlist", AddressOf obj_playlist.clear_playlist, "Vider la playlist", "Aucun")
+        e_methods.add("delete_current_item", AddressOf obj_playlist.delete_current_item, "Retirer le morceau choisi de la playlist", "Aucun")
+        e_methods.add("save_playlist_to_m3u", AddressOf obj_playlist.save_playlist_to_m3u, "Enregistrer la playlist", "Aucun")
+        e_methods.add("generate_playlist", AddressOf obj_playlist.generate_playlist, "Générer une playlist", "Aucun")
+        e_methods.add("create_from_folder", AddressOf obj_playlist.create_from_folder, "Créer la playlist d'un dossier", "Chemin")
+        e_methods.add("create_playlist_from_directory", AddressOf obj_playlist.create_playlist_from_directory, "Ajouter un dossier et ses sous-dossiers", "Chemin")
+        obj_playlist.list_playlist.declare_methods(e_methods)
+        is_random.declare_methods(e_methods)
+    End Sub
+
+    ''' <summary>
+    ''' Plays the selected song of the playlist, shows its tags and hands the player to
+    ''' current_playing.
+    ''' </summary>
+    Public Overrides Sub play(ByVal e_param As Object, ByVal e_param2 As Object)
+        Dim l_item As DomotixProperties.cls_listview_data = obj_playlist.list_playlist.value.get_current_item()
+        If IsNothing(l_item) Then Exit Sub
+        MyBase.play(e_param, e_param2)
+        current_mp3 = New cls_mp3tag
+        current_mp3.init(audio_player, l_item.t_info("list_item_path").ToString)
+        If Not audio_player.play(current_mp3.path) Then Exit Sub
+        current_title.value = current_mp3.title
+        current_author.value = current_mp3.artist
+        current_album.value = current_mp3.album
+        current_song_genre.value = current_mp3.genre
+        cls_current_playing.set_current_source(Me)
+        raise_event("music_start", current_mp3.path)
+    End Sub
+
     Public Overrides Sub pause(ByVal e_param As Object, ByVal e_param2 As Object)
         audio_player.pause()
     End Sub
+
 
     Public Overrides Sub [stop](ByVal e_param As Object, ByVal e_param2 As Object)
         audio_player.stop()
@@ -322,11 +366,11 @@ Public Class music
         'poutre permettant de changer l'état des properties
         If IsNothing(is_pause) = False Then
             Select Case e_state
-                Case WellaVik.cls_audio_player.enum_play_state.stop
+                Case WellaVik.cls_audio_player.enum_play_state.stopped
                     is_pause.value = False
                     is_playing.value = False
                     is_stop.value = True
-                Case WellaVik.cls_audio_player.enum_play_state.play
+                Case WellaVik.cls_audio_player.enum_play_state.playing
                     is_pause.value = False
                     is_playing.value = True
                     is_stop.value = False
@@ -334,7 +378,7 @@ Public Class music
                     is_pause.value = True
                     is_playing.value = False
                     is_stop.value = False
-                Case WellaVik.cls_audio_player.enum_play_state.no_audio_file_available
+                Case WellaVik.cls_audio_player.enum_play_state.unknown
             End Select
         End If
     End Sub
@@ -399,7 +443,7 @@ Public Class music
     Public Overrides Sub Dispose()
         audio_lib.Dispose()
         obj_playlist.Dispose()
-        audio_lib.Dispose()
+        audio_player.Dispose()
         MyBase.Dispose()
     End Sub
 

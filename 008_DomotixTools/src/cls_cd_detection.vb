@@ -30,7 +30,8 @@ Public Class cls_cd_detection
         Dim l_letter As String = cls_cd_drive.cd_drive_letter
         If l_letter = ":\" Then Return False
         Try
-            Return New DriveInfo(l_letter).IsReady
+            ' A disc is in when the drive's root lists something; the stand-in drive is a folder.
+            Return Directory.Exists(l_letter) AndAlso Directory.GetFileSystemEntries(l_letter).Length > 0
         Catch ex As Exception
             Return False
         End Try

@@ -152,7 +152,34 @@ Public Class webradio : Inherits cls_module_player
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' Plays a station by its address. A station of the library shows its name (as the album) and
+    ''' its logo; the stream's metadata then gives the artist and the title.
+    ''' </summary>
+    Private Sub play_url(ByVal e_param As Object, ByVal e_param2 As Object)
+        If IsNothing(e_param) OrElse e_param.ToString = "" Then Exit Sub
+        Dim l_url As String = e_param.ToString
+        MyBase.play(e_param, e_param2)
+        current_author.value = ""
+        current_title.value = ""
+        current_album.value = ""
+        current_cover.value = Nothing
+        Try
+            Dim l_radio As cls_radio = Me.radio_lib.get_obj_radio(l_url)
+            current_album.value = l_radio.name
+            current_cover.value = l_radio.image
+        Catch ex As Exception
+            ' an address that is not in the library (a search result) plays without a name
+        End Try
+        If Not audio_player.play(l_url) Then Exit Sub
+        Me.is_pause.value = False
+        Me.is_stop.value = False
+        Me.is_playing.value = True
+        cls_current_playing.set_current_source(Me)
+    End Sub
+
     Private Sub delete_radio(ByVal e_param As Object, ByVal e_param2 As Object)
+
         ' Non-numeric input is ignored silently; deletion only happens after a yes answer.
         If Not IsNumeric(e_param) Then Exit Sub
 
@@ -304,8 +331,8 @@ Public Class webradio : Inherits cls_module_player
             Exit Sub
 
         ' The logo is named after the radio number: radio 7 gives "logo\7.jpg" under
-        ' module_directory.
-        Dim dest As String = Me.module_directory & "logo\" & radio_to_edit.value("list_item_num").ToString() & ".jpg"
+        ' pref_directory, where the library reads it.
+        Dim dest As String = Me.pref_directory & "logo\" & radio_to_edit.value("list_item_num").ToString() & ".jpg"
 
         Try
             ' Overwrite is allowed, so a new logo replaces the old one; a failed copy is only
@@ -333,7 +360,10 @@ Public Class webradio : Inherits cls_module_player
         Try
             ' Any existing file is deleted before saving the new image.
             If System.IO.File.Exists(dest) Then System.IO.File.Delete(dest)
-            img.Save(dest)
+            ' Written through a file stream, which takes the program's own paths.
+            Using l_file As New System.IO.FileStream(dest, System.IO.FileMode.Create)
+                img.Save(l_file, Drawing.Imaging.ImageFormat.Jpeg)
+            End Using
         Catch ex As Exception
             cls_log.log(cls_log.enum_log_criticity.error, "Impossible de copier l'image pour la radio: " & ex.Message)
         End Try

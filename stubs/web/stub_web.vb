@@ -36,7 +36,12 @@ Module stub_web
                 Else
                     l_response = l_site.answer(l_request)
                 End If
-                Console.WriteLine(l_request.method & " " & l_request.url.ToString & " -> " & l_response.status)
+                ' The log line is lost once the console that started this stand-in is gone.
+                Try
+                    Console.WriteLine(l_request.method & " " & l_request.url.ToString & " -> " & l_response.status)
+                Catch ex As IOException
+                End Try
+
             Catch ex As Exception
                 l_response = New cls_response(500, "text/plain", ex.Message)
             End Try
@@ -109,6 +114,10 @@ Public Class cls_response
     Public status As Integer
     Public content_type As String
     Public body As Byte()
+    ''' <summary>
+    ''' Other headers of the reply (the icy- headers of a radio stream).
+    ''' </summary>
+    Public headers As New Dictionary(Of String, String)
 
     Public Sub New(ByVal e_status As Integer, ByVal e_content_type As String, ByVal e_body As Byte())
         status = e_status
@@ -122,7 +131,12 @@ Public Class cls_response
 
     Public Sub write(ByVal e_stream As Stream)
         Dim l_head As String = "HTTP/1.1 " & status & " " & If(status = 200, "OK", "Error") & vbCrLf & _
-            "Content-Type: " & content_type & vbCrLf & "Content-Length: " & body.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf
+            "Content-Type: " & content_type & vbCrLf & "Content-Length: " & body.Length & vbCrLf & "Connection: close" & vbCrLf
+        For Each l_header As KeyValuePair(Of String, String) In headers
+            l_head &= l_header.Key & ": " & l_header.Value & vbCrLf
+        Next
+        l_head &= vbCrLf
+
         Dim l_bytes As Byte() = Encoding.ASCII.GetBytes(l_head)
         e_stream.Write(l_bytes, 0, l_bytes.Length)
         e_stream.Write(body, 0, body.Length)

@@ -1,0 +1,158 @@
+Imports ZalviVo
+Imports ZalviVo.DomotixProperties
+
+''' <summary>
+''' What the music, CD and web radio tests share: the plug-ins loaded as the program loads them,
+''' a dialog that gives the test's answers in order, small tagged MP3 files, and waits.
+''' </summary>
+Public Class music_test_env
+    Public Shared dialog As New music_dialog
+
+    ''' <summary>
+    ''' Discovers the plug-ins; the first time, the modules' preferences start empty.
+    ''' </summary>
+    Public Shared Sub init()
+        test_env.init()
+        cls_binder.dialog_manager = dialog
+        If cls_binder.h_modules.does_module_exist("music") Then Exit Sub
+        If Not cls_binder.h_modules.does_module_exist("current_playing") Then cls_binder.add_module("current_playing", GetType(cls_current_playing), New cls_current_playing, True)
+        For Each l_module As String In New String() {"music", "cdaudio", "webradio"}
+            If Directory.Exists(Application.StartupPath & "\pref\" & l_module) Then Directory.Delete(Application.StartupPath & "\pref\" & l_module, True)
+        Next
+        cls_binder.discover_modules(Application.StartupPath & "\plugins")
+    End Sub
+
+    Public Shared Function prop(ByVal e_module As String, ByVal e_name As String) As Object
+        Return cls_binder.get_property(e_module, e_name)
+    End Function
+
+    Public Shared Function text(ByVal e_module As String, ByVal e_name As String) As String
+        Return CType(prop(e_module, e_name), cls_property_string).value
+    End Function
+
+    Public Shared Function flag(ByVal e_module As String, ByVal e_name As String) As Boolean
+        Return CType(prop(e_module, e_name), cls_property_boolean).value
+    End Function
+
+    Public Shared Function list(ByVal e_module As String, ByVal e_name As String) As List(Of String)
+        Dim l_values As New List(Of String)
+        For Each l_item As cls_listview_data In CType(prop(e_module, e_name), cls_property_list).value
+            l_values.Add(l_item.t_info(If(l_item.t_info.ContainsKey("list_item_title"), "list_item_title", "list_item_name")).ToString)
+        Next
+        Return l_values
+    End Function
+
+    Public Shared Function texts(ByVal e_items As col_explorer_item) As List(Of String)
+        Dim l_texts As New List(Of String)
+        For Each l_item As cls_explorer_item In e_items
+            l_texts.Add(l_item.text)
+        Next
+        l_texts.Sort()
+        Return l_texts
+    End Function
+
+    Public Shared Function wait_for(ByVal e_condition As Func(Of Boolean), Optional ByVal e_seconds As Integer = 10) As Boolean
+        Dim l_end As Date = Now.AddSeconds(e_seconds)
+        While Not e_condition()
+            If Now > l_end Then Return False
+            Threading.Thread.Sleep(100)
+            Application.DoEvents()
+        End While
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' An MP3 file with an ID3v2.3 tag and e_seconds of 128 kb/s frames.
+    ''' </summary>
+    Public Shared Sub write_mp3(ByVal e_path As String, ByVal e_title As String, ByVal e_artist As String, ByVal e_album As String, ByVal e_genre As String, ByVal e_seconds As Integer)
+        Dim l_frames As New MemoryStream
+        For Each l_frame As String() In New String()() {New String() {"TIT2", e_title}, New String() {"TPE1", e_artist}, New String() {"TALB", e_album}, New String() {"TCON", e_genre}}
+            Dim l_text As Byte() = System.Text.Encoding.GetEncoding(28591).GetBytes(l_frame(1))
+            l_frames.Write(System.Text.Encoding.ASCII.GetBytes(l_frame(0)), 0, 4)
+            l_frames.Write(New Byte() {0, 0, 0, CByte(l_text.Length + 1), 0, 0, 0}, 0, 7)
+            l_frames.Write(l_text, 0, l_text.Length)
+        Next
+        Using l_file As New FileStream(e_path, FileMode.Create)
+            l_file.Write(New Byte() {AscW("I"c), AscW("D"c), AscW("3"c), 3, 0, 0, 0, 0, CByte(l_frames.Length \ 128), CByte(l_frames.Length Mod 128)}, 0, 10)
+            l_frames.WriteTo(l_file)
+            l_file.Write(New Byte() {&HFF, &HFB, &H90, 0}, 0, 4)
+            l_file.Write(New Byte(e_seconds * 16000 - 5) {}, 0, e_seconds * 16000 - 4)
+        End Using
+    End Sub
+End Class
+
+''' <summary>
+''' Gives the answers the test queued, in order, whichever dialog asks; with none left, the
+''' cancelled answer. What it was told is kept in infos.
+''' </summary>
+Public Class music_dialog
+    Implements i_dialog
+
+    Public answers As New Queue(Of Object)
+    Public infos As New List(Of String)
+
+    Public Sub answer_with(ByVal ParamArray e_answers As Object())
+        answers.Clear()
+        For Each l_answer As Object In e_answers
+            answers.Enqueue(l_answer)
+        Next
+    End Sub
+
+    Private Function next_answer(ByVal e_cancelled As Object) As Object
+        SyncLock answers
+            If answers.Count = 0 Then Return e_cancelled
+            Return answers.Dequeue
+        End SyncLock
+    End Function
+
+    Public Function show_yes_no(ByVal e_msg As String) As Boolean Implements i_dialog.show_yes_no
+        Return CBool(next_answer(False))
+    End Function
+    Public Function show_choice(ByVal e_msg As String, ByVal e_choices As ArrayList) As Integer Implements i_dialog.show_choice
+        Return CInt(next_answer(-1))
+    End Function
+    Public Function show_keyboard(ByVal e_msg As String, ByVal e_default_value As String) As String Implements i_dialog.show_keyboard
+        Return CStr(next_answer(""))
+    End Function
+    Public Function show_directory_selector(ByVal e_msg As String) As String Implements i_dialog.show_directory_selector
+        Return CStr(next_answer(""))
+    End Function
+    Public Function show_selector(ByVal e_msg As String, ByVal e_choices As ArrayList, Optional ByVal e_selected_items As ArrayList = Nothing) As ArrayList Implements i_dialog.show_selector
+        Return CType(next_answer(Nothing), ArrayList)
+    End Function
+    Public Function show_image_selector(ByVal e_msg As String) As String Implements i_dialog.show_image_selector
+        Return CStr(next_answer(""))
+    End Function
+    Public Function show_image_searcher(ByVal e_msg As String, ByVal e_keyword As String) As Drawing.Image Implements i_dialog.show_image_searcher
+        Return CType(next_answer(Nothing), Drawing.Image)
+    End Function
+    Public Sub show_info(ByVal e_msg As String) Implements i_dialog.show_info
+        infos.Add(e_msg)
+    End Sub
+    Public Sub show_wait(ByVal e_msg As String) Implements i_dialog.show_wait
+    End Sub
+    Public Sub close_wait() Implements i_dialog.close_wait
+    End Sub
+    Public Sub show_alert(ByVal e_img As Drawing.Image, ByVal e_msg As String, ByVal e_delay As Integer) Implements i_dialog.show_alert
+    End Sub
+    Public Sub show_sound() Implements i_dialog.show_sound
+    End Sub
+    Public Function show_numeric(ByVal e_msg As String, ByVal e_min As Integer, ByVal e_max As Integer, ByVal e_default_value As Integer, ByVal e_unity As String, ByVal e_step As Integer) As Integer Implements i_dialog.show_numeric
+        Return e_default_value
+    End Function
+    Public Function show_date(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_date
+        Return e_default_value
+    End Function
+    Public Function show_hour(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_hour
+        Return e_default_value
+    End Function
+    Public Function show_file_selector(ByVal e_msg As String) As String Implements i_dialog.show_file_selector
+        Return ""
+    End Function
+    Public Function show_shortcut(ByVal e_msg As String, ByVal e_default_shortcut As String) As String Implements i_dialog.show_shortcut
+        Return e_default_shortcut
+    End Function
+    Public Function show_sorter(ByVal e_msg As String, ByVal e_values As ArrayList) As ArrayList Implements i_dialog.show_sorter
+        Return e_values
+    End Function
+End Class
