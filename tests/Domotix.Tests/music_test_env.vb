@@ -2,24 +2,46 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' What the music, CD and web radio tests share: the plug-ins loaded as the program loads them,
-''' a dialog that gives the test's answers in order, small tagged MP3 files, and waits.
+''' The music, CD and web radio tests run with the program started (it discovers the plug-ins)
+''' and, while each test runs, a dialog that gives the test's answers.
+''' </summary>
+Public MustInherit Class music_test_base
+    Implements IDisposable
+    Protected dialog As music_dialog = music_test_env.dialog
+    Private program_dialog As i_dialog
+
+    Public Sub New()
+        music_test_env.init()
+        program_dialog = cls_binder.dialog_manager
+        cls_binder.dialog_manager = dialog
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        cls_binder.dialog_manager = program_dialog
+    End Sub
+End Class
+
+''' <summary>
+''' What the music, CD and web radio tests share: the program started, small tagged MP3 files, and
+''' reading the modules' properties.
 ''' </summary>
 Public Class music_test_env
     Public Shared dialog As New music_dialog
+    Private Shared is_ready As Boolean
 
     ''' <summary>
-    ''' Discovers the plug-ins; the first time, the modules' preferences start empty.
+    ''' The first time, the modules' preferences start empty, before the program starts.
     ''' </summary>
     Public Shared Sub init()
-        test_env.init()
-        cls_binder.dialog_manager = dialog
-        If cls_binder.h_modules.does_module_exist("music") Then Exit Sub
-        If Not cls_binder.h_modules.does_module_exist("current_playing") Then cls_binder.add_module("current_playing", GetType(cls_current_playing), New cls_current_playing, True)
-        For Each l_module As String In New String() {"music", "cdaudio", "webradio"}
-            If Directory.Exists(Application.StartupPath & "\pref\" & l_module) Then Directory.Delete(Application.StartupPath & "\pref\" & l_module, True)
-        Next
-        cls_binder.discover_modules(Application.StartupPath & "\plugins")
+        If Not is_ready Then
+            For Each l_module As String In New String() {"music", "cdaudio", "webradio"}
+                Dim l_pref As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "pref", l_module)
+                If Directory.Exists(l_pref) Then Directory.Delete(l_pref, True)
+            Next
+            is_ready = True
+        End If
+        test_env.start_program()
+        test_env.start_web()
     End Sub
 
     Public Shared Function prop(ByVal e_module As String, ByVal e_name As String) As Object
@@ -49,16 +71,6 @@ Public Class music_test_env
         Next
         l_texts.Sort()
         Return l_texts
-    End Function
-
-    Public Shared Function wait_for(ByVal e_condition As Func(Of Boolean), Optional ByVal e_seconds As Integer = 10) As Boolean
-        Dim l_end As Date = Now.AddSeconds(e_seconds)
-        While Not e_condition()
-            If Now > l_end Then Return False
-            Threading.Thread.Sleep(100)
-            Application.DoEvents()
-        End While
-        Return True
     End Function
 
     ''' <summary>

@@ -5,14 +5,13 @@ Imports ZalviVo.DomotixProperties
 ''' The music plug-in (002 module music, 019 player): music folders, browsing, playing, playlists.
 ''' </summary>
 Public Class music_tests
+    Inherits music_test_base
     Private Shared folder As String
-    Private dialog As music_dialog = music_test_env.dialog
 
     ''' <summary>
     ''' Once: a music folder of three songs is chosen in the first slot, and indexed.
     ''' </summary>
     Public Sub New()
-        music_test_env.init()
         If Not IsNothing(folder) Then Exit Sub
         folder = test_env.new_temp_dir
         Directory.CreateDirectory(Path.Combine(folder, "rock"))
@@ -21,7 +20,7 @@ Public Class music_tests
         music_test_env.write_mp3(Path.Combine(folder, "rock", "c.mp3"), "Amplified", "The Loud Ones", "Loud", "(17)", 3)
         dialog.answer_with(0, folder, -1)
         cls_binder.execute("music.set_directories", Nothing, Nothing)
-        Assert.True(music_test_env.wait_for(Function() explorer.get_folder_list("artist").Count = 3))
+        Assert.True(test_env.wait_for(Function() explorer.get_folder_list("artist").Count = 3))
     End Sub
 
     Private Shared Function explorer() As i_explorer
@@ -41,8 +40,8 @@ Public Class music_tests
         dialog.answer_with("RAIN")
         Assert.Equal({"Slow Rain"}, music_test_env.texts(explorer.get_file_list("search")))
 
-        music_test_env.write_mp3(Path.Combine(folder, "rock", "d.mp3"), "Last Train", "Blue Quartet", "Blue Nights", "Jazz", 3)
-        Assert.True(music_test_env.wait_for(Function() explorer.get_file_list("artist\Blue Quartet").Count = 2))
+        music_test_env.write_mp3(Path.Combine(folder, "rock", "d.mp3"), "Last Call", "Blue Quartet", "Blue Nights", "Jazz", 3)
+        Assert.True(test_env.wait_for(Function() explorer.get_file_list("artist\Blue Quartet").Count = 2))
     End Sub
 
     <Fact>
@@ -55,19 +54,19 @@ Public Class music_tests
         Assert.Equal("Night Walk", music_test_env.text("music", "current_title"))
         Assert.Equal("Blue Quartet", music_test_env.text("current_playing", "artist"))
         Assert.True(music_test_env.flag("music", "is_playing"))
-        Assert.True(music_test_env.wait_for(Function() music_test_env.text("current_playing", "total_time") = "00:03"))
+        Assert.True(test_env.wait_for(Function() music_test_env.text("current_playing", "total_time") = "00:03"))
 
         cls_binder.execute("music.pause", Nothing, Nothing)
         Assert.True(music_test_env.flag("current_playing", "is_paused"))
         cls_binder.execute("music.set_current_progress", 50, Nothing)
         cls_binder.execute("music.pause", Nothing, Nothing)
-        Assert.True(music_test_env.wait_for(Function() music_test_env.text("music", "elapsed_time") = "00:01" AndAlso music_test_env.text("music", "remaining_time") = "00:01"))
+        Assert.True(test_env.wait_for(Function() music_test_env.text("music", "elapsed_time") = "00:01" AndAlso music_test_env.text("music", "remaining_time") = "00:01"))
 
         cls_binder.execute("music.next", Nothing, Nothing)
         Assert.Equal("Slow Rain", music_test_env.text("current_playing", "title"))
         cls_binder.execute("music.previous", Nothing, Nothing)
         Assert.Equal("Night Walk", music_test_env.text("music", "current_title"))
-        Assert.True(music_test_env.wait_for(Function() music_test_env.text("music", "current_title") = "Slow Rain", 6))
+        Assert.True(test_env.wait_for(Function() music_test_env.text("music", "current_title") = "Slow Rain", 6))
 
         cls_binder.execute("music.stop", Nothing, Nothing)
         Assert.True(music_test_env.flag("current_playing", "is_stopped"))
@@ -122,11 +121,9 @@ End Class
 ''' web stand-in: a disc inserted and removed, played, ripped.
 ''' </summary>
 Public Class cdaudio_tests
-    Private dialog As music_dialog = music_test_env.dialog
+    Inherits music_test_base
 
     Public Sub New()
-        music_test_env.init()
-        test_env.start_web()
         If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("TEMP")) Then Environment.SetEnvironmentVariable("TEMP", Path.GetTempPath)
     End Sub
 
@@ -137,7 +134,7 @@ Public Class cdaudio_tests
     Private Shared Sub insert_disc()
         Assert.NotNull(cls_binder.h_modules.get_item_by_name("cdaudio").objet)
         drive("insert """ & Path.Combine(Application.StartupPath, "web_data", "freedb", "misc", "05001e03") & """")
-        Assert.True(music_test_env.wait_for(Function() music_test_env.flag("cdaudio", "cd_audio_inserted") AndAlso music_test_env.list("cdaudio", "list_tracks").Contains("Closing in E"), 15))
+        Assert.True(test_env.wait_for(Function() music_test_env.flag("cdaudio", "cd_audio_inserted") AndAlso music_test_env.list("cdaudio", "list_tracks").Contains("Closing in E"), 15))
     End Sub
 
     <Fact>
@@ -150,7 +147,7 @@ Public Class cdaudio_tests
         Assert.Equal("The Test Tones", music_test_env.text("cdaudio", "current_author"))
 
         drive("eject")
-        Assert.True(music_test_env.wait_for(Function() Not music_test_env.flag("cdaudio", "cd_audio_inserted") AndAlso l_tracks.value.Count = 0, 15))
+        Assert.True(test_env.wait_for(Function() Not music_test_env.flag("cdaudio", "cd_audio_inserted") AndAlso l_tracks.value.Count = 0, 15))
     End Sub
 
     <Fact>
@@ -159,14 +156,14 @@ Public Class cdaudio_tests
         CType(music_test_env.prop("cdaudio", "list_tracks"), cls_property_list).value.selected_index = 0
         cls_binder.execute("cdaudio.play", Nothing, Nothing)
         Assert.Equal("Opening in A", music_test_env.text("current_playing", "title"))
-        Assert.True(music_test_env.wait_for(Function() music_test_env.text("cdaudio", "total_time") = "00:08"))
+        Assert.True(test_env.wait_for(Function() music_test_env.text("cdaudio", "total_time") = "00:08"))
 
         cls_binder.execute("cdaudio.pause", Nothing, Nothing)
         Assert.True(music_test_env.flag("cdaudio", "is_pause"))
         cls_binder.execute("cdaudio.set_current_progress", 50, Nothing)
         cls_binder.execute("cdaudio.play", Nothing, Nothing)
         Assert.True(music_test_env.flag("cdaudio", "is_playing"))
-        Assert.True(music_test_env.wait_for(Function() music_test_env.text("cdaudio", "elapsed_time") = "00:04"))
+        Assert.True(test_env.wait_for(Function() music_test_env.text("cdaudio", "elapsed_time") = "00:04"))
 
         cls_binder.execute("cdaudio.next", Nothing, Nothing)
         Assert.Equal("Middle in C", music_test_env.text("cdaudio", "current_title"))

@@ -6,13 +6,11 @@ Imports ZalviVo.DomotixProperties
 ''' logos, streams with their metadata, the station directory and the image search.
 ''' </summary>
 Public Class webradio_tests
-    Private dialog As music_dialog = music_test_env.dialog
+    Inherits music_test_base
 
     Public Sub New()
-        music_test_env.init()
-        test_env.start_web()
         Assert.NotNull(cls_binder.h_modules.get_item_by_name("webradio").objet)
-        Assert.True(music_test_env.wait_for(Function() Not music_test_env.flag("webradio", "is_loading_list") AndAlso library.root_folders.Count > 1))
+        Assert.True(test_env.wait_for(Function() Not music_test_env.flag("webradio", "is_loading_list") AndAlso library.root_folders.Count > 1))
     End Sub
 
     Private Shared Function library() As i_explorer
