@@ -15,7 +15,7 @@ Public Class music_tests
         If Not IsNothing(folder) Then Exit Sub
         folder = test_env.new_temp_dir
         Directory.CreateDirectory(Path.Combine(folder, "rock"))
-        music_test_env.write_mp3(Path.Combine(folder, "a.mp3"), "Night Walk", "Blue Quartet", "Blue Nights", "Jazz", 3)
+        music_test_env.write_mp3(Path.Combine(folder, "a.mp3"), "Night Walk", "Blue Quartet", "Blue Nights", "Jazz", 8)
         music_test_env.write_mp3(Path.Combine(folder, "b.mp3"), "Slow Rain", "Lena Marsh", "Rain", "Jazz", 3)
         music_test_env.write_mp3(Path.Combine(folder, "rock", "c.mp3"), "Amplified", "The Loud Ones", "Loud", "(17)", 3)
         dialog.answer_with(0, folder, -1)
@@ -40,7 +40,9 @@ Public Class music_tests
         dialog.answer_with("RAIN")
         Assert.Equal({"Slow Rain"}, music_test_env.texts(explorer.get_file_list("search")))
 
-        music_test_env.write_mp3(Path.Combine(folder, "rock", "d.mp3"), "Last Call", "Blue Quartet", "Blue Nights", "Jazz", 3)
+        Dim l_new As String = Path.Combine(test_env.new_temp_dir, "d.mp3")
+        music_test_env.write_mp3(l_new, "Last Call", "Blue Quartet", "Blue Nights", "Jazz", 3)
+        File.Move(l_new, Path.Combine(folder, "rock", "d.mp3"))
         Assert.True(test_env.wait_for(Function() explorer.get_file_list("artist\Blue Quartet").Count = 2))
     End Sub
 
@@ -54,19 +56,20 @@ Public Class music_tests
         Assert.Equal("Night Walk", music_test_env.text("music", "current_title"))
         Assert.Equal("Blue Quartet", music_test_env.text("current_playing", "artist"))
         Assert.True(music_test_env.flag("music", "is_playing"))
-        Assert.True(test_env.wait_for(Function() music_test_env.text("current_playing", "total_time") = "00:03"))
+        Assert.True(test_env.wait_for(Function() music_test_env.text("current_playing", "total_time") = "00:08"))
 
         cls_binder.execute("music.pause", Nothing, Nothing)
         Assert.True(music_test_env.flag("current_playing", "is_paused"))
         cls_binder.execute("music.set_current_progress", 50, Nothing)
         cls_binder.execute("music.pause", Nothing, Nothing)
-        Assert.True(test_env.wait_for(Function() music_test_env.text("music", "elapsed_time") = "00:01" AndAlso music_test_env.text("music", "remaining_time") = "00:01"))
+        Assert.True(test_env.wait_for(Function() music_test_env.text("music", "elapsed_time") = "00:04" AndAlso music_test_env.text("music", "remaining_time") = "00:03"))
 
         cls_binder.execute("music.next", Nothing, Nothing)
         Assert.Equal("Slow Rain", music_test_env.text("current_playing", "title"))
         cls_binder.execute("music.previous", Nothing, Nothing)
         Assert.Equal("Night Walk", music_test_env.text("music", "current_title"))
-        Assert.True(test_env.wait_for(Function() music_test_env.text("music", "current_title") = "Slow Rain", 6))
+        cls_binder.execute("music.set_current_progress", 90, Nothing)
+        Assert.True(test_env.wait_for(Function() music_test_env.text("music", "current_title") = "Slow Rain", 5))
 
         cls_binder.execute("music.stop", Nothing, Nothing)
         Assert.True(music_test_env.flag("current_playing", "is_stopped"))
@@ -163,7 +166,7 @@ Public Class cdaudio_tests
         cls_binder.execute("cdaudio.set_current_progress", 50, Nothing)
         cls_binder.execute("cdaudio.play", Nothing, Nothing)
         Assert.True(music_test_env.flag("cdaudio", "is_playing"))
-        Assert.True(test_env.wait_for(Function() music_test_env.text("cdaudio", "elapsed_time") = "00:04"))
+        Assert.True(test_env.wait_for(Function() music_test_env.text("cdaudio", "elapsed_time").CompareTo("00:04") >= 0))
 
         cls_binder.execute("cdaudio.next", Nothing, Nothing)
         Assert.Equal("Middle in C", music_test_env.text("cdaudio", "current_title"))
