@@ -31,7 +31,6 @@ Public Class cls_audio_lib
     Private ds As New ds_audio_lib
     Private xml_path As String
     Private audio_player As WellaVik.cls_audio_player
-    Private last_save As Date = Date.MinValue
 
     Public Event evt_data_changed()
 
@@ -49,8 +48,8 @@ Public Class cls_audio_lib
     End Sub
 
     ''' <summary>
-    ''' Adds a file with its tags, or reads them again for a file already there. The rows are saved
-    ''' at most every five seconds while files come in, and on Dispose.
+    ''' Adds a file with its tags, or reads them again for a file already there, and saves the rows:
+    ''' the indexer does not offer a file again once its folder is scanned.
     ''' </summary>
     Public Sub insert_audio(ByVal e_path As String)
         Dim l_tag As New cls_mp3tag
@@ -67,7 +66,7 @@ Public Class cls_audio_lib
             l_row("au_album") = l_tag.album
             l_row("au_genre") = l_tag.genre
             l_row("au_duration") = l_tag.duration
-            If Now.Subtract(last_save).TotalSeconds > 5 Then save()
+            save()
         End SyncLock
         RaiseEvent evt_data_changed()
     End Sub
@@ -75,7 +74,6 @@ Public Class cls_audio_lib
     Private Sub save()
         ds.AcceptChanges()
         ds.WriteXml(xml_path)
-        last_save = Now
     End Sub
 
     ''' <summary>

@@ -104,10 +104,10 @@ Public Class music
 
                 Dim l_select_directory As String
                 l_select_directory = cls_binder.dialog_manager.show_directory_selector(cls_translation.get_translation("music", "select_directory_to_add"))
-                ' Exit Sub, unlike Exit Do, skips the explorer refresh and reindexing below, so
-                ' slots saved in earlier passes of this loop are stored but not applied yet.
+                ' A cancelled choice ends the loop; the slots saved in earlier passes are applied
+                ' below.
                 If l_select_directory = "" Then
-                    Exit Sub
+                    Exit Do
                 End If
 
                 pref.set_param("audio_dir" & i + 1, l_select_directory)

@@ -9,7 +9,8 @@ Public Class music_tests
     Private Shared folder As String
 
     ''' <summary>
-    ''' Once: a music folder of three songs is chosen in the first slot, and indexed.
+    ''' Once: a music folder of three songs is chosen in the first slot, then a choice of folder for
+    ''' the second is cancelled, which ends the choosing; the folder is indexed.
     ''' </summary>
     Public Sub New()
         If Not IsNothing(folder) Then Exit Sub
@@ -18,7 +19,7 @@ Public Class music_tests
         music_test_env.write_mp3(Path.Combine(folder, "a.mp3"), "Night Walk", "Blue Quartet", "Blue Nights", "Jazz", 8)
         music_test_env.write_mp3(Path.Combine(folder, "b.mp3"), "Slow Rain", "Lena Marsh", "Rain", "Jazz", 3)
         music_test_env.write_mp3(Path.Combine(folder, "rock", "c.mp3"), "Amplified", "The Loud Ones", "Loud", "(17)", 3)
-        dialog.answer_with(0, folder, -1)
+        dialog.answer_with(0, folder, 1, "")
         cls_binder.execute("music.set_directories", Nothing, Nothing)
         Assert.True(test_env.wait_for(Function() explorer.get_folder_list("artist").Count = 3))
     End Sub

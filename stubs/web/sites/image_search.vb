@@ -1,7 +1,8 @@
 ''' <summary>
-''' The image search (images.google.fr) that the web radio's logo search and the music covers read:
-''' a results page listing pictures made for the words searched, and each picture, drawn with those
-''' words.
+''' The image search (images.google.fr) that the web radio's logo search, the music covers and the
+''' image search dialog read: a results page listing, in the page's dyn.Img script calls (picture
+''' address in the 4th field, thumbnail base in the 15th and its id in the 3rd), three pictures made
+''' for the words searched; each picture and thumbnail is drawn with those words.
 ''' </summary>
 Public Class image_search
     Inherits cls_site
@@ -14,12 +15,16 @@ Public Class image_search
 
     Public Overrides Function answer(ByVal e_request As cls_request) As cls_response
         If e_request.url.AbsolutePath = "/images" AndAlso e_request.query("q").Trim <> "" Then
-            Dim l_page As New StringBuilder("<html><body>")
+            Dim l_page As New StringBuilder("<html><head><script>" & vbLf)
             For l_index As Integer = 1 To 3
-                Dim l_picture As String = "http://images.google.fr/picture/" & Uri.EscapeDataString(e_request.query("q").Trim & " " & l_index) & ".jpg"
-                l_page.Append("<a href=""" & l_picture & """><img src=""" & l_picture & """ width=""120""></a>")
+                Dim l_id As String = Uri.EscapeDataString(e_request.query("q").Trim & " " & l_index)
+                l_page.Append("dyn.Img(""" & l_index & """,""img"",""" & l_id & """,""http://images.google.fr/picture/" & l_id & ".jpg"",""160"",""120"",""" & l_id & """,""" & l_id & ".jpg"",""" & _
+                    l_index & """,""" & e_request.query("q").Trim & " " & l_index & """,""jpg"",""images.google.fr"","""","""",""http://images.google.fr/thumb"",""1"",0);" & vbLf)
             Next
-            Return New cls_response(200, "text/html", l_page.Append("</body></html>").ToString)
+            Return New cls_response(200, "text/html", l_page.Append("</script></head><body></body></html>").ToString)
+        End If
+        If e_request.url.AbsolutePath = "/thumb" AndAlso e_request.query("q").StartsWith("tbn:") Then
+            Return New cls_response(200, "image/jpeg", text_picture(e_request.query("q").Substring(4)))
         End If
         If e_request.url.AbsolutePath.StartsWith("/picture/") AndAlso e_request.url.AbsolutePath.EndsWith(".jpg") Then
             Dim l_words As String = Uri.UnescapeDataString(e_request.url.AbsolutePath.Substring(9).Replace(".jpg", ""))
