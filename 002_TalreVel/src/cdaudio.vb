@@ -214,7 +214,6 @@ Public Class cdaudio
     End Sub
     Public Overrides Sub [stop](ByVal e_param, ByVal e_param2)
         audio_player.stop()
-
         raise_event("cd_audio_stop", "")
     End Sub
     Public Overrides Sub pause(ByVal e_param, ByVal e_param2)
@@ -300,10 +299,8 @@ Public Class cdaudio
         Else
             [stop](Nothing, Nothing)
             list_tracks.clear()
-
             list_tracks.update_your_target()
             current_album.value = ""
-
             current_author.value = ""
             current_cover.value = Nothing
             current_title.value = ""

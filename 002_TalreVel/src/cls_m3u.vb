@@ -25,7 +25,6 @@ Public Class cls_m3u
                         ' A full path where the file system's root is "/".
                         ret.Add(s)
                     Else
-
                         'C'est un chemin relatif
                         ret.Add(d & "\" & s)
                     End If

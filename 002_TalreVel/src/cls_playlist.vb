@@ -263,7 +263,6 @@ Public Class cls_playlist
                 ' Keeps the text after the last separator without its extension:
                 ' "C:\lists\rock.m3u" gives "rock".
                 str_playlist_name = str_playlist.Substring(str_playlist.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
-
                 str_playlist_name = str_playlist_name.Substring(0, str_playlist_name.LastIndexOf("."))
                 t_data = New DomotixProperties.cls_listview_data
                 t_data.add_info("list_item_name", str_playlist_name)

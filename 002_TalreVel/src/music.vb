@@ -339,7 +339,6 @@ Public Class music
         audio_player.pause()
     End Sub
 
-
     Public Overrides Sub [stop](ByVal e_param As Object, ByVal e_param2 As Object)
         audio_player.stop()
         ' The event name must match the one declared in declare_events.

@@ -179,7 +179,6 @@ Public Class webradio : Inherits cls_module_player
     End Sub
 
     Private Sub delete_radio(ByVal e_param As Object, ByVal e_param2 As Object)
-
         ' Non-numeric input is ignored silently; deletion only happens after a yes answer.
         If Not IsNumeric(e_param) Then Exit Sub
 
