@@ -307,7 +307,7 @@ Public Class cls_film_search_manager
     ''' </summary>
     Public Sub New(ByVal e_language As DomotixTools.cls_translation.enum_languages)
         Select Case e_language
-            Case cls_translation.enum_languages.spain
+            Case cls_translation.enum_languages.espanol
                 current_source = New cls_film_search_es
 
 

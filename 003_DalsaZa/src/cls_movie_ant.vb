@@ -7,7 +7,7 @@ Public Class cls_movie_ant
         Dim l_result As New cls_movie_list
 
         ' Folder of the catalogue file; picture paths in the XML are resolved against it.
-        Dim l_pref_path As String = e_path.Substring(0, e_path.LastIndexOf("\"))
+        Dim l_pref_path As String = IO.Path.GetDirectoryName(e_path)
         ' On a missing or unloadable file the result is Nothing, not an empty list, so callers
         ' must test for Nothing.
         If Not System.IO.File.Exists(e_path) Then
@@ -87,7 +87,7 @@ Public Class cls_movie_ant
     ''' </summary>
     Private Shared Function get_picture(ByVal e_path As String) As Image
         Try
-            Return Image.FromFile(e_path)
+            Return DomotixTools.cls_image.load_image(e_path, False)
         Catch ex As Exception
             Return Nothing
         End Try

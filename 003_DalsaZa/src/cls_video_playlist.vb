@@ -16,7 +16,13 @@ Public Class cls_video_playlist
 #Region "events"
     Public Event evt_data_changed() Implements ZalviVo.i_explorer.evt_data_changed
     Public Event evt_playlist_change()
+    Public Event evt_play_item(ByVal e_path As String)
 #End Region
+
+    ''' <summary>
+    ''' Index of the item playing, -1 while the playlist is not being played.
+    ''' </summary>
+    Public current_index As Integer = -1
 
 #Region "new"
     ''' <summary>
@@ -134,7 +140,7 @@ Public Class cls_video_playlist
     ''' <summary>
     ''' add to playlist
     ''' </summary>
-    Public Sub add_item_in_playlist(ByVal e_param As Object, ByVal e_param2 As Object) Implements ZalviVo.i_explorer.add_item_in_playlist
+    Public Sub add_item_in_playlist(ByVal e_param As Object, ByVal e_param2 As Object)
         'variables
         Dim row As ds_playlist.tbl_playlistRow
 
@@ -155,7 +161,7 @@ Public Class cls_video_playlist
     ''' <summary>
     ''' clear action
     ''' </summary>
-    Public Sub clear_item_in_playlist(ByVal e_param As Object, ByVal e_param2 As Object) Implements ZalviVo.i_explorer.clear_item_in_playlist
+    Public Sub clear_item_in_playlist(ByVal e_param As Object, ByVal e_param2 As Object)
         'remove selected item in playlist
         Me.ds.tbl_playlist.Rows(CInt(e_param)).Delete()
 
@@ -169,9 +175,22 @@ Public Class cls_video_playlist
     ''' <summary>
     ''' validate action
     ''' </summary>
-    Public Sub validate_playlist(ByVal e_param As Object, ByVal e_param2 As Object) Implements ZalviVo.i_explorer.validate_playlist
+    Public Sub validate_playlist(ByVal e_param As Object, ByVal e_param2 As Object)
         'e_param = index value in playlist of item selected
         'e_param2 = col_explorer_items  (playlist content)
+        play_item(CInt(e_param))
+    End Sub
+
+    ''' <summary>
+    ''' Plays the item at e_index through evt_play_item; past the end the playlist stops.
+    ''' </summary>
+    Public Sub play_item(ByVal e_index As Integer)
+        If e_index < 0 Or e_index >= Me.ds.tbl_playlist.Rows.Count Then
+            current_index = -1
+            Exit Sub
+        End If
+        current_index = e_index
+        RaiseEvent evt_play_item(Me.ds.tbl_playlist(e_index).play_path)
     End Sub
 
     ''' <summary>

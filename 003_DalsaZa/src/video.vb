@@ -63,6 +63,9 @@ Partial Public Class video
         e_methods.add("big_forward", New ZalviVo.DomotixMethods.cls_method.dlg_method(AddressOf big_forward), "grand avance", "Aucun")
         e_methods.add("small_backward", New ZalviVo.DomotixMethods.cls_method.dlg_method(AddressOf small_backward), "petit retour", "Aucun")
         e_methods.add("small_forward", New ZalviVo.DomotixMethods.cls_method.dlg_method(AddressOf small_forward), "petit avance", "Aucun")
+        e_methods.add("add_item_in_playlist", New ZalviVo.DomotixMethods.cls_method.dlg_method(AddressOf Me.main_explorer.playlist_explorer.add_item_in_playlist), "Ajouter un film à la liste de lecture", "Chemin du film")
+        e_methods.add("clear_item_in_playlist", New ZalviVo.DomotixMethods.cls_method.dlg_method(AddressOf Me.main_explorer.playlist_explorer.clear_item_in_playlist), "Retirer un film de la liste de lecture", "Position dans la liste")
+        e_methods.add("validate_playlist", New ZalviVo.DomotixMethods.cls_method.dlg_method(AddressOf Me.main_explorer.playlist_explorer.validate_playlist), "Lire la liste de lecture dans l'ordre", "Position de départ")
         Me.is_random.declare_methods(e_methods)
     End Sub
 
@@ -229,6 +232,7 @@ Partial Public Class video
         Me.obj_sources.set_source(lst(rep))
         ' The source type is copied into the property so bound views follow the change.
         Me.video_player_type.value = Me.obj_sources.current_source_type
+        Me.video_ctrl.value = Me.obj_sources.current_source
 
     End Sub
 
@@ -276,7 +280,7 @@ Partial Public Class video
     End Sub
 
     Public Sub set_movie_information(ByVal e_param As Object, ByVal e_param2 As Object)
-
+        launch_thread_movie_information()
     End Sub
 
     Private Sub launch_thread_movie_information()
@@ -527,11 +531,11 @@ Partial Public Class video
     End Sub
 
     Private Sub obj_sources_evt_on_end() Handles obj_sources.evt_on_end
-        ' The end handler treats a stop with more than 300 left (TotalTime minus CurrentTime) as
-        ' unfinished and keeps the position; otherwise it stores the fixed value 99999. For
-        ' example, TotalTime 5400 and CurrentTime 4000 leaves 1400, so 4000 is stored; CurrentTime
-        ' 5200 leaves 200, so 99999 is stored.
-        If obj_sources.current_source.TotalTime - obj_sources.current_source.CurrentTime > 300 Then
+        ' The end handler treats a stop with more than 300 s left (TotalTime minus CurrentTime, in
+        ' milliseconds) as unfinished and keeps the position; otherwise it stores the fixed value
+        ' 99999. For example, TotalTime 5400000 and CurrentTime 4000000 leaves 1400000, so 4000000
+        ' is stored; CurrentTime 5200000 leaves 200000, so 99999 is stored.
+        If obj_sources.current_source.TotalTime - obj_sources.current_source.CurrentTime > 300000 Then
             ' In Visual Basic, Nothing compares equal to "", so this test skips both an unset path
             ' and an empty one.
             If Me.current_video_path <> "" Then
@@ -543,7 +547,8 @@ Partial Public Class video
             End If
         End If
         Me.raise_event("video_end", "")
-
+        ' In a playlist, the next film follows the one that ended.
+        If Me.main_explorer.playlist_explorer.current_index > -1 Then Me.main_explorer.playlist_explorer.play_item(Me.main_explorer.playlist_explorer.current_index + 1)
 
     End Sub
 
@@ -633,6 +638,8 @@ Partial Public Class video
         Me.main_explorer = New cls_main_video_explorer(Me.pref_directory, Me.video_lib, pref.get_param("allowed_extensions"))
         Me.obj_search = New DalsaZa.cls_film_search_manager(DomotixTools.cls_translation.language)
         Me.obj_indexer = New cls_video_file_indexer(pref.get_param("allowed_extensions"), Me.pref_directory, Me.video_lib, Me.obj_search)
+        AddHandler Me.main_explorer.playlist_explorer.evt_play_item, Sub(e_path As String) launch_video(e_path, 0)
+        AddHandler Me.main_explorer.playlist_explorer.evt_playlist_change, Sub() Me.video_explorer.update_your_target()
         init_and_launch_analyse()
 
     End Sub
@@ -674,6 +681,7 @@ Partial Public Class video
     End Sub
 
     Public Overrides Sub [stop](ByVal e_param As Object, ByVal e_param2 As Object)
+        Me.main_explorer.playlist_explorer.current_index = -1
         obj_sources.current_source.stop()
 
     End Sub

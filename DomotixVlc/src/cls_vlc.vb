@@ -42,6 +42,11 @@ Public Class cls_vlc
     Private h_vlc As IntPtr
     Private h_player As IntPtr
     Private h_media As IntPtr
+    ''' <summary>
+    ''' Kept here: libvlc tells its own state late, so a pause asked just after a start or a resume
+    ''' would be read against the state before it.
+    ''' </summary>
+    Private is_paused As Boolean
 
     ''' <summary>
     ''' Creates the libvlc instance and its player; False when libvlc can't be loaded or started.
@@ -94,6 +99,7 @@ Public Class cls_vlc
                 libvlc_media_player_set_hwnd(h_player, VideoOutput.Handle)
             End If
         End If
+        If is_paused Then Return Pause()
         If libvlc_media_player_play(h_player) <> 0 Then Return [Error].Generic
         Return [Error].NoErr
     End Function
@@ -102,13 +108,15 @@ Public Class cls_vlc
     ''' Pauses, or resumes when paused.
     ''' </summary>
     Public Function Pause() As [Error]
-        If h_player = IntPtr.Zero Then Return [Error].Generic
-        libvlc_media_player_pause(h_player)
+        If h_player = IntPtr.Zero OrElse libvlc_media_player_get_time(h_player) < 0 Then Return [Error].Generic
+        is_paused = Not is_paused
+        libvlc_media_player_set_pause(h_player, If(is_paused, 1, 0))
         Return [Error].NoErr
     End Function
 
     Public Function [Stop]() As [Error]
         If h_player = IntPtr.Zero Then Return [Error].Generic
+        is_paused = False
         libvlc_media_player_stop(h_player)
         Return [Error].NoErr
     End Function
@@ -171,6 +179,7 @@ Public Class cls_vlc
     Private Sub release_media()
         If h_media <> IntPtr.Zero Then libvlc_media_release(h_media)
         h_media = IntPtr.Zero
+        is_paused = False
     End Sub
 
 #Region "libvlc"
@@ -194,7 +203,7 @@ Public Class cls_vlc
     End Sub
     <DllImport("libvlc")> Private Shared Function libvlc_media_player_play(ByVal player As IntPtr) As Integer
     End Function
-    <DllImport("libvlc")> Private Shared Sub libvlc_media_player_pause(ByVal player As IntPtr)
+    <DllImport("libvlc")> Private Shared Sub libvlc_media_player_set_pause(ByVal player As IntPtr, ByVal pause As Integer)
     End Sub
     <DllImport("libvlc")> Private Shared Sub libvlc_media_player_stop(ByVal player As IntPtr)
     End Sub

@@ -20,7 +20,18 @@ Namespace LansaVan
             obj_vlc.VideoOutput = Me
             Dim eError As Boolean
             eError = obj_vlc.Initialize()
+            AddHandler tim.Tick, AddressOf check_end
 
+        End Sub
+
+        ''' <summary>
+        ''' VLC gives no position once the film has played to its end: the end is told once.
+        ''' </summary>
+        Private Sub check_end(ByVal sender As Object, ByVal e As EventArgs)
+            If playing_state = enum_play_state.playing AndAlso obj_vlc.PositionGet < 0 Then
+                raise_evt_playing_state_change(enum_play_state.stopped)
+                raise_OnEnd(Me, EventArgs.Empty)
+            End If
         End Sub
 
         Public Overrides ReadOnly Property CurrentTime() As Long
@@ -118,14 +129,20 @@ Namespace LansaVan
         End Function
 
         Public Overrides Function pause() As Boolean
+            ' VLC's Pause toggles, and so does the state told.
             obj_vlc.Pause()
-            raise_evt_playing_state_change(enum_play_state.pause)
+            If playing_state = enum_play_state.pause Then
+                raise_evt_playing_state_change(enum_play_state.playing)
+            Else
+                raise_evt_playing_state_change(enum_play_state.pause)
+            End If
         End Function
 
         Public Overrides Function [stop]() As Boolean
-            ' Acts only while playing; when paused or stopped nothing is sent to VLC and no event
-            ' is raised.
-            If playing_state = enum_play_state.playing Then
+            ' Acts while playing or paused; when stopped nothing is sent to VLC and no event is
+            ' raised. The end is told first, while the position can still be read.
+            If playing_state <> enum_play_state.stopped Then
+                raise_OnEnd(Me, EventArgs.Empty)
                 obj_vlc.Stop()
                 obj_vlc.PlaylistClear()
                 raise_evt_playing_state_change(enum_play_state.stopped)
