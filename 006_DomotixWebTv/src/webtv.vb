@@ -73,7 +73,7 @@ Public Class webtv
         webtv_to_edit.value.Add("country", "")
         webtv_to_edit.value.Add("description", "")
         webtv_to_edit.value.Add("url", "")
-        webtv_to_edit.value.Add("image", Nothing)
+        webtv_to_edit.value.Add("img", Nothing)
         webtv_to_edit.value.Add("num", Nothing)
         e_properties.add(webtv_to_edit)
 
@@ -132,7 +132,7 @@ Public Class webtv
 
         Dim result As cls_vlc.Error
         ' This preset means "not played". If anything in the Try throws, result keeps it and, as
-        ' long as it differs from cls_vlc.Error.ok, the check below shows the error dialog.
+        ' long as it differs from cls_vlc.Error.NoErr, the check below shows the error dialog.
         result = -666
         Try
             ' Stopping and clearing the playlist first leaves the chosen url as the only target,
@@ -149,7 +149,7 @@ Public Class webtv
 
         ' On failure the now-playing fields are blanked so they do not keep showing the previous
         ' channel.
-        If result <> cls_vlc.Error.ok Then
+        If result <> cls_vlc.Error.NoErr Then
             cls_binder.dialog_manager.show_info("Impossible d'afficher la Web TV")
             Me.current_author.value = ""
             Me.current_title.value = ""
@@ -219,7 +219,6 @@ Public Class webtv
         webtv_to_set = Me.obj_explorer.get_webtv_by_num(e_param)
 
         ' After this, the keys are num, country, description, img, name, quality, rank and url.
-        ' The image is stored under "img", not under the "image" key set at declaration.
         Me.webtv_to_edit.value.Clear()
 
         webtv_to_edit.value.Add("num", webtv_to_set.num)
