@@ -207,8 +207,7 @@ Partial Public Class video
     End Sub
 
     Public Sub resume_movie(ByVal e_param As Object, ByVal e_param2 As Object)
-        ' The path comes from e_param2, while play_file takes it from e_param.
-        Dim path As String = e_param2.ToString
+        Dim path As String = e_param.ToString
         ' The stored progress is passed as the start position, whereas play_file always starts at
         ' 0.
         Dim progress_s As Integer = Me.video_lib.get_movie_progress(path)

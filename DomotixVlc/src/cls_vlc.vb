@@ -74,7 +74,8 @@ Public Class cls_vlc
         If e_target.Contains("://") Then
             h_media = libvlc_media_new_location(h_vlc, e_target)
         Else
-            h_media = libvlc_media_new_path(h_vlc, e_target)
+            ' The program writes its paths the Windows way; libvlc takes the system's separator.
+            h_media = libvlc_media_new_path(h_vlc, e_target.Replace("\"c, IO.Path.DirectorySeparatorChar))
         End If
         If h_media = IntPtr.Zero Then Return [Error].Generic
         If Not IsNothing(e_options) Then

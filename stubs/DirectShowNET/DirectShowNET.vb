@@ -8,6 +8,7 @@ Imports System.Runtime.InteropServices
 
 Public Enum DsEvCode
     Complete = &H1
+    ErrorAbort = &H3
     DvdDomChange = &H101
     DvdTitleChange = &H102
     DvdChaptStart = &H103
@@ -91,7 +92,7 @@ Public Class FilterGraph
         If Not IO.File.Exists(file) Then Return &H80070002
         If h_vlc = IntPtr.Zero Then h_vlc = libvlc_new(2, New String() {"--no-xlib", "--quiet"})
         If h_vlc = IntPtr.Zero Then Return E_FAIL
-        Dim l_media As IntPtr = libvlc_media_new_path(h_vlc, file)
+        Dim l_media As IntPtr = libvlc_media_new_path(h_vlc, file.Replace("\"c, IO.Path.DirectorySeparatorChar))
         h_player = libvlc_media_player_new_from_media(l_media)
         libvlc_media_release(l_media)
         Return If(h_player = IntPtr.Zero, E_FAIL, 0)
@@ -131,8 +132,8 @@ Public Class FilterGraph
     End Function
 
     ''' <summary>
-    ''' EC_COMPLETE once the file has played to its end (libvlc's state "ended"), else E_ABORT:
-    ''' no event within the time-out.
+    ''' EC_COMPLETE once the file has played to its end (libvlc's state "ended"), EC_ERRORABORT if it
+    ''' ended unread (no length), else E_ABORT: no event within the time-out.
     ''' </summary>
     Public Function GetEvent(<Out()> ByRef code As DsEvCode, <Out()> ByRef param1 As Integer, <Out()> ByRef param2 As Integer, ByVal timeout As Integer) As Integer Implements IMediaEventEx.GetEvent
         param1 = 0
@@ -140,7 +141,7 @@ Public Class FilterGraph
         code = 0
         If h_player = IntPtr.Zero OrElse end_told OrElse libvlc_media_player_get_state(h_player) <> 6 Then Return E_ABORT
         end_told = True
-        code = DsEvCode.Complete
+        code = If(libvlc_media_player_get_length(h_player) > 0, DsEvCode.Complete, DsEvCode.ErrorAbort)
         Return 0
     End Function
 

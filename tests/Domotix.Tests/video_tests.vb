@@ -15,8 +15,8 @@ Public Class video_tests
         cls_binder.dialog_manager = dialog
     End Sub
 
-    Private Shared Sub run(ByVal e_method As String, Optional ByVal e_param As Object = Nothing, Optional ByVal e_param2 As Object = Nothing)
-        media_env.run(Sub() cls_binder.execute("video." & e_method, e_param, e_param2))
+    Private Shared Sub run(ByVal e_method As String, Optional ByVal e_param As Object = Nothing)
+        media_env.run(Sub() cls_binder.execute("video." & e_method, e_param, Nothing))
     End Sub
 
     Private Shared Function prop(ByVal e_name As String) As Object
@@ -105,7 +105,7 @@ Public Class video_tests
             Assert.True(CBool(prop("is_stop")))
             Assert.Contains(l_long, listed("progress\progress_partial\"))
 
-            run("resume_movie", Nothing, l_long)
+            run("resume_movie", l_long)
             Assert.True(media_env.wait_for(Function() CInt(prop("progress")) >= 40))
             l_events.Clear()
             run("play_file", l_short)
@@ -118,13 +118,17 @@ Public Class video_tests
         Assert.True(CBool(prop("is_stop")))
         Assert.Equal("short", prop("current_title"))
         Assert.Contains(l_short, listed("progress\progress_seen\"))
+        run("play_file", Path.Combine(l_dir, "missing.avi"))
+        Assert.True(media_env.wait_for(Function() CBool(prop("is_stop"))))
+        media_env.run(Sub() Exit Sub)
+        Assert.DoesNotContain(Path.Combine(l_dir, "missing.avi"), listed("progress\progress_seen\"))
     End Sub
 
     <Fact>
     Public Sub default_player_plays_seeks_and_ends_the_film()
         choose_player(0)
         Dim l_dir As String = test_env.new_temp_dir
-        Dim l_film As String = media_env.make_film(l_dir, "dx.avi", 1200, 1)
+        Dim l_film As String = media_env.make_film(l_dir, "dx.avi", 1200, 1).Replace("/", "\")
         run("play_file", l_film)
         Assert.True(media_env.wait_for(Function() CStr(prop("total_time")) = "20:00"))
         run("big_forward")

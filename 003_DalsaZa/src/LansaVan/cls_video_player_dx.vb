@@ -131,7 +131,7 @@ Namespace LansaVan
         End Sub
 
         ''' <summary>
-        ''' Reads the graph's events at each tick; EC_COMPLETE ends the film.
+        ''' Reads the graph's events at each tick; EC_COMPLETE ends the film, EC_ERRORABORT stops it.
         ''' </summary>
         Private Sub check_end(ByVal sender As Object, ByVal e As EventArgs)
             If IsNothing(media_event) Then Exit Sub
@@ -139,10 +139,8 @@ Namespace LansaVan
             Dim l_param1, l_param2 As Integer
             While Not IsNothing(media_event) AndAlso media_event.GetEvent(l_code, l_param1, l_param2, 0) = 0
                 media_event.FreeEventParams(l_code, l_param1, l_param2)
-                If l_code = DShowNET.DsEvCode.Complete Then
-                    raise_evt_playing_state_change(enum_play_state.stopped)
-                    raise_OnEnd(Me, EventArgs.Empty)
-                End If
+                If l_code = DShowNET.DsEvCode.Complete Or l_code = DShowNET.DsEvCode.ErrorAbort Then raise_evt_playing_state_change(enum_play_state.stopped)
+                If l_code = DShowNET.DsEvCode.Complete Then raise_OnEnd(Me, EventArgs.Empty)
             End While
         End Sub
 

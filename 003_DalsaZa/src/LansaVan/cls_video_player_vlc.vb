@@ -25,12 +25,13 @@ Namespace LansaVan
         End Sub
 
         ''' <summary>
-        ''' VLC gives no position once the film has played to its end: the end is told once.
+        ''' VLC gives no position once the film has played to its end: the end is told once. A film
+        ''' VLC could not read has no length: it stops without an end.
         ''' </summary>
         Private Sub check_end(ByVal sender As Object, ByVal e As EventArgs)
             If playing_state = enum_play_state.playing AndAlso obj_vlc.PositionGet < 0 Then
                 raise_evt_playing_state_change(enum_play_state.stopped)
-                raise_OnEnd(Me, EventArgs.Empty)
+                If obj_vlc.LengthGet > 0 Then raise_OnEnd(Me, EventArgs.Empty)
             End If
         End Sub
 
