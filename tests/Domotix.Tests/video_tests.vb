@@ -45,7 +45,7 @@ Public Class video_tests
     Public Sub film_in_a_chosen_folder_is_indexed_with_the_film_site_information()
         Dim l_dir As String = test_env.new_temp_dir
         Dim l_film As String = media_env.make_film(l_dir, "Alien.avi", 1, 25)
-        dialog.choices.Enqueue(7)
+        dialog.choice_texts.Enqueue("(libre)")
         dialog.directories.Enqueue(l_dir)
 
         run("set_directories")
@@ -62,7 +62,8 @@ Public Class video_tests
     Public Sub films_are_browsed_by_folder_genre_year_progress_search_and_recent()
         Dim l_dir As String = test_env.new_temp_dir
         media_env.make_film(l_dir, "clip.avi", 1, 25)
-        Dim l_catalog As String = media_env.make_ant_catalog(l_dir)
+        Dim l_label As String = "K" & Now.Ticks
+        Dim l_catalog As String = media_env.make_ant_catalog(l_dir, l_label)
         dialog.files.Enqueue(l_catalog)
         run("import_movie_ant")
         Dim l_genres As New List(Of String)
@@ -71,13 +72,15 @@ Public Class video_tests
         Next
 
         Assert.Contains("genre\Polar", l_genres)
-        Assert.Equal(New String() {"K7 Le Cercle rouge"}, listed("genre\Polar").ToArray)
-        Assert.Equal(New String() {"K7 Le Cercle rouge"}, listed("year\1970").ToArray)
-        Assert.Contains("K8 Playtime", listed("progress\progress_unseen\"))
-        Assert.Contains("K8 Playtime", listed("all"))
-        Assert.True(listed("recent").IndexOf("K8 Playtime") < listed("recent").IndexOf("K7 Le Cercle rouge"))
+        Assert.Contains(l_label & "7 Le Cercle rouge", listed("genre\Polar"))
+        Assert.DoesNotContain(l_label & "8 Playtime", listed("genre\Polar"))
+        Assert.Contains(l_label & "7 Le Cercle rouge", listed("year\1970"))
+        Assert.Contains(l_label & "8 Playtime", listed("progress\progress_unseen\"))
+        Assert.Contains(l_label & "8 Playtime", listed("all"))
+        Assert.Equal(New String() {l_label & "8 Playtime", l_label & "7 Le Cercle rouge"}, listed("recent").GetRange(0, 2).ToArray)
         dialog.keyboard.Enqueue("tati")
-        Assert.Equal(New String() {"K8 Playtime"}, listed("search").ToArray)
+        Assert.Contains(l_label & "8 Playtime", listed("search"))
+        Assert.DoesNotContain(l_label & "7 Le Cercle rouge", listed("search"))
         Assert.Empty(listed("search"))
         Assert.Contains(Path.Combine(l_dir, "clip.avi"), listed("disk\" & l_dir))
     End Sub
@@ -162,7 +165,7 @@ Public Class video_tests
         Dim l_dir As String = test_env.new_temp_dir
         Dim l_film As String = media_env.make_film(l_dir, "Alien.avi", 1, 25)
         media_env.make_ant_catalog(l_dir)
-        dialog.choices.Enqueue(6)
+        dialog.choice_texts.Enqueue("(libre)")
         dialog.directories.Enqueue(l_dir)
         run("set_directories")
         Assert.True(media_env.wait_for(Function() "Alien".Equals(edited(l_film, "title"))))
@@ -295,14 +298,14 @@ Public Class media_env
     ''' <summary>
     ''' An Ant Movie Catalog XML file of two films, with a 10x12 picture.
     ''' </summary>
-    Public Shared Function make_ant_catalog(ByVal e_dir As String) As String
+    Public Shared Function make_ant_catalog(ByVal e_dir As String, Optional ByVal e_label As String = "K") As String
         Using l_picture As New Drawing.Bitmap(10, 12)
             l_picture.Save(Path.Combine(e_dir, "cover.png"), Drawing.Imaging.ImageFormat.Png)
         End Using
         Dim l_path As String = Path.Combine(e_dir, "catalog.xml")
         File.WriteAllText(l_path, "<AntMovieCatalog><Catalog><Properties/><Contents>" & _
-            "<Movie TranslatedTitle=""Le Cercle rouge"" MediaLabel=""K7"" Director=""Jean-Pierre Melville"" Category=""Polar"" Actors=""Alain Delon"" Year=""1970"" Description=""Un truand s'évade."" Picture=""cover.png""/>" & _
-            "<Movie TranslatedTitle=""Playtime"" MediaLabel=""K8"" Director=""Jacques Tati"" Category=""Comédie"" Year=""1967""/>" & _
+            "<Movie TranslatedTitle=""Le Cercle rouge"" MediaLabel=""" & e_label & "7"" Director=""Jean-Pierre Melville"" Category=""Polar"" Actors=""Alain Delon"" Year=""1970"" Description=""Un truand s'évade."" Picture=""cover.png""/>" & _
+            "<Movie TranslatedTitle=""Playtime"" MediaLabel=""" & e_label & "8"" Director=""Jacques Tati"" Category=""Comédie"" Year=""1967""/>" & _
             "</Contents></Catalog></AntMovieCatalog>")
         Return l_path
     End Function
@@ -316,6 +319,10 @@ Public Class answering_dialog
     Implements i_dialog
 
     Public choices As New Queue(Of Integer)
+    ''' <summary>
+    ''' A choice answered by its text (the first that reads so), before the choices by number.
+    ''' </summary>
+    Public choice_texts As New Queue(Of String)
     Public keyboard As New Queue(Of String)
     Public directories As New Queue(Of String)
     Public files As New Queue(Of String)
@@ -338,6 +345,8 @@ Public Class answering_dialog
     Public Sub close_wait() Implements i_dialog.close_wait
     End Sub
     Public Function show_choice(ByVal e_msg As String, ByVal e_choices As ArrayList) As Integer Implements i_dialog.show_choice
+        Dim l_text As String = take(choice_texts, CStr(Nothing))
+        If Not IsNothing(l_text) Then Return Array.FindIndex(e_choices.ToArray, Function(c) c.ToString = l_text)
         Return take(choices, -1)
     End Function
     Public Function show_numeric(ByVal e_msg As String, ByVal e_min As Integer, ByVal e_max As Integer, ByVal e_default_value As Integer, ByVal e_unity As String, ByVal e_step As Integer) As Integer Implements i_dialog.show_numeric

@@ -1,16 +1,16 @@
 Imports System.Drawing
 
 ''' <summary>
-''' The film sites the video module reads, by language: allocine.fr (search and film pages) and
-''' alpacine.com (the same, in Spanish, with its posters on img.alpacine.com). Pages are built
-''' from web_data\films\films.xml; each poster is drawn from the film's title.
+''' The Spanish film site the video module reads when the language is Spanish: alpacine.com (search
+''' and film pages, its posters on img.alpacine.com), built from web_data\films\films.xml; each
+''' poster is drawn from the film's title. (The French one is the allocine site.)
 ''' </summary>
 Public Class film_sites
     Inherits cls_site
 
     Public Overrides ReadOnly Property hosts() As String()
         Get
-            Return New String() {"www.allocine.fr", "www.alpacine.com", "img.alpacine.com"}
+            Return New String() {"www.alpacine.com", "img.alpacine.com"}
         End Get
     End Property
 
@@ -20,11 +20,9 @@ Public Class film_sites
         Dim l_film As XmlElement = Nothing
         If l_match.Success Then l_film = find_film(l_match.Value)
 
-        If l_path.StartsWith("/recherche/") Then Return search_page(e_request.query("motcle"), "<a href=""/film/fichefilm_gen_cfilm={0}.html"" class=""link1""><b>{1}</b></a><h4 style=""color: #808080"">{2}</h4>")
         If l_path.StartsWith("/buscar/") Then Return search_page(e_request.query("buscar"), "<a href=""http://www.alpacine.com/pelicula/{0}/"">{1}</a> ({2})<br/>")
         If IsNothing(l_film) Then Return not_found(e_request)
-        If l_path.StartsWith("/img/") Or l_path.StartsWith("/carteles/") Then Return poster(l_film)
-        If l_path.StartsWith("/film/fichefilm_gen_cfilm=") Then Return page_fr(l_film)
+        If l_path.StartsWith("/carteles/") Then Return poster(l_film)
         If l_path.StartsWith("/pelicula/") Then Return page_es(l_film)
         Return not_found(e_request)
     End Function
@@ -60,20 +58,6 @@ Public Class film_sites
             l_html.AppendFormat(e_format, l_film.GetAttribute("id"), l_film.GetAttribute("title"), l_film.GetAttribute("year"))
         Next
         Return New cls_response(200, "text/html", l_html.Append("</body></html>").ToString)
-    End Function
-
-    Private Shared Function page_fr(ByVal e_film As XmlElement) As cls_response
-        Dim l_minutes As Integer = CInt(e_film.GetAttribute("minutes"))
-        Dim l_html As String = "<html><head><title>" & e_film.GetAttribute("title") & "</title>" & _
-            "<meta name=""description"" content=""Fiche du film " & e_film.GetAttribute("title") & " : casting, durée, année de production, genre et synopsis."" /></head><body>" & _
-            "<a href=""/film/alaffiche_genre_gen_genre=1&genretxt=" & e_film.GetAttribute("genre") & ".html"" class=""link1"">" & e_film.GetAttribute("genre") & "</a>" & _
-            "<h4>Durée : " & (l_minutes \ 60) & "h " & (l_minutes Mod 60) & "min</h4>" & _
-            "<h4>Année de production : " & e_film.GetAttribute("year") & "</h4>" & _
-            "<h4>Réalisé par <a href=""/personne/1.html"">" & e_film.GetAttribute("director") & "</a></h4>" & _
-            "<h4>Avec " & e_film.GetAttribute("actors") & "&nbsp;</h4>" & _
-            "<td valign=""top"" width=""120""><img src=""http://www.allocine.fr/img/" & e_film.GetAttribute("id") & ".jpg"" border=""0"" alt="""" class=""affichette"" /></td>" & _
-            "<td valign=""top"" style=""padding:10 0 0 0""><div align=""justify""><h4>" & e_film.GetAttribute("synopsis") & "</h4></div></td></body></html>"
-        Return New cls_response(200, "text/html", l_html)
     End Function
 
     Private Shared Function page_es(ByVal e_film As XmlElement) As cls_response
