@@ -5,7 +5,8 @@ Imports System.Globalization
 ''' The French cinema site (www.allocine.fr, its posters on images.allocine.fr), from the files of
 ''' data\allocine: films.txt (each film's page, and the films out on a Wednesday, weeks counted from
 ''' this week), cinemas.txt (the cinemas whose postcode starts with the one asked) and seances.txt
-''' (a cinema's films with their times for each day).
+''' (a cinema's films with their times for each day); its search gives the films whose title holds
+''' every word searched, the exact title first.
 ''' </summary>
 Public Class allocine
     Inherits cls_site
@@ -29,11 +30,20 @@ Public Class allocine
             If IsNothing(l_film) Then Return not_found(e_request)
             l_html.Append("<title>" & l_film(2) & "</title></head><body><table><tr>")
             If l_film(9) = "1" Then l_html.Append("<td valign=""top"" width=""120""> <img src=""http://images.allocine.fr/medias/affiches/" & l_film(0) & ".jpg"" border=""0"" alt="""" class=""affichette"" /></td>")
-            l_html.Append("<td><h4>Genre : <a href=""/film/alaffiche_genre_gen_genre=" & l_film(0) & "&genretxt=" & l_film(3).ToLower.Replace(" ", "") & ".html"" class=""link1"">" & l_film(3) & "</a></h4>" & vbLf & _
+            l_html.Append("<td><h4>Genre : <a href=""/film/alaffiche_genre_gen_genre=" & l_film(0) & "&genretxt=" & l_film(3).ToLower.Replace(" ", "") & ".html"" class=""link1"">" & l_film(3) & "</a></h4>" & _
                 "<h4>Durée : " & l_film(4) & "</h4>" & vbLf & "<h4>Année de production : " & l_film(5) & "</h4>" & vbLf & _
-                "<h4>Réalisé par <a href=""/personne/fichepersonne_gen_cpersonne=1.html"" class=""link1"">" & l_film(6) & "</a></h4>" & vbLf & _
+                "<h4>Réalisé par <a href=""/personne/fichepersonne_gen_cpersonne=1.html"" class=""link1"">" & l_film(6) & "</a></h4>" & _
                 "<h4>Avec " & l_film(7) & "&nbsp;&nbsp;<a href=""/film/casting_gen_cfilm=" & l_film(0) & ".html"">plus...</a></h4></td></tr>" & vbLf & _
                 "<tr><td valign=""top"" style=""padding:10 0 0 0""><div align=""justify""><h4>" & l_film(8) & "</h4></div></td></tr></table>")
+        ElseIf l_path.StartsWith("/recherche/") Then
+            Dim l_text As String = e_request.query("motcle").Trim.ToLower
+            Dim l_words As String() = l_text.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+            Dim l_found As List(Of String()) = l_films.FindAll(Function(f) l_words.Length > 0 AndAlso Array.TrueForAll(l_words, Function(w) f(2).ToLower.Contains(w)))
+            l_found.Sort(Function(a, b) -(a(2).ToLower = l_text).CompareTo(b(2).ToLower = l_text))
+            l_html.Append("<title>Recherche</title></head><body>")
+            For Each l_film As String() In l_found
+                l_html.Append("<a href=""/film/fichefilm_gen_cfilm=" & l_film(0) & ".html"" class=""link1""><b>" & l_film(2) & "</b></a><h4 style=""color: #808080"">" & l_film(5) & "</h4>" & vbLf)
+            Next
         ElseIf l_path.StartsWith("/film/agenda_gen_date=") Then
             Dim l_week As Integer = week_of(l_path.Substring(22).Replace(".html", ""))
             l_html.Append("<title>Agenda des sorties</title></head><body>")
