@@ -140,6 +140,9 @@ namespace Dvb
 						for( int i = 0; i < header; i++ )
 						{
 							DvbChannel chn = new DvbChannel();
+							// This format stores no channel number: channels are numbered in file
+							// order, from 1.
+							chn.Num = i + 1;
 							long posi = filestream.Position;
 							short structSize = reader.ReadInt16();
 							// New format keeps identifiers as signed 16-bit, so values above 32767

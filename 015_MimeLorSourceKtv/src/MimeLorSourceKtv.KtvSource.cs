@@ -458,12 +458,26 @@ namespace MimeLorSourceKtv
 			this.ajust_ktv();
 		}
 
+		/// <summary>
+		/// WM_APPCOMMAND (0x319) with APPCOMMAND_VOLUME_MUTE (8) toggles the sound of K!TV's
+		/// window; ktv_is_mute keeps which way it stands.
+		/// </summary>
 		public void mute_ktv()
 		{
+			if (!this.ktv_is_mute)
+			{
+				cls_api.SendMessage(this.ktv_window_handle, 0x319, 0, 8 << 16);
+				this.ktv_is_mute = true;
+			}
 		}
 
 		public void unmute_ktv()
 		{
+			if (this.ktv_is_mute)
+			{
+				cls_api.SendMessage(this.ktv_window_handle, 0x319, 0, 8 << 16);
+				this.ktv_is_mute = false;
+			}
 		}
 
 		private void read_ktv_files()

@@ -227,9 +227,6 @@ Public Class neuf_tv
 
     Public Overrides Sub stop_record()
         Me.obj_recorder.Stop()
-        ' Only the description is cleaned, e.g. "News 20:00" becomes "News 20-00.mpg" inside
-        ' records_directory.
-        Me.current_record.path = MimeLor.cls_tv_source.records_directory & (Me.current_record.description & ".mpg").Replace("/", "-").Replace(":", "-")
         MyBase.stop_record()
     End Sub
 

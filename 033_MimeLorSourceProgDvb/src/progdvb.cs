@@ -142,7 +142,7 @@ namespace MimeLorSourceProgDvb
 
             // The /CH switch is passed to a second launch of the viewer executable; the call waits
             // for that launch to end, with no timeout.
-            string command_line = progdvb_path + " /CH:" + channel_code + "\"";
+            string command_line = "\"" + progdvb_path + "\" /CH:" + channel_code;
             Interaction.Shell(command_line, AppWinStyle.Hide, true, -1);
         }
 

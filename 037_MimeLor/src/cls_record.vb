@@ -31,6 +31,7 @@ Public Class cls_record
         record.description = e_dr.rec_description
         ' The stored state text must match an enum_record_state name, or Parse throws.
         record.record_state = [Enum].Parse(GetType(enum_record_state), e_dr.rec_record_state)
+        record.record_type = [Enum].Parse(GetType(enum_record_type), e_dr.rec_type)
         record.time_start = e_dr.rec_time_start
         record.time_stop = e_dr.rec_time_stop
         record.tv_source = e_dr.rec_tv_source

@@ -200,6 +200,8 @@ Public MustInherit Class cls_tv_source
         Next
         doc.Save(e_channel_file_path)
         doc = Nothing
+        ' The cached document is dropped, so the next read and save use the rebuilt file.
+        xmldoc = Nothing
     End Sub
 
     Public Sub order_channels()

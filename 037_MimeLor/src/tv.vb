@@ -124,6 +124,45 @@ Public Class tv
 
         is_tv_source_selected = New cls_property_boolean("is_tv_source_selected", module_name)
         e_properties.add(is_tv_source_selected)
+
+        cls_program_manager.list_programs = New cls_property_list("list_programs", module_name)
+        e_properties.add(cls_program_manager.list_programs)
+        e_properties.add(cls_guidetv_generator.generation_progress)
+    End Sub
+
+    Public Overrides Sub declare_methods(ByRef e_methods As DomotixMethods.col_methods)
+        MyBase.declare_methods(e_methods)
+        e_methods.add("show_channel", AddressOf show_channel, "Afficher une chaine", "Code de la chaine")
+        e_methods.add("show_previous_channel", AddressOf show_previous_channel, "Revenir à la chaine précédente", "Aucun")
+        e_methods.add("send_number", AddressOf send_number, "Taper un chiffre du numéro de la chaine", "Chiffre")
+        e_methods.add("toggle_pip", AddressOf toggle_pip, "Incrustation", "Aucun")
+        e_methods.add("check_source_tv_selected", AddressOf check_source_tv_selected, "Vérifier qu'une source est choisie", "Aucun")
+        e_methods.add("select_tv_source", AddressOf obj_tv_sources.select_tv_source, "Choisir la source TV", "Aucun")
+        e_methods.add("configure_current_source", AddressOf obj_tv_sources.configure_current_source, "Configurer la source TV", "Aucun")
+        e_methods.add("navigate_up", AddressOf obj_tv_sources.navigate_up, "Haut", "Aucun")
+        e_methods.add("navigate_down", AddressOf obj_tv_sources.navigate_down, "Bas", "Aucun")
+        e_methods.add("navigate_left", AddressOf obj_tv_sources.navigate_left, "Gauche", "Aucun")
+        e_methods.add("navigate_right", AddressOf obj_tv_sources.navigate_right, "Droite", "Aucun")
+        e_methods.add("navigate_option", AddressOf obj_tv_sources.navigate_option, "Options", "Aucun")
+        e_methods.add("navigate_ok", AddressOf obj_tv_sources.navigate_ok, "Valider", "Aucun")
+        e_methods.add("manage_channels", AddressOf manage_channels, "Gérer les chaines", "Aucun")
+        e_methods.add("reinit_source_channels", AddressOf reinit_source_channels, "Réinitialiser les chaines", "Aucun")
+        e_methods.add("wizard_select_channels", AddressOf wizard_select_channels, "Choisir les chaines affichées", "Aucun")
+        e_methods.add("channel_change_epg", AddressOf channel_change_epg, "Associer la chaine au guide", "Code de la chaine")
+        e_methods.add("channel_change_position", AddressOf channel_change_position, "Changer la position de la chaine", "Code de la chaine")
+        e_methods.add("channel_change_logo", AddressOf channel_change_logo, "Changer le logo de la chaine", "Code de la chaine")
+        e_methods.add("channel_toggle_activated", AddressOf channel_toggle_activated, "Afficher ou masquer la chaine", "Code de la chaine")
+        e_methods.add("toggle_record", AddressOf toggle_record, "Démarrer ou arrêter l'enregistrement", "Aucun")
+        e_methods.add("record_program", AddressOf record_program, "Programmer l'enregistrement d'un programme", "Numéro du programme")
+        e_methods.add("delete_record", AddressOf obj_records.delete_record, "Supprimer un enregistrement", "Numéro de l'enregistrement")
+        e_methods.add("set_records_directory", AddressOf set_records_directory, "Changer le répertoire des enregistrements", "Aucun")
+        e_methods.add("notify_program", AddressOf notify_program, "Prévenir au début d'un programme", "Numéro du programme")
+        e_methods.add("set_selected_channel_program", AddressOf set_selected_channel_program, "Programme en cours de la chaine", "Code de la chaine")
+        e_methods.add("fill_guide", AddressOf obj_guidetv.fill_guide, "Remplir le guide", "Aucun")
+        e_methods.add("update_guide", AddressOf obj_guidetv.update_guide, "Mettre à jour le guide", "Aucun")
+        list_channel.declare_methods(e_methods)
+        obj_records.list_records.declare_methods(e_methods)
+        cls_program_manager.list_programs.declare_methods(e_methods)
     End Sub
 
     Public Overrides Sub declare_events(ByRef e_events As DomotixEvent.col_event)
@@ -273,6 +312,7 @@ Public Class tv
         End If
 
         If Not IsNothing(cls_tv_source_manager.current_source) Then
+            RemoveHandler cls_tv_source_manager.current_source.evt_recording_state_change, AddressOf handler_recording_state_change
             AddHandler cls_tv_source_manager.current_source.evt_recording_state_change, AddressOf handler_recording_state_change
         End If
 
@@ -341,6 +381,30 @@ Public Class tv
     End Sub
 
 #Region "Control Chaines"
+    ''' <summary>
+    ''' Shows the channel whose code is e_param on the current source; the channel shown before is
+    ''' kept for show_previous_channel. An unknown code changes nothing.
+    ''' </summary>
+    Public Sub show_channel(ByVal e_param As Object, ByVal e_param2 As Object)
+        If IsNothing(cls_tv_source_manager.current_source) OrElse IsNothing(e_param) Then Exit Sub
+        Dim channel As cls_tv_channel = cls_tv_source_manager.current_source.get_channel_list(True).get_channel_by_code(e_param.ToString)
+        If IsNothing(channel) Then Exit Sub
+
+        If Not IsNothing(_current_channel) Then last_channel_code = _current_channel.code
+        _current_channel = channel
+        cls_tv_source_manager.current_source.show_channel(channel.code)
+        is_playing.value = True
+        is_stop.value = False
+        is_pause.value = False
+        current_author.value = channel.name
+        current_channel_index.value = channel.position.ToString
+        ' list_item_code tells the timer which channel's programme to show.
+        current_program.value.Clear()
+        current_program.value.Add("list_item_code", channel.code)
+        current_program.update_your_target()
+        tim_Tick(Nothing)
+    End Sub
+
     Public Sub show_previous_channel(ByVal e_param As Object, ByVal e_param2 As Object)
         show_channel(last_channel_code, Nothing)
     End Sub
@@ -627,6 +691,9 @@ Public Class tv
                 ' The hashtable is cleared before refilling because Hashtable.Add throws on a
                 ' duplicate key.
                 current_program.value.Clear()
+                ' list_item_code is written back first so that the next tick can find the channel
+                ' again, even when it has no programme now.
+                current_program.value.Add("list_item_code", _current_channel.code)
                 current_program.value.Add("actors", _current_program.actors)
                 current_program.value.Add("age_limit", _current_program.age_limit)
                 current_program.value.Add("category", _current_program.category)
@@ -640,8 +707,6 @@ Public Class tv
                 current_program.value.Add("year", _current_program.year)
                 current_program.value.Add("progress", _current_program.get_progress)
                 current_program.value.Add("duration", _current_program.get_duration)
-                ' list_item_code is written back so that the next tick can find the channel again.
-                current_program.value.Add("list_item_code", _current_channel.code)
                 current_program.update_your_target()
             End If
         Catch ex As Exception

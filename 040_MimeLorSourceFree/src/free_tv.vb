@@ -190,9 +190,6 @@ Public Class free_tv
     End Sub
     Public Overrides Sub stop_record()
         obj_recorder.Stop()
-        ' "/" and ":" are not allowed in Windows file names, so "News 20:00" becomes "News
-        ' 20-00.mpg".
-        current_record.path = records_directory & (current_record.description & ".mpg").Replace("/", "-").Replace(":", "-")
         MyBase.stop_record()
     End Sub
     Public Overrides Function manage_background_record() As Boolean
