@@ -175,6 +175,7 @@ namespace MimeLorSourceProgDvb
                         if (!string.IsNullOrEmpty(dir))
                         {
                             pref.set_param("progdvb_directory", dir);
+                            pref.save();
                             if (File.Exists(pref.get_param("progdvb_directory")+ @"ProgDvbNet.exe"))
                                 progdvb_path = pref.get_param("progdvb_directory")+ @"ProgDvbNet.exe";
                             else

@@ -82,7 +82,11 @@ Namespace MimeLor
                     str = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("MimeLor.no_logo.gif")
                     i = Image.FromStream(str)
                     Try
-                        i.Save(local_path)
+                        ' GDI+ gets a stream: given the path, it would not read it as the
+                        ' program's files do.
+                        Using l_stream As New IO.FileStream(local_path, IO.FileMode.Create)
+                            i.Save(l_stream, Imaging.ImageFormat.Gif)
+                        End Using
                     Catch ex As Exception
                         cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de l'enregistremetn du logo pour la chaine : " + e_channel_name)
                     End Try

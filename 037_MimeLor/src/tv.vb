@@ -774,7 +774,10 @@ Public Class tv
             ' deleted before saving.
             file = logo_directory & cls_tv_channel.format_channel_name(channel.name) & ".gif"
             If IO.File.Exists(file) Then IO.File.Delete(file)
-            result.Save(file)
+            ' GDI+ gets a stream: given the path, it would not read it as the program's files do.
+            Using l_stream As New IO.FileStream(file, IO.FileMode.Create)
+                result.Save(l_stream, Drawing.Imaging.ImageFormat.Gif)
+            End Using
 
             ' The cache entry is dropped so that the refresh below loads the new file instead of
             ' the cached image.

@@ -1,0 +1,263 @@
+Imports ZalviVo
+Imports ZalviVo.DomotixProperties
+
+''' <summary>
+''' The TV jobs (037 with its sources and guide), the plug-in loaded by the started program and
+''' its methods run on the program's thread as the skin runs them; the sources reach the web
+''' stand-in, the program-driven ones read the files in stubs/tv_programs.
+''' </summary>
+Public Class tv_tests
+    Implements IDisposable
+
+    Private programs_dir As String
+    Private dialog As New test_dialog
+    Private program_dialog As i_dialog
+
+    Public Sub New()
+        test_env.init()
+        test_env.start_web()
+        programs_dir = Path.GetFullPath(Path.Combine(Application.StartupPath, "../stubs/tv_programs")) & "/"
+        ' Pouchin TV keeps its channels in the user's application data folder.
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", programs_dir)
+        test_env.start_program()
+        If Not cls_binder.h_modules.get_item_by_name("tv").is_loaded AndAlso Directory.Exists(Path.Combine(Application.StartupPath, "pref/tv")) Then
+            Directory.Delete(Path.Combine(Application.StartupPath, "pref/tv"), True)
+        End If
+        program_dialog = cls_binder.dialog_manager
+        cls_binder.dialog_manager = dialog
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        cls_binder.dialog_manager = program_dialog
+    End Sub
+
+    ''' <summary>
+    ''' Runs tv.e_method on the program's thread, the dialogs it opens answered in turn by
+    ''' e_answers.
+    ''' </summary>
+    Private Sub run(ByVal e_method As String, ByVal e_param As Object, ByVal ParamArray e_answers As Object())
+        For Each l_answer As Object In e_answers
+            dialog.answers.Enqueue(l_answer)
+        Next
+        AlriLor.cls_navigator.main_form.Invoke(Sub() cls_binder.execute("tv." & e_method, e_param, Nothing))
+        Assert.Empty(dialog.answers)
+    End Sub
+
+    Private Shared Function prop(ByVal e_name As String) As Object
+        Return CObj(cls_binder.get_property("tv", e_name)).value
+    End Function
+
+    Private Shared Function channels() As List(Of Hashtable)
+        Return CType(prop("list_channel"), col_listview_data).Cast(Of cls_listview_data).Select(Function(l) l.t_info).ToList
+    End Function
+
+    Private Shared Function names() As String
+        Return String.Join(",", channels.Select(Function(c) c("list_item_name").ToString & If(CBool(c("list_item_activated")), "", "-")))
+    End Function
+
+    ''' <summary>
+    ''' Chooses the source named e_source in the source dialog.
+    ''' </summary>
+    Private Sub select_source(ByVal e_source As String)
+        run("select_tv_source", Nothing, New Func(Of ArrayList, Object)(Function(l) l.IndexOf(e_source)))
+        Assert.Equal(e_source, prop("current_source_name"))
+        run("reinit_source_channels", Nothing, True)
+    End Sub
+
+    <Fact>
+    Public Sub neuf_source_chosen_and_configured_lists_its_channels_with_their_logos()
+        select_source("NeufTV")
+        Assert.Equal("TV Un,TV Deux,TV Trois", names)
+        Assert.True(CBool(prop("is_tv_source_selected")))
+        Assert.Equal("uc_source_control", prop("tv_ctrl").GetType.Name)
+        Assert.NotNull(channels(0)("list_item_image"))
+        Assert.True(File.Exists(Path.Combine(Application.StartupPath, "pref/tv/channel_logo/tvun.gif")))
+
+        ' A channel hidden, then the playlist synchronised again: the rebuilt list shows it, and a
+        ' later change keeps it so.
+        run("channel_toggle_activated", channels(0)("list_item_code"))
+        Assert.Equal("TV Un-,TV Deux,TV Trois", names)
+        run("configure_current_source", Nothing, 0)
+        Assert.Equal("TV Un,TV Deux,TV Trois", names)
+        run("channel_toggle_activated", channels(2)("list_item_code"))
+        Assert.Equal("TV Un,TV Deux,TV Trois-", names)
+        run("reinit_source_channels", Nothing, True)
+        Assert.Equal("TV Un,TV Deux,TV Trois", names)
+    End Sub
+
+    <Fact>
+    Public Sub channels_are_watched_by_number_list_and_previous_then_stopped()
+        select_source("NeufTV")
+        run("send_number", "2")
+        Assert.Equal("TV Deux", prop("current_author"))
+        Assert.True(CBool(prop("is_playing")))
+        ' Digits typed in a row make one number: 2 then 1 is channel 21, which does not exist.
+        run("send_number", "1")
+        Assert.Equal("TV Deux", prop("current_author"))
+        run("show_channel", channels(2)("list_item_code"))
+        Assert.Equal("TV Trois", prop("current_author"))
+        Assert.Equal("3", prop("current_channel_index"))
+        Assert.Equal(channels(2)("list_item_code"), CType(prop("current_program"), Hashtable)("list_item_code"))
+        run("show_previous_channel", Nothing)
+        Assert.Equal("TV Deux", prop("current_author"))
+        run("show_channel", "http://unknown.example/x")
+        Assert.Equal("TV Deux", prop("current_author"))
+        run("stop", Nothing)
+        Assert.True(CBool(prop("is_stop")))
+        Assert.False(CBool(prop("is_playing")))
+    End Sub
+
+    <Fact>
+    Public Sub channels_are_ordered_and_given_a_logo()
+        select_source("NeufTV")
+        run("manage_channels", Nothing, 1, New Func(Of ArrayList, Object)(Function(l)
+                                                                              l.Reverse()
+                                                                              Return l
+                                                                          End Function))
+        Assert.Equal("TV Trois,TV Deux,TV Un", names)
+        Assert.Equal(1, CInt(channels(0)("list_item_index")))
+
+        Dim l_logo As New Drawing.Bitmap(8, 8)
+        l_logo.SetPixel(1, 1, Drawing.Color.Red)
+        run("channel_change_logo", channels(0)("list_item_code"), l_logo)
+        Assert.True(CType(channels(0)("list_item_image"), Drawing.Bitmap).GetPixel(1, 1).R > 200)
+        run("manage_channels", Nothing, 3)
+        Assert.Equal("TV Un,TV Deux,TV Trois", names)
+    End Sub
+
+    <Fact>
+    Public Sub manual_record_of_the_channel_shown_is_listed_then_deleted()
+        Dim l_dir As String = test_env.new_temp_dir & "/"
+        select_source("NeufTV")
+        run("set_records_directory", Nothing, True, l_dir)
+        run("stop", Nothing)
+        run("toggle_record", Nothing)
+        Assert.Contains(dialog.messages, Function(m) m.Contains("regardez d'abord une chaine"))
+
+        run("show_channel", channels(0)("list_item_code"))
+        run("toggle_record", Nothing)
+        Assert.True(CBool(prop("is_recording")))
+        Dim l_record As Hashtable = CType(prop("list_records"), col_listview_data).Cast(Of cls_listview_data).Last.t_info
+        Assert.True(test_env.wait_for(Function() File.Exists(l_record("list_item_path").ToString), 20))
+        dialog.answers.Enqueue(False)
+        Assert.False(cls_binder.h_modules.get_item_by_name("tv").objet.allow_to_quit)
+
+        run("toggle_record", Nothing)
+        Assert.False(CBool(prop("is_recording")))
+        l_record = CType(prop("list_records"), col_listview_data).Cast(Of cls_listview_data).Last.t_info
+        Assert.Equal("manual", l_record("list_item_record_type").ToString)
+        Assert.Equal("recorded", l_record("list_item_record_state").ToString)
+        Assert.StartsWith(l_dir & "TV Un - ", l_record("list_item_path").ToString)
+        Assert.True(New FileInfo(l_record("list_item_path").ToString).Length > 0)
+        Assert.True(cls_binder.h_modules.get_item_by_name("tv").objet.allow_to_quit)
+
+        Dim l_count As Integer = CType(prop("list_records"), col_listview_data).Count
+        run("delete_record", l_record("list_item_num"))
+        Assert.Equal(l_count - 1, CType(prop("list_records"), col_listview_data).Count)
+    End Sub
+
+    <Fact>
+    Public Sub free_source_lists_the_box_playlist()
+        select_source("FreeTv")
+        Assert.Equal("TV Un,TV Deux,TV Trois", names)
+        Assert.StartsWith("rtsp://mafreebox.freebox.fr/", channels(0)("list_item_code").ToString)
+    End Sub
+
+    <Fact>
+    Public Sub guide_is_downloaded_and_unpacked_but_not_loaded_without_its_database()
+        Dim l_xml As String = Path.Combine(Application.StartupPath, "plugins/037_MimeLor/complet.xml")
+        If File.Exists(l_xml) Then File.Delete(l_xml)
+        run("update_guide", Nothing)
+        Assert.Contains("<display-name>TV Deux</display-name>", File.ReadAllText(l_xml))
+        Assert.Contains(Today.ToString("yyyyMMdd") & "200000", File.ReadAllText(l_xml))
+        Assert.Equal("Erreur lors du chargement des données", prop("generation_progress"))
+        Assert.Equal(0, CType(prop("list_programs"), col_listview_data).Count)
+        run("record_program", 1)
+        Assert.Equal(0, CType(prop("list_records"), col_listview_data).Cast(Of cls_listview_data).Where(Function(l) l.t_info("list_item_record_type").ToString = "scheduled").Count)
+    End Sub
+
+    <Theory>
+    <InlineData("K!TV", "TV Un,TV Deux,TV Trois", "1,2,4")>
+    <InlineData("ProgDVB", "TV Un,TV Deux,Radio Une,TV Trois", "1,2,3,4")>
+    <InlineData("PouchinTV", "TV Un,TV Deux,TV Trois", "1,2,3")>
+    Public Sub program_driven_source_configured_lists_the_channels_of_its_files(ByVal e_source As String, ByVal e_names As String, ByVal e_codes As String)
+        select_source(e_source)
+        If e_source <> "PouchinTV" Then
+            run("configure_current_source", Nothing, 0, True, programs_dir & e_source & "/")
+        End If
+        Assert.Equal(e_names, names)
+        Assert.Equal(e_codes, String.Join(",", channels.Select(Function(c) c("list_item_code"))))
+    End Sub
+
+End Class
+
+''' <summary>
+''' Answers the dialogs as a user would, each with the next answer queued (a Func answers from the
+''' values shown), and keeps the messages shown.
+''' </summary>
+Public Class test_dialog
+    Implements i_dialog
+
+    Public answers As New Queue(Of Object)
+    Public messages As New List(Of String)
+
+    Private Function reply(ByVal e_msg As String, ByVal e_default As Object, Optional ByVal e_values As ArrayList = Nothing) As Object
+        messages.Add(e_msg)
+        If answers.Count = 0 Then Return e_default
+        Dim l_answer As Object = answers.Dequeue
+        If TypeOf l_answer Is Func(Of ArrayList, Object) Then Return CType(l_answer, Func(Of ArrayList, Object))(e_values)
+        Return l_answer
+    End Function
+
+    Public Function show_yes_no(ByVal e_msg As String) As Boolean Implements i_dialog.show_yes_no
+        Return CBool(reply(e_msg, False))
+    End Function
+    Public Sub show_wait(ByVal e_msg As String) Implements i_dialog.show_wait
+    End Sub
+    Public Sub close_wait() Implements i_dialog.close_wait
+    End Sub
+    Public Function show_choice(ByVal e_msg As String, ByVal e_choices As ArrayList) As Integer Implements i_dialog.show_choice
+        Return CInt(reply(e_msg, -1, e_choices))
+    End Function
+    Public Function show_numeric(ByVal e_msg As String, ByVal e_min As Integer, ByVal e_max As Integer, ByVal e_default_value As Integer, ByVal e_unity As String, ByVal e_step As Integer) As Integer Implements i_dialog.show_numeric
+        Return CInt(reply(e_msg, -1))
+    End Function
+    Public Sub show_info(ByVal e_msg As String) Implements i_dialog.show_info
+        messages.Add(e_msg)
+    End Sub
+    Public Function show_keyboard(ByVal e_msg As String, ByVal e_default_value As String) As String Implements i_dialog.show_keyboard
+        Return CStr(reply(e_msg, ""))
+    End Function
+    Public Sub show_alert(ByVal e_img As Drawing.Image, ByVal e_msg As String, ByVal e_delay As Integer) Implements i_dialog.show_alert
+        messages.Add(e_msg)
+    End Sub
+    Public Function show_date(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_date
+        Return CDate(reply(e_msg, e_default_value))
+    End Function
+    Public Function show_hour(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_hour
+        Return CDate(reply(e_msg, e_default_value))
+    End Function
+    Public Function show_selector(ByVal e_msg As String, ByVal e_choices As ArrayList, Optional ByVal e_selected_items As ArrayList = Nothing) As ArrayList Implements i_dialog.show_selector
+        Return CType(reply(e_msg, New ArrayList, e_choices), ArrayList)
+    End Function
+    Public Function show_directory_selector(ByVal e_msg As String) As String Implements i_dialog.show_directory_selector
+        Return CStr(reply(e_msg, ""))
+    End Function
+    Public Function show_file_selector(ByVal e_msg As String) As String Implements i_dialog.show_file_selector
+        Return CStr(reply(e_msg, ""))
+    End Function
+    Public Function show_image_selector(ByVal e_msg As String) As String Implements i_dialog.show_image_selector
+        Return CStr(reply(e_msg, ""))
+    End Function
+    Public Function show_shortcut(ByVal e_msg As String, ByVal e_default_shortcut As String) As String Implements i_dialog.show_shortcut
+        Return CStr(reply(e_msg, ""))
+    End Function
+    Public Sub show_sound() Implements i_dialog.show_sound
+    End Sub
+    Public Function show_sorter(ByVal e_msg As String, ByVal e_values As ArrayList) As ArrayList Implements i_dialog.show_sorter
+        Return CType(reply(e_msg, Nothing, e_values), ArrayList)
+    End Function
+    Public Function show_image_searcher(ByVal e_msg As String, ByVal e_keyword As String) As Drawing.Image Implements i_dialog.show_image_searcher
+        Return CType(reply(e_msg, Nothing), Drawing.Image)
+    End Function
+End Class
