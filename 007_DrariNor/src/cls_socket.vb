@@ -12,6 +12,12 @@ Public Class cls_socket
 
     Public Sub New(ByRef e_socket As System.Net.Sockets.Socket)
         socket = e_socket
+    End Sub
+
+    ''' <summary>
+    ''' Called once the owner listens to evt_msg_received, so that no message is raised before.
+    ''' </summary>
+    Public Sub start_receiving()
         Dim cb_msg_received As New AsyncCallback(AddressOf Me.handler)
         socket.BeginReceive(buffer, 0, k_buffer_size, Net.Sockets.SocketFlags.None, cb_msg_received, Nothing)
     End Sub

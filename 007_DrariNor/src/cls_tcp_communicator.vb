@@ -97,6 +97,7 @@ Public Class cls_tcp_communicator
             End Try
 
         Next
+        sockets.Clear()
 
         Try
             RaiseEvent evt_log("Fermeture du listener")
@@ -126,7 +127,7 @@ Public Class cls_tcp_communicator
 
     Private Sub start_listener()
         Try
-            listener = New System.Net.Sockets.TcpListener(cls_tools.get_current_ip2, port)
+            listener = New System.Net.Sockets.TcpListener(Net.IPAddress.Any, port)
             listener.Start()
         Catch ex As Exception
             RaiseEvent evt_log("Impossible d'initialiser le listener: " & ex.Message)
@@ -191,18 +192,14 @@ Public Class cls_tcp_communicator
                         x.Serialize(x_s, e_msg)
                         x_s.Write(end_marker, 0, end_marker.Length)
                         t_stream = x_s.ToArray()
-
-                        If TypeOf (e_msg.param2) Is System.Drawing.Image Then
-                            Dim writer As New System.Xml.XmlTextWriter("C:\Serialization_" & IIf(is_server, "server", "client").ToString & ".xml", System.Text.Encoding.ASCII)
-                            x.Serialize(writer, e_msg)
-                            writer.Close()
-                        End If
                 End Select
 
 
                 Dim cb_data_sent As AsyncCallback = AddressOf Me.handler
                 If Not IsNothing(s_socket.socket) Then
-                    s_socket.socket.BeginSend(t_stream, 0, t_stream.Length, Net.Sockets.SocketFlags.None, cb_data_sent, e_msg)
+                    ' Waits until the message is written, so that one sent just before disconnect (goodbye)
+                    ' goes out before the socket is closed.
+                    s_socket.socket.EndSend(s_socket.socket.BeginSend(t_stream, 0, t_stream.Length, Net.Sockets.SocketFlags.None, cb_data_sent, e_msg))
                 End If
             Else
                 RaiseEvent evt_msg_not_sent(e_msg)

@@ -125,6 +125,12 @@ Public Class cls_tcp_message : Implements Runtime.Serialization.ISerializable, S
                         prop.add(xml_node.Attributes("key").Value, xml_node.Attributes("value").Value)
                     Next
                     param2 = prop
+                Case "zalvivo.domotixproperties.col_listview_data"
+                    ' The list reads its own rows back (007 does not reference ZalviVo).
+                    param2 = Activator.CreateInstance(Type.GetType("ZalviVo.DomotixProperties.col_listview_data, ZalviVo"))
+                    reader.ReadStartElement("param2")
+                    CType(param2, System.Xml.Serialization.IXmlSerializable).ReadXml(reader)
+                    reader.ReadEndElement()
                 Case Else
                     reader.ReadElementString("param2")
                     param2 = ""
@@ -203,6 +209,20 @@ Public Class cls_tcp_message : Implements Runtime.Serialization.ISerializable, S
 
                         End Try
 
+
+                    Case "domotixtools.col_sh_data"
+                        ' Bind parameters, in the form ReadXml takes back.
+                        writer.WriteElementString("param2_type", "zalvivo.cls_sh_data")
+                        writer.WriteStartElement("param2")
+                        writer.WriteStartElement("col_sh_data")
+                        For Each l_data As DomotixTools.cls_sh_data In param2
+                            writer.WriteStartElement("sh_data")
+                            writer.WriteAttributeString("key", l_data.key)
+                            writer.WriteAttributeString("value", CStr(l_data.value))
+                            writer.WriteEndElement()
+                        Next
+                        writer.WriteEndElement()
+                        writer.WriteEndElement()
 
                     Case Else
                         writer.WriteElementString("param2_type", "")

@@ -32,6 +32,7 @@ Public Class col_socket : Inherits CollectionBase
         Me.InnerList.Add(e_value)
         ' Each added socket raises its messages through this collection's evt_msg_received.
         AddHandler e_value.evt_msg_received, AddressOf handler_msg_received
+        e_value.start_receiving()
     End Sub
 
     Public Sub add(ByVal e_value As Socket)
@@ -59,11 +60,12 @@ Public Class col_socket : Inherits CollectionBase
     End Sub
 
     ''' <summary>
-    ''' Returns the first entry whose get_ip equals e_ip, or Nothing when none matches.
+    ''' Returns the first entry whose get_ip equals e_ip, or Nothing when none matches. A socket whose
+    ''' peer has closed (readable with nothing to read) is passed over.
     ''' </summary>
     Public Function get_item_by_remote_ip(ByVal e_ip As String) As cls_socket
         For Each my_cls_socket As cls_socket In Me.InnerList
-            If my_cls_socket.get_ip() = e_ip Then
+            If Not (my_cls_socket.socket.Poll(0, SelectMode.SelectRead) AndAlso my_cls_socket.socket.Available = 0) AndAlso my_cls_socket.get_ip() = e_ip Then
                 Return my_cls_socket
             End If
         Next

@@ -17,8 +17,8 @@ Public Class communication_module
     Public WithEvents msg_format As cls_property_string
     Public WithEvents obj_communication As cls_tcp_communicator
 
-    Private bindings_client As New col_client_binding
-    Private bindings_server As New col_server_binding
+    Private bindings_client As col_client_binding
+    Private bindings_server As col_server_binding
 
     Private _communication_impossible As Boolean
 
@@ -110,6 +110,9 @@ Public Class communication_module
     End Sub
 
     Public Overrides Sub declare_properties(ByRef e_properties As DomotixProperties.col_properties)
+        ' Made here, before the listener starts, as this runs inside the base constructor.
+        bindings_client = New col_client_binding
+        bindings_server = New col_server_binding
         server_port = New cls_property_integer("server_port", module_name)
         e_properties.add(server_port)
         client_port = New cls_property_integer("client_port", module_name)
@@ -150,10 +153,11 @@ Public Class communication_module
         MyBase.create_objects()
         pref.add_parameter("server_port", "667", cls_pref.enum_parameter_type.[integer], "Port a ecouter pour le serveur", "", False, "", "Tous")
         pref.add_parameter("client_port", "666", cls_pref.enum_parameter_type.[integer], "Port écouté par les clients", "", False, "", "Tous")
-        pref.add_parameter("mode", "aucun", cls_pref.enum_parameter_type.[integer], "Mode client ou serveur", "", False, "", "Tous")
-        pref.add_parameter("enable_communication", "false", cls_pref.enum_parameter_type.[integer], "Activer la communication", "", False, "", "Tous")
-        pref.add_parameter("network_name", cls_computer.current_ip, cls_pref.enum_parameter_type.[integer], "Nom de l'ordinateur sur le réseau domotix", "", False, "", "Tous")
-        pref.add_parameter("msg_format", "binary", cls_pref.enum_parameter_type.[integer], "Format des msg echangés", "", False, "", "Tous")
+        pref.add_parameter("mode", "aucun", cls_pref.enum_parameter_type.[string], "Mode client ou serveur", "", False, "", "Tous")
+        pref.add_parameter("server_ip", "", cls_pref.enum_parameter_type.[string], "Adresse IP du serveur", "", False, "", "Tous")
+        pref.add_parameter("enable_communication", "false", cls_pref.enum_parameter_type.[boolean], "Activer la communication", "", False, "", "Tous")
+        pref.add_parameter("network_name", cls_computer.current_ip, cls_pref.enum_parameter_type.[string], "Nom de l'ordinateur sur le réseau domotix", "", False, "", "Tous")
+        pref.add_parameter("msg_format", "binary", cls_pref.enum_parameter_type.[string], "Format des msg echangés", "", False, "", "Tous")
         pref.save()
     End Sub
 
@@ -351,7 +355,7 @@ Public Class communication_module
             msg.to = server_ip.value
             msg.msg_type = enum_tcp_msg_type.bind_to_property
             msg.param1 = binding.property_name
-            msg.param2 = ""
+            msg.param2 = binding.targets.Item(0).get_bind_parameters
             obj_communication.send_msg(msg)
         Next
     End Sub

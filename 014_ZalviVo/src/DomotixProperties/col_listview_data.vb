@@ -219,7 +219,23 @@ Public Class col_listview_data
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' Reads back the rows WriteXml writes: values come back as text, pictures as images.
+    ''' </summary>
     Public Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
+        reader.MoveToContent()
+        For Each l_row As XmlElement In New XmlDocument().ReadNode(reader).SelectNodes("row")
+            Dim l_data As New cls_listview_data
+            l_data.index = CInt(l_row.GetAttribute("index"))
+            For Each l_info As XmlElement In l_row.SelectNodes("info")
+                If l_info.GetAttribute("type") = "system.drawing.bitmap" Then
+                    l_data.add_info(l_info.GetAttribute("name"), Image.FromStream(New MemoryStream(Convert.FromBase64String(l_info.InnerText))))
+                Else
+                    l_data.add_info(l_info.GetAttribute("name"), l_info.InnerText)
+                End If
+            Next
+            Me.InnerList.Add(l_data)
+        Next
     End Sub
 
     ''' <summary>

@@ -1,0 +1,124 @@
+Imports ZalviVo
+Imports ZalviVo.DomotixProperties
+
+''' <summary>
+''' Two Domotix linked over TCP on 127.0.0.1 (014 communication_module over 007): the program's
+''' module, set up through its screen's dialogs as a client and restarted as the program's next start
+''' does, and a second one started from its own prefs as a server, as a second program would.
+''' </summary>
+Public Class communication_tests
+    Implements IDisposable
+
+    Private Shared server As communication_module
+    Private dialog As New apps_dialog
+
+    Public Sub New()
+        test_env.start_program()
+        cls_binder.dialog_manager = dialog
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        dialog.answers.Enqueue(0)
+        cls_binder.execute("communication_module.set_mode_value", "", Nothing)
+        dialog.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' This run's ports, below 10000 as the port dialog takes them.
+    ''' </summary>
+    Private Shared Function port(ByVal e_offset As Integer) As Integer
+        Return 1024 + (test_env.web_port + e_offset) Mod 8000
+    End Function
+
+    ''' <summary>
+    ''' The user's answers on the communication screen: server address, ports, name, format, mode.
+    ''' </summary>
+    Private Sub configure(ByVal e_format As Integer, ByVal e_server_port As Integer)
+        For Each l_answer As Object In New Object() {"127.0.0.1", e_server_port, port(1), "salon", e_format, 1}
+            dialog.answers.Enqueue(l_answer)
+        Next
+        For Each l_method As String In New String() {"server_ip", "server_port", "client_port", "network_name", "msg_format", "mode"}
+            cls_binder.execute("communication_module.set_" & l_method & "_value", "", Nothing)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Unloads the program's module (goodbye) and loads it again from its prefs (hello).
+    ''' </summary>
+    Private Shared Sub restart()
+        Dim l_referer = cls_binder.h_modules.get_item_by_name("communication_module")
+        l_referer.objet.Dispose()
+        communication_module.instance = Nothing
+        l_referer.objet = communication_module.instance
+    End Sub
+
+    ''' <summary>
+    ''' Starts the server endpoint once, then links the program's module to it as a client.
+    ''' </summary>
+    Private Sub link(ByVal e_format As Integer)
+        If IsNothing(server) Then
+            Dim l_dir As String = test_env.new_temp_dir & "/"
+            Dim l_pref As New DomotixTools.cls_pref(l_dir & "pref_communication_module.xml")
+            l_pref.set_param("mode", "server")
+            l_pref.set_param("server_port", port(0).ToString)
+            l_pref.set_param("client_port", port(1).ToString)
+            l_pref.save()
+            server = New communication_module("", l_dir)
+            Threading.Thread.Sleep(500)
+        End If
+        configure(e_format, port(0))
+        restart()
+    End Sub
+
+    <Fact>
+    Public Sub configuration_is_kept_in_the_prefs()
+        configure(1, port(2))
+        Dim l_pref As New DomotixTools.cls_pref(Path.Combine(Application.StartupPath, "pref/communication_module/pref_communication_module.xml"))
+        For Each l_param As String() In {({"server_ip", "127.0.0.1"}), ({"server_port", port(2).ToString}), ({"client_port", port(1).ToString}), ({"network_name", "salon"}), ({"msg_format", "xml"}), ({"mode", "client"})}
+            Assert.Equal(l_param(1), l_pref.get_param(l_param(0)))
+        Next
+    End Sub
+
+    <Theory, InlineData(0), InlineData(1)>
+    Public Sub client_shows_server_properties_and_their_changes(ByVal e_format As Integer)
+        link(e_format)
+        Dim l_target As New test_target
+        cls_binder.bind_property_to_src("server.parameter.enable_animations", l_target)
+        cls_binder.bind_property_to_src("server.skins.list_skin", l_target)
+        Assert.True(test_env.wait_for(Function() l_target.values.Count = 2))
+        Dim l_list As col_listview_data = l_target.values("server.skins.list_skin")
+        Assert.Contains("plain", l_list.Cast(Of cls_listview_data).Select(Function(d) CStr(d.get_info("list_item_name"))))
+
+        ' A change on the server's side (its module in this process) reaches the client.
+        Dim l_animations As Boolean = CBool(l_target.values("server.parameter.enable_animations"))
+        cls_binder.execute("parameter.toggle_animations", "", Nothing)
+        Assert.True(test_env.wait_for(Function() CBool(l_target.values("server.parameter.enable_animations")) <> l_animations))
+        cls_binder.execute("parameter.toggle_animations", "", Nothing)
+    End Sub
+
+    <Theory, InlineData(0), InlineData(1)>
+    Public Sub server_execute_runs_a_method_on_the_server(ByVal e_format As Integer)
+        link(e_format)
+        cls_binder.execute("communication_module.server_execute", "navigator.show_screen|system", Nothing)
+        Assert.True(test_env.wait_for(Function() AlriLor.cls_navigator.current_screen.name = "system"))
+        cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
+    End Sub
+
+    <Theory, InlineData(0), InlineData(1)>
+    Public Sub client_joining_and_leaving_is_shown_on_the_server(ByVal e_format As Integer)
+        link(e_format)
+        Assert.True(test_env.wait_for(Function() dialog.shown.Contains("salon connecté")), "join")
+        SyncLock dialog.shown
+            dialog.shown.Clear()
+        End SyncLock
+        restart()
+        Assert.True(test_env.wait_for(Function() dialog.shown.Contains("Déconnexion de salon")), "leave")
+    End Sub
+
+    <Fact>
+    Public Sub a_server_that_is_not_there_is_told()
+        configure(0, port(2))
+        restart()
+        Assert.Contains("Impossible de joindre le serveur !", dialog.shown)
+    End Sub
+End Class
