@@ -116,6 +116,7 @@ Public Class internet
 
             ' Enregistrement de la page d'accueil
             pref.set_param("home_page", val_t)
+            pref.save()
 
             ' Changement de la propriété
             home_page.value = val_t

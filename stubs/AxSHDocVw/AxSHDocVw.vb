@@ -1,7 +1,8 @@
 ' Stand-in for the Internet Explorer browser control (AxSHDocVw/SHDocVw), a renderer that can't
 ' be had here: it loads each page through the default proxy, keeps the URL, the title, the
-' history and the page state the code reads (scroll position, value typed into the page), raises
-' the navigation events, and draws nothing of the page.
+' history and the page state the code reads (scroll position, value typed into the page, the last
+' click), raises the navigation events and asks for the new windows a page's script opens
+' (window.open), and draws nothing of the page.
 Imports System.Net
 Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
@@ -57,8 +58,20 @@ Namespace AxSHDocVw
     End Class
 
     Public Class cls_element
-        Public scrollTop As Integer
+        Private _scroll_top As Integer
         Public value As String = ""
+
+        ''' <summary>
+        ''' As in a page, the scroll position stops at the top.
+        ''' </summary>
+        Public Property scrollTop() As Integer
+            Get
+                Return _scroll_top
+            End Get
+            Set(ByVal value As Integer)
+                _scroll_top = Math.Max(0, value)
+            End Set
+        End Property
     End Class
 
     Public Class AxWebBrowser
@@ -74,6 +87,17 @@ Namespace AxSHDocVw
         Private _document As New cls_document
         Private _ready_state As SHDocVw.tagREADYSTATE = SHDocVw.tagREADYSTATE.READYSTATE_UNINITIALIZED
         Public zoom As Integer = 3
+        ''' <summary>
+        ''' Where the page was last clicked, in the control's coordinates.
+        ''' </summary>
+        Public last_click As Drawing.Point
+
+        ''' <summary>
+        ''' The keys stay with the program's window, which reads the remote's commands.
+        ''' </summary>
+        Public Sub New()
+            SetStyle(ControlStyles.Selectable, False)
+        End Sub
 
         Public ReadOnly Property LocationURL() As String
             Get
@@ -98,11 +122,17 @@ Namespace AxSHDocVw
             Navigate2(e_url)
         End Sub
 
+        ''' <summary>
+        ''' An address without a scheme that is no file is a web address, kept in its full form.
+        ''' </summary>
         Public Sub Navigate2(ByVal e_url As Object)
+            Dim l_url As String = e_url.ToString
+            If Not l_url.Contains("://") AndAlso Not IO.File.Exists(l_url) Then l_url = "http://" & l_url
+            If l_url.StartsWith("http") Then l_url = New Uri(l_url).AbsoluteUri
             While history.Count > position + 1
                 history.RemoveAt(history.Count - 1)
             End While
-            history.Add(e_url.ToString)
+            history.Add(l_url)
             position = history.Count - 1
             load()
         End Sub
@@ -133,29 +163,37 @@ Namespace AxSHDocVw
             _document = New cls_document
             RaiseEvent StatusTextChange(Me, New DWebBrowserEvents2_StatusTextChangeEvent With {.text = "Ouverture de " & l_url})
             Try
-                If l_url.Contains("://") AndAlso Not l_url.StartsWith("file:") Then
+                If l_url.StartsWith("http") Then
                     Using l_client As New WebClient
-                        _document.html = l_client.DownloadString(If(l_url.StartsWith("http"), l_url, "http://" & l_url))
+                        _document.html = l_client.DownloadString(l_url)
                     End Using
                 Else
                     _document.html = IO.File.ReadAllText(l_url.Replace("file:///", ""))
                 End If
                 Dim l_title As Match = Regex.Match(_document.html, "<title>(.*?)</title>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-                If l_title.Success Then _document.title = l_title.Groups(1).Value.Trim
+                If l_title.Success Then _document.title = WebUtility.HtmlDecode(l_title.Groups(1).Value.Trim)
             Catch ex As Exception
                 RaiseEvent NavigateError(Me, New DWebBrowserEvents2_NavigateErrorEvent With {.uRL = l_url, .statusCode = ex.Message})
             End Try
             _ready_state = SHDocVw.tagREADYSTATE.READYSTATE_COMPLETE
             RaiseEvent NavigateComplete2(Me, New DWebBrowserEvents2_NavigateComplete2Event With {.uRL = l_url})
             RaiseEvent StatusTextChange(Me, New DWebBrowserEvents2_StatusTextChangeEvent With {.text = "Terminé"})
+            For Each l_popup As Match In Regex.Matches(_document.html, "window\.open\(\s*['""]([^'""]+)['""]")
+                open_popup(l_popup.Groups(1).Value)
+            Next
         End Sub
 
         ''' <summary>
-        ''' A page asking for a new window, as a link with a target does.
+        ''' A page asking for a new window.
         ''' </summary>
-        Public Sub open_popup(ByVal e_url As String)
+        Private Sub open_popup(ByVal e_url As String)
             Dim l_event As New DWebBrowserEvents2_NewWindow3Event With {.bstrUrl = e_url}
             RaiseEvent NewWindow3(Me, l_event)
+        End Sub
+
+        Protected Overrides Sub OnMouseClick(ByVal e As MouseEventArgs)
+            last_click = e.Location
+            MyBase.OnMouseClick(e)
         End Sub
     End Class
 End Namespace

@@ -1,9 +1,9 @@
 /* Stand-in for user32.dll, built into libuser32.so beside the program: there are no Windows
    windows here. The calls on a window (find one by its title, raise it and give it the focus,
-   read which has the focus, put it inside another, move it) answer from the X display, through
-   libX11 loaded at run time, a handle being the X window id; with no display they fail as Windows
-   does for a missing window, and so do the other window calls. Registered messages and hooks are
-   kept as Windows keeps them. */
+   read which has the focus, put it inside another, move it) and the mouse buttons answer from
+   the X display, through libX11 loaded at run time, a handle being the X window id; with no
+   display they fail as Windows does for a missing window, and so do the other window calls.
+   Registered messages and hooks are kept as Windows keeps them. */
 #define _GNU_SOURCE
 #include <string.h>
 #include <stdlib.h>
@@ -120,7 +120,25 @@ int MoveWindow(void *hwnd, int x, int y, int w, int h, int repaint)
 long SendMessageA(void *hwnd, int msg, long wparam, long lparam) { return 0; }
 int GetWindowLongA(void *hwnd, int index) { return 0; }
 int SetWindowLongA(void *hwnd, int index, int value) { return 0; }
-void mouse_event(int flags, int dx, int dy, int buttons, int extra) { }
+/* The buttons pressed and released at the cursor are made on the X display through the XTest
+   extension (libXtst loaded at run time); moves and the wheel are not made. */
+void mouse_event(int flags, int dx, int dy, int buttons, int extra)
+{
+    static int (*fake_button)(void *, unsigned int, int, unsigned long);
+    static const int downs[] = {0x2, 0x8, 0x20}, ups[] = {0x4, 0x10, 0x40}, x_buttons[] = {1, 3, 2};
+    void *xtst;
+    int i;
+    if (!x_open()) return;
+    if (!fake_button) {
+        if (!(xtst = dlopen("libXtst.so.6", RTLD_LAZY))) return;
+        fake_button = dlsym(xtst, "XTestFakeButtonEvent");
+    }
+    for (i = 0; i < 3; i++) {
+        if (flags & downs[i]) fake_button(dpy, x_buttons[i], 1, 0);
+        if (flags & ups[i]) fake_button(dpy, x_buttons[i], 0, 0);
+    }
+    x_flush();
+}
 
 /* The same string always gives the same message number, from 0xC000 up. */
 unsigned int RegisterWindowMessageA(const char *name)
