@@ -15,8 +15,11 @@ Public Class ws_log
         Dim l_args As Dictionary(Of String, String) = Nothing
         Dim l_operation As String = soap_call(e_request, l_args)
         If l_operation <> "log" And l_operation <> "unlog" Then Return not_found(e_request)
-        Directory.CreateDirectory(data_path("ws_log"))
-        File.AppendAllText(Path.Combine(data_path("ws_log"), "calls.txt"), Now.ToString("s") & " " & l_operation & vbLf)
+        ' log is sent without waiting and unlog right after it: the lock keeps both lines.
+        SyncLock Me
+            Directory.CreateDirectory(data_path("ws_log"))
+            File.AppendAllText(Path.Combine(data_path("ws_log"), "calls.txt"), Now.ToString("s") & " " & l_operation & vbLf)
+        End SyncLock
         Return soap_reply(l_operation, "http://www.services-host.example/", "")
     End Function
 End Class
