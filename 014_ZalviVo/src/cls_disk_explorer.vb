@@ -71,7 +71,7 @@ Public Class cls_disk_explorer
                 'Ajout du fichier au resultat
                 fichier = New cls_explorer_item
                 'Mise à jour du nom du fichier'
-                fichier.text = path.Substring(path.LastIndexOf("\") + 1)
+                fichier.text = path.Substring(path.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
 
                 'Mise à jour du path'
                 fichier.path = path
@@ -152,7 +152,7 @@ Public Class cls_disk_explorer
                     folder = New cls_explorer_item
 
                     'Mise à jour du nom du dossier'
-                    folder.text = path.Substring(path.LastIndexOf("\") + 1)
+                    folder.text = path.Substring(path.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
 
                     'Mise à jour du path et du type
                     folder.path = path + "\"

@@ -221,7 +221,7 @@ Public Class cls_property_explorer
 
     Private Function is_position_path(ByVal e_string As String) As Boolean
         If Not IsNothing(e_string) Then
-            Dim my_regex_string As String = "\d(\\\d)*"
+            Dim my_regex_string As String = "^\d+(\\\d+)*$"
             Dim my_regex As New Text.RegularExpressions.Regex(my_regex_string)
             Return my_regex.IsMatch(e_string)
         Else
