@@ -55,7 +55,7 @@ Public Class apps_download_update_tests
         Assert.True(apps_env.wait_for(Function() File.Exists(l_folder & "update_log.txt")))
         For Each l_process As String In Directory.GetDirectories("/proc")
             Try
-                If File.ReadAllText(l_process & "/cmdline").Contains(l_folder.TrimEnd("/"c) & "\DomotixUpdator.exe") Then Process.GetProcessById(CInt(Path.GetFileName(l_process))).Kill()
+                If File.ReadAllText(l_process & "/cmdline").Replace("\", "/").Contains(l_folder & "DomotixUpdator.exe") Then Process.GetProcessById(CInt(Path.GetFileName(l_process))).Kill()
             Catch ex As Exception
             End Try
         Next
