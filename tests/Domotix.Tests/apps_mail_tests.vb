@@ -25,7 +25,7 @@ Public Class apps_mail_tests
             Using New Net.Sockets.TcpClient("127.0.0.1", pop3_port)
             End Using
         Catch ex As Exception
-            Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Application.StartupPath, "stub_pop3.exe") & """ " & pop3_port & " """ & mailbox & """") With {.UseShellExecute = False})
+            test_env.start_stub("stub_pop3.exe", pop3_port & " '" & mailbox & "'")
             Threading.Thread.Sleep(1500)
         End Try
         dialog.answers.Enqueue(True)

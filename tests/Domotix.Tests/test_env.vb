@@ -62,8 +62,7 @@ Public Class test_env
     ''' </summary>
     Public Shared Sub start_web()
         If Not IsNothing(web_process) Then Exit Sub
-        web_process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Application.StartupPath, "stub_web.exe") & """ " & web_port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() If Not web_process.HasExited Then web_process.Kill()
+        web_process = start_stub("stub_web.exe", CStr(web_port))
         wait_for(Function()
                      Try
                          Using New Net.Sockets.TcpClient("127.0.0.1", web_port)
@@ -74,6 +73,16 @@ Public Class test_env
                      End Try
                  End Function)
     End Sub
+
+    ''' <summary>
+    ''' Starts a stand-in of bin/ (mono e_exe e_arguments) with a watcher that ends it once this test
+    ''' process is gone: the test host is killed at the end of a run, so no exit handler runs.
+    ''' </summary>
+    Public Shared Function start_stub(ByVal e_exe As String, ByVal e_arguments As String) As Process
+        Dim l_command As String = "mono '" & Path.Combine(Application.StartupPath, e_exe) & "' " & e_arguments & " & p=$!; " & _
+            "while kill -0 " & Process.GetCurrentProcess.Id & " && kill -0 $p; do sleep 1; done 2>/dev/null; kill $p"
+        Return Process.Start(New ProcessStartInfo("bash", "-c """ & l_command & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+    End Function
 
     Private Shared program_thread As Threading.Thread
 
