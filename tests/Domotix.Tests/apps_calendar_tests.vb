@@ -8,7 +8,7 @@ Imports ZalviVo.DomotixProperties
 Public Class apps_calendar_tests
     Implements IDisposable
 
-    Private dialog As apps_dialog
+    Private dialog As test_dialog
     Private culture As CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
     Public Sub New()
@@ -82,7 +82,7 @@ Public Class apps_calendar_tests
         Dim l_num As Object = rdv()("cal_num")
         cls_binder.execute("domotix_calendar.add_rdv", l_day.ToShortDateString, Nothing)
 
-        apps_env.restart("domotix_calendar")
+        test_env.restart("domotix_calendar")
         cls_binder.execute("domotix_calendar.set_current_rdv", l_num, Nothing)
         Assert.Equal("Dentiste", rdv()("cal_subject"))
         Assert.Equal(l_day.ToShortDateString, rdv()("cal_date"))
@@ -124,10 +124,10 @@ Public Class apps_calendar_tests
         Dim l_timer As Threading.Timer = CType(cls_binder.h_modules.get_item_by_name("domotix_calendar").objet.GetType.GetField("tim", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(cls_binder.h_modules.get_item_by_name("domotix_calendar").objet), Threading.Timer)
         Dim l_text As String = "Rappel : le " & Date.Today.ToShortDateString & " à " & l_hour.ToString("HH:mm") & " : Appeler Paul"
         l_timer.Change(0, 60000)
-        Assert.True(apps_env.wait_for(Function() dialog.shown.Contains(l_text)))
+        Assert.True(test_env.wait_for(Function() dialog.infos.Contains(l_text)))
         l_timer.Change(0, 60000)
         Threading.Thread.Sleep(500)
-        Assert.Single(dialog.shown, l_text)
+        Assert.Single(dialog.infos, l_text)
     End Sub
 
 End Class

@@ -7,7 +7,7 @@ Imports ZalviVo.DomotixProperties
 Public Class apps_file_manager_tests
     Implements IDisposable
 
-    Private dialog As apps_dialog
+    Private dialog As test_dialog
     Private root As String
 
     Public Sub New()
@@ -67,7 +67,7 @@ Public Class apps_file_manager_tests
         dialog.answers.Enqueue(True)
         cls_binder.execute("domotix_file_manager.delete", root & "dest/c.txt", Nothing)
         Assert.False(File.Exists(root & "dest/c.txt"))
-        Assert.DoesNotContain(dialog.shown, Function(l_msg) l_msg.StartsWith("Impossible"))
+        Assert.DoesNotContain(dialog.infos, Function(l_msg) l_msg.StartsWith("Impossible"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -7,7 +7,7 @@ Imports ZalviVo.DomotixProperties
 Public Class apps_mail_tests
     Implements IDisposable
 
-    Private dialog As apps_dialog
+    Private dialog As test_dialog
     Private mailbox As String
     Private pop3_port As Integer
 
@@ -53,7 +53,7 @@ Public Class apps_mail_tests
         For Each l_method As String In New String() {"set_pop", "set_port", "set_login", "set_password"}
             cls_binder.execute("mail." & l_method, Nothing, Nothing)
         Next
-        Assert.True(apps_env.wait_for(Function() state() = "Mise à jour terminée" Or state() = "Communication avec le serveur impossible !"))
+        Assert.True(test_env.wait_for(Function() state() = "Mise à jour terminée" Or state() = "Communication avec le serveur impossible !"))
     End Sub
 
     <Fact>
@@ -66,12 +66,12 @@ Public Class apps_mail_tests
             Assert.Equal(1, messages.Count)
             Assert.Equal(1, CType(apps_env.prop("mail", "new_message_count"), cls_property_integer).value)
             Assert.Contains("mail.new_mail", l_events)
-            Assert.Contains("Nouveau message de Alice <alice@mail.example>", dialog.shown)
+            Assert.Contains("alert:Nouveau message de Alice <alice@mail.example>", dialog.calls)
 
             File.WriteAllText(Path.Combine(mailbox, "2.eml"), "Message-ID: <2@mail.example>" & vbLf & "From: bob@mail.example" & vbLf & "Subject: Dîner" & vbLf & vbLf & "A ce soir." & vbLf)
             CType(apps_env.prop("mail", "state"), cls_property_string).value = ""
             cls_binder.execute("mail.connect", Nothing, Nothing)
-            Assert.True(apps_env.wait_for(Function() state() = "Mise à jour terminée"))
+            Assert.True(test_env.wait_for(Function() state() = "Mise à jour terminée"))
         Finally
             RemoveHandler cls_binder.evt_event_raised, l_handler
         End Try
@@ -119,7 +119,7 @@ Public Class apps_mail_tests
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         dialog.Dispose()
-        apps_env.restart("mail")
+        test_env.restart("mail")
         Directory.Delete(Path.Combine(Application.StartupPath, "pref/mail"), True)
     End Sub
 

@@ -10,7 +10,7 @@ Imports AlriLor
 Public Class apps_programs_tests
     Implements IDisposable
 
-    Private dialog As apps_dialog
+    Private dialog As test_dialog
     Private folder As String
 
     Public Sub New()
@@ -64,7 +64,7 @@ Public Class apps_programs_tests
     Public Sub entry_is_edited_kept_listed_by_category_and_deleted()
         create("Horloge")
 
-        apps_env.restart("programs")
+        test_env.restart("programs")
         Assert.Equal(New String() {"Tous les programmes", "Outils"}, catalogue("").ToArray)
         Assert.Equal(New String() {"Horloge"}, catalogue("Outils").ToArray)
         Dim l_xml As New Xml.XmlDocument

@@ -9,7 +9,7 @@ Imports ZalviVo.DomotixProperties
 Public Class apps_download_update_tests
     Implements IDisposable
 
-    Private dialog As apps_dialog
+    Private dialog As test_dialog
 
     Public Sub New()
         dialog = apps_env.init("domotix_update")
@@ -33,11 +33,11 @@ Public Class apps_download_update_tests
         Assert.False(update_available)
 
         check(True)
-        Assert.True(apps_env.wait_for(AddressOf update_available))
+        Assert.True(test_env.wait_for(AddressOf update_available))
         Assert.Equal("2.10.0.1 (beta)", CType(apps_env.prop("domotix_update", "update_version"), cls_property_string).value)
         Assert.Equal("Bêta : calendrier et courrier revus", CType(apps_env.prop("domotix_update", "update_description"), cls_property_string).value)
 
-        apps_env.restart("domotix_update")
+        test_env.restart("domotix_update")
         Assert.True(CType(apps_env.prop("domotix_update", "enable_beta_update"), cls_property_boolean).value)
         Assert.True(CType(apps_env.prop("domotix_update", "enable_stable_update"), cls_property_boolean).value)
     End Sub
@@ -46,13 +46,13 @@ Public Class apps_download_update_tests
     Public Sub update_downloads_and_unzips_the_version_then_starts_the_updater()
         Dim l_folder As String = Path.Combine(Application.StartupPath, "update") & "/"
         check(True)
-        Assert.True(apps_env.wait_for(AddressOf update_available))
+        Assert.True(test_env.wait_for(AddressOf update_available))
 
         cls_binder.execute("domotix_update.update", Nothing, Nothing)
 
         Assert.False(dialog.waiting)
         Assert.Equal("Domotix 2.10.0.1 (beta)" & vbLf, File.ReadAllText(l_folder & "files/update_note.txt"))
-        Assert.True(apps_env.wait_for(Function() File.Exists(l_folder & "update_log.txt")))
+        Assert.True(test_env.wait_for(Function() File.Exists(l_folder & "update_log.txt")))
         For Each l_process As String In Directory.GetDirectories("/proc")
             Try
                 If File.ReadAllText(l_process & "/cmdline").Replace("\", "/").Contains(l_folder & "DomotixUpdator.exe") Then Process.GetProcessById(CInt(Path.GetFileName(l_process))).Kill()

@@ -7,19 +7,17 @@ Imports ZalviVo.DomotixProperties
 ''' </summary>
 Public Class cinema_tests
     Implements IDisposable
-    Private dialog As New info2_dialog
-    Private program_dialog As i_dialog
+    Private dialog As New test_dialog
 
     Public Sub New()
         test_env.start_program()
         test_env.start_web()
         Environment.SetEnvironmentVariable("TEMP", Path.GetTempPath)
-        program_dialog = cls_binder.dialog_manager
-        cls_binder.dialog_manager = dialog
+        dialog.install()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        cls_binder.dialog_manager = program_dialog
+        dialog.Dispose()
     End Sub
 
     Private Shared Function list(ByVal e_name As String) As col_listview_data
@@ -40,12 +38,6 @@ Public Class cinema_tests
         Return list("list_films")
     End Function
 
-    Private Shared Sub restart()
-        Dim l_referer = cls_binder.h_modules.get_item_by_name("cinema")
-        l_referer.objet.Dispose()
-        l_referer.objet = Nothing
-    End Sub
-
     ''' <summary>
     ''' Puts the cinema e_choice of those whose postcode starts with e_postcode into slot e_slot.
     ''' </summary>
@@ -60,7 +52,7 @@ Public Class cinema_tests
     <Fact>
     Public Sub a_favourite_cinema_is_picked_into_a_slot_and_kept_across_a_restart()
         pick(7, "75", 1)
-        restart()
+        test_env.restart("cinema")
         Dim l_codes As String() = column(list("list_cinema"), "list_item_code")
         Assert.Equal({"current_week", "next_week"}, l_codes.Take(2))
         Assert.Equal("0001", l_codes.Last)
@@ -92,7 +84,7 @@ Public Class cinema_tests
             Assert.Equal("Pathé Bellecour", l_films(1).get_info("list_item_cinema"))
             Assert.Contains(": 17:00, ", l_films(1).get_info("list_item_cinema_hours"))
             Assert.Null(l_films(1).get_info("list_item_img"))
-            restart()
+            test_env.restart("cinema")
         Next
     End Sub
 
@@ -111,7 +103,7 @@ Public Class cinema_tests
     <Fact>
     Public Sub in_spanish_the_films_towns_and_cinemas_come_from_the_spanish_site()
         DomotixTools.cls_translation.language = DomotixTools.cls_translation.enum_languages.espanol
-        restart()
+        test_env.restart("cinema")
         Try
             Assert.Equal({"El gran viaje", "Cosmos 2050"}, column(films("current_week"), "list_item_title").Select(Function(t) t.Trim))
             Assert.Equal({"La última marea"}, column(films("next_week"), "list_item_title").Select(Function(t) t.Trim))
@@ -128,7 +120,7 @@ Public Class cinema_tests
             Assert.Equal(120, CType(l_film.get_info("list_item_img"), Drawing.Image).Width)
         Finally
             DomotixTools.cls_translation.language = DomotixTools.cls_translation.enum_languages.francais
-            restart()
+            test_env.restart("cinema")
         End Try
     End Sub
 

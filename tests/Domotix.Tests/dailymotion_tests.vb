@@ -7,19 +7,17 @@ Imports ZalviVo.DomotixProperties
 ''' </summary>
 Public Class dailymotion_tests
     Implements IDisposable
-    Private dialog As New info2_dialog
-    Private program_dialog As i_dialog
+    Private dialog As New test_dialog
 
     Public Sub New()
         test_env.start_program()
         test_env.start_web()
         Environment.SetEnvironmentVariable("TEMP", Path.GetTempPath)
-        program_dialog = cls_binder.dialog_manager
-        cls_binder.dialog_manager = dialog
+        dialog.install()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        cls_binder.dialog_manager = program_dialog
+        dialog.Dispose()
     End Sub
 
     ''' <summary>
@@ -71,9 +69,7 @@ Public Class dailymotion_tests
         Dim l_url_bears As String = run("browse_category", "animals")(3).get_info("list_item_url")
         cls_binder.execute("dailymotion.add_to_favorites", l_url_bears, Nothing)
 
-        Dim l_referer = cls_binder.h_modules.get_item_by_name("dailymotion")
-        l_referer.objet.Dispose()
-        l_referer.objet = Nothing
+        test_env.restart("dailymotion")
         Dim l_favorites As col_listview_data = run("browse_category", "favorites")
         Assert.Equal({"Les ours du Canada"}, titles(l_favorites))
         Assert.Equal("04:00", l_favorites(0).get_info("list_item_duration"))

@@ -2,65 +2,6 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The dialogs as the domotique tests answer them: each question takes the next queued answer.
-''' </summary>
-Public Class domo_dialog
-    Implements i_dialog
-
-    Public answers As New Queue(Of Object)
-
-    Public Function show_yes_no(ByVal e_msg As String) As Boolean Implements i_dialog.show_yes_no
-        Return CBool(answers.Dequeue)
-    End Function
-    Public Sub show_wait(ByVal e_msg As String) Implements i_dialog.show_wait
-    End Sub
-    Public Sub close_wait() Implements i_dialog.close_wait
-    End Sub
-    Public Function show_choice(ByVal e_msg As String, ByVal e_choices As ArrayList) As Integer Implements i_dialog.show_choice
-        Return CInt(answers.Dequeue)
-    End Function
-    Public Function show_numeric(ByVal e_msg As String, ByVal e_min As Integer, ByVal e_max As Integer, ByVal e_default_value As Integer, ByVal e_unity As String, ByVal e_step As Integer) As Integer Implements i_dialog.show_numeric
-        Return CInt(answers.Dequeue)
-    End Function
-    Public Sub show_info(ByVal e_msg As String) Implements i_dialog.show_info
-    End Sub
-    Public Function show_keyboard(ByVal e_msg As String, ByVal e_default_value As String) As String Implements i_dialog.show_keyboard
-        Return CStr(answers.Dequeue)
-    End Function
-    Public Sub show_alert(ByVal e_img As Drawing.Image, ByVal e_msg As String, ByVal e_delay As Integer) Implements i_dialog.show_alert
-    End Sub
-    Public Function show_date(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_date
-        Return e_default_value
-    End Function
-    Public Function show_hour(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_hour
-        Return e_default_value
-    End Function
-    Public Function show_selector(ByVal e_msg As String, ByVal e_choices As ArrayList, Optional ByVal e_selected_items As ArrayList = Nothing) As ArrayList Implements i_dialog.show_selector
-        Return e_selected_items
-    End Function
-    Public Function show_directory_selector(ByVal e_msg As String) As String Implements i_dialog.show_directory_selector
-        Return ""
-    End Function
-    Public Function show_file_selector(ByVal e_msg As String) As String Implements i_dialog.show_file_selector
-        Return ""
-    End Function
-    Public Function show_image_selector(ByVal e_msg As String) As String Implements i_dialog.show_image_selector
-        Return ""
-    End Function
-    Public Function show_shortcut(ByVal e_msg As String, ByVal e_default_shortcut As String) As String Implements i_dialog.show_shortcut
-        Return e_default_shortcut
-    End Function
-    Public Sub show_sound() Implements i_dialog.show_sound
-    End Sub
-    Public Function show_sorter(ByVal e_msg As String, ByVal e_values As ArrayList) As ArrayList Implements i_dialog.show_sorter
-        Return e_values
-    End Function
-    Public Function show_image_searcher(ByVal e_msg As String, ByVal e_keyword As String) As Drawing.Image Implements i_dialog.show_image_searcher
-        Return Nothing
-    End Function
-End Class
-
-''' <summary>
 ''' The home-automation plug-in (016 domotique) with its X10 controllers (004) on the powerline
 ''' stand-ins (stubs/DwellNet, stubs/ActiveHomeScriptLib) and its web components on the relay box
 ''' of the web stand-in.
@@ -68,8 +9,7 @@ End Class
 Public Class domo_tests
     Implements IDisposable
 
-    Private Shared dialog As New domo_dialog
-    Private program_dialog As i_dialog = cls_binder.dialog_manager
+    Private Shared dialog As New test_dialog With {.strict = True}
     Private Shared types As String() = {"X10 AM12", "X10 AW12", "X10 LM12", "X10 LM15", "X10 LW12", "X10 SW10", "X10 SWM1P", "EXE ACTION", "WEB ACTION", "WEB LAMP", "WEB STORE"}
 
     ''' <summary>
@@ -79,8 +19,7 @@ Public Class domo_tests
     Public Sub New()
         test_env.init()
         test_env.start_web()
-        program_dialog = cls_binder.dialog_manager
-        cls_binder.dialog_manager = dialog
+        dialog.install()
         dialog.answers.Clear()
         If Not cls_binder.h_modules.does_module_exist("test_module") Then cls_binder.discover_modules(Application.StartupPath & "\test_plugins")
         If Not cls_binder.h_modules.does_module_exist("domotique") Then cls_binder.discover_modules(Application.StartupPath & "\plugins")
@@ -100,9 +39,7 @@ Public Class domo_tests
     ''' Runs a method of the module as a screen does, the dialogs taking e_answers, all of them.
     ''' </summary>
     Private Shared Sub run(ByVal e_method As String, ByVal e_param As Object, ByVal e_param2 As Object, ByVal ParamArray e_answers As Object())
-        For Each l_answer As Object In e_answers
-            dialog.answers.Enqueue(l_answer)
-        Next
+        dialog.answer_with(e_answers)
         cls_binder.execute("domotique." & e_method, e_param, e_param2)
         Assert.Empty(dialog.answers)
     End Sub
@@ -315,6 +252,6 @@ Public Class domo_tests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        cls_binder.dialog_manager = program_dialog
+        dialog.Dispose()
     End Sub
 End Class

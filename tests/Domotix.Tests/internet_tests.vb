@@ -8,14 +8,14 @@ Imports AlriLor
 ''' </summary>
 Public Class internet_tests
     Implements IDisposable
-    Private dialog As dialog_answers
+    Private dialog As New test_dialog
     Private web As cls_control_web
 
     Public Sub New()
         info_plugins.init()
         cls_binder.execute("navigator.show_screen", "internet", Nothing)
         web = CType(cls_navigator.get_screen_by_name("internet").controls.get_control_by_name("web"), cls_control_web)
-        dialog = New dialog_answers
+        dialog.install()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -2,83 +2,6 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' A dialog manager that answers from a queue (default: no, cancel, "") and keeps each request.
-''' </summary>
-Public Class misc_dialog
-    Implements i_dialog
-    Public answers As New Queue(Of Object)
-    Public calls As New List(Of String)
-
-    Private Function answer(ByVal e_call As String, ByVal e_default As Object) As Object
-        SyncLock calls
-            calls.Add(e_call)
-        End SyncLock
-        Return If(answers.Count > 0, answers.Dequeue, e_default)
-    End Function
-
-    Public Function has_call(ByVal e_start As String) As Boolean
-        SyncLock calls
-            Return calls.Exists(Function(c) c.StartsWith(e_start))
-        End SyncLock
-    End Function
-
-    Public Function show_yes_no(ByVal e_msg As String) As Boolean Implements i_dialog.show_yes_no
-        Return answer("yes_no:" & e_msg, False)
-    End Function
-    Public Sub show_wait(ByVal e_msg As String) Implements i_dialog.show_wait
-        answer("wait:" & e_msg, Nothing)
-    End Sub
-    Public Sub close_wait() Implements i_dialog.close_wait
-        answer("close_wait", Nothing)
-    End Sub
-    Public Function show_choice(ByVal e_msg As String, ByVal e_choices As ArrayList) As Integer Implements i_dialog.show_choice
-        Return answer("choice:" & e_msg, -1)
-    End Function
-    Public Function show_numeric(ByVal e_msg As String, ByVal e_min As Integer, ByVal e_max As Integer, ByVal e_default_value As Integer, ByVal e_unity As String, ByVal e_step As Integer) As Integer Implements i_dialog.show_numeric
-        Return answer("numeric:" & e_msg, 0)
-    End Function
-    Public Sub show_info(ByVal e_msg As String) Implements i_dialog.show_info
-        answer("info:" & e_msg, Nothing)
-    End Sub
-    Public Function show_keyboard(ByVal e_msg As String, ByVal e_default_value As String) As String Implements i_dialog.show_keyboard
-        Return answer("keyboard:" & e_msg, "")
-    End Function
-    Public Sub show_alert(ByVal e_img As Drawing.Image, ByVal e_msg As String, ByVal e_delay As Integer) Implements i_dialog.show_alert
-        answer("alert:" & e_msg, Nothing)
-    End Sub
-    Public Function show_date(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_date
-        Return answer("date:" & e_msg, e_default_value)
-    End Function
-    Public Function show_hour(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_hour
-        Return answer("hour:" & e_msg, e_default_value)
-    End Function
-    Public Function show_selector(ByVal e_msg As String, ByVal e_choices As ArrayList, Optional ByVal e_selected_items As ArrayList = Nothing) As ArrayList Implements i_dialog.show_selector
-        Return answer("selector:" & e_msg, New ArrayList)
-    End Function
-    Public Function show_directory_selector(ByVal e_msg As String) As String Implements i_dialog.show_directory_selector
-        Return answer("directory:" & e_msg, "")
-    End Function
-    Public Function show_file_selector(ByVal e_msg As String) As String Implements i_dialog.show_file_selector
-        Return answer("file:" & e_msg, "")
-    End Function
-    Public Function show_image_selector(ByVal e_msg As String) As String Implements i_dialog.show_image_selector
-        Return answer("image:" & e_msg, "")
-    End Function
-    Public Function show_shortcut(ByVal e_msg As String, ByVal e_default_shortcut As String) As String Implements i_dialog.show_shortcut
-        Return answer("shortcut:" & e_msg, "")
-    End Function
-    Public Sub show_sound() Implements i_dialog.show_sound
-        answer("sound", Nothing)
-    End Sub
-    Public Function show_sorter(ByVal e_msg As String, ByVal e_values As ArrayList) As ArrayList Implements i_dialog.show_sorter
-        Return answer("sorter:" & e_msg, e_values)
-    End Function
-    Public Function show_image_searcher(ByVal e_msg As String, ByVal e_keyword As String) As Drawing.Image Implements i_dialog.show_image_searcher
-        Return answer("image_searcher:" & e_msg, Nothing)
-    End Function
-End Class
-
-''' <summary>
 ''' Stands for the navigator while the program must not quit: its idle clock and quit_domotix.
 ''' </summary>
 Public Class misc_navigator
@@ -96,8 +19,7 @@ Public Class misc_navigator
 End Class
 
 Public Class misc_env
-    Public Shared dialog As New misc_dialog
-    Private Shared program_dialog As i_dialog
+    Public Shared dialog As New test_dialog
 
     ''' <summary>
     ''' The plug-in module as the started program found it under plugins/, with its preferences
@@ -112,15 +34,14 @@ Public Class misc_env
             If Not IsNothing(e_seed) Then e_seed(Directory.CreateDirectory(l_pref).FullName)
         End If
         test_env.start_program()
-        If Not cls_binder.dialog_manager Is dialog Then program_dialog = cls_binder.dialog_manager
-        cls_binder.dialog_manager = dialog
+        dialog.install()
         dialog.answers.Clear()
         dialog.calls.Clear()
         Return cls_binder.h_modules.get_item_by_name(e_name).objet
     End Function
 
     Public Shared Sub restore()
-        cls_binder.dialog_manager = program_dialog
+        dialog.Dispose()
     End Sub
 
     ''' <summary>
@@ -142,7 +63,7 @@ End Class
 ''' </summary>
 Public Class autoshutdown_tests
     Implements IDisposable
-    Private ReadOnly dialog As misc_dialog = misc_env.dialog
+    Private ReadOnly dialog As test_dialog = misc_env.dialog
     Private ReadOnly power_file As String
 
     Public Sub New()

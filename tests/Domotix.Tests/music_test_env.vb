@@ -7,17 +7,15 @@ Imports ZalviVo.DomotixProperties
 ''' </summary>
 Public MustInherit Class music_test_base
     Implements IDisposable
-    Protected dialog As music_dialog = music_test_env.dialog
-    Private program_dialog As i_dialog
+    Protected dialog As test_dialog = music_test_env.dialog
 
     Public Sub New()
         music_test_env.init()
-        program_dialog = cls_binder.dialog_manager
-        cls_binder.dialog_manager = dialog
+        dialog.install()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        cls_binder.dialog_manager = program_dialog
+        dialog.Dispose()
     End Sub
 End Class
 
@@ -26,7 +24,7 @@ End Class
 ''' reading the modules' properties.
 ''' </summary>
 Public Class music_test_env
-    Public Shared dialog As New music_dialog
+    Public Shared dialog As New test_dialog
     Private Shared is_ready As Boolean
 
     ''' <summary>
@@ -91,80 +89,4 @@ Public Class music_test_env
             l_file.Write(New Byte(e_seconds * 16000 - 5) {}, 0, e_seconds * 16000 - 4)
         End Using
     End Sub
-End Class
-
-''' <summary>
-''' Gives the answers the test queued, in order, whichever dialog asks; with none left, the
-''' cancelled answer. What it was told is kept in infos.
-''' </summary>
-Public Class music_dialog
-    Implements i_dialog
-
-    Public answers As New Queue(Of Object)
-    Public infos As New List(Of String)
-
-    Public Sub answer_with(ByVal ParamArray e_answers As Object())
-        answers.Clear()
-        For Each l_answer As Object In e_answers
-            answers.Enqueue(l_answer)
-        Next
-    End Sub
-
-    Private Function next_answer(ByVal e_cancelled As Object) As Object
-        SyncLock answers
-            If answers.Count = 0 Then Return e_cancelled
-            Return answers.Dequeue
-        End SyncLock
-    End Function
-
-    Public Function show_yes_no(ByVal e_msg As String) As Boolean Implements i_dialog.show_yes_no
-        Return CBool(next_answer(False))
-    End Function
-    Public Function show_choice(ByVal e_msg As String, ByVal e_choices As ArrayList) As Integer Implements i_dialog.show_choice
-        Return CInt(next_answer(-1))
-    End Function
-    Public Function show_keyboard(ByVal e_msg As String, ByVal e_default_value As String) As String Implements i_dialog.show_keyboard
-        Return CStr(next_answer(""))
-    End Function
-    Public Function show_directory_selector(ByVal e_msg As String) As String Implements i_dialog.show_directory_selector
-        Return CStr(next_answer(""))
-    End Function
-    Public Function show_selector(ByVal e_msg As String, ByVal e_choices As ArrayList, Optional ByVal e_selected_items As ArrayList = Nothing) As ArrayList Implements i_dialog.show_selector
-        Return CType(next_answer(Nothing), ArrayList)
-    End Function
-    Public Function show_image_selector(ByVal e_msg As String) As String Implements i_dialog.show_image_selector
-        Return CStr(next_answer(""))
-    End Function
-    Public Function show_image_searcher(ByVal e_msg As String, ByVal e_keyword As String) As Drawing.Image Implements i_dialog.show_image_searcher
-        Return CType(next_answer(Nothing), Drawing.Image)
-    End Function
-    Public Sub show_info(ByVal e_msg As String) Implements i_dialog.show_info
-        infos.Add(e_msg)
-    End Sub
-    Public Sub show_wait(ByVal e_msg As String) Implements i_dialog.show_wait
-    End Sub
-    Public Sub close_wait() Implements i_dialog.close_wait
-    End Sub
-    Public Sub show_alert(ByVal e_img As Drawing.Image, ByVal e_msg As String, ByVal e_delay As Integer) Implements i_dialog.show_alert
-    End Sub
-    Public Sub show_sound() Implements i_dialog.show_sound
-    End Sub
-    Public Function show_numeric(ByVal e_msg As String, ByVal e_min As Integer, ByVal e_max As Integer, ByVal e_default_value As Integer, ByVal e_unity As String, ByVal e_step As Integer) As Integer Implements i_dialog.show_numeric
-        Return e_default_value
-    End Function
-    Public Function show_date(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_date
-        Return e_default_value
-    End Function
-    Public Function show_hour(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_hour
-        Return e_default_value
-    End Function
-    Public Function show_file_selector(ByVal e_msg As String) As String Implements i_dialog.show_file_selector
-        Return ""
-    End Function
-    Public Function show_shortcut(ByVal e_msg As String, ByVal e_default_shortcut As String) As String Implements i_dialog.show_shortcut
-        Return e_default_shortcut
-    End Function
-    Public Function show_sorter(ByVal e_msg As String, ByVal e_values As ArrayList) As ArrayList Implements i_dialog.show_sorter
-        Return e_values
-    End Function
 End Class

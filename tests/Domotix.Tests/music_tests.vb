@@ -112,9 +112,7 @@ Public Class music_tests
         Assert.Subset(New HashSet(Of String)(music_test_env.list("music", "list_playlist")), New HashSet(Of String)({"Night Walk", "Slow Rain", "Amplified"}))
         Dim l_before As List(Of String) = music_test_env.list("music", "list_playlist")
 
-        Dim l_referer = cls_binder.h_modules.get_item_by_name("music")
-        l_referer.objet.Dispose()
-        l_referer.objet = Nothing
+        test_env.restart("music")
         Assert.Equal(l_before, music_test_env.list("music", "list_playlist"))
     End Sub
 

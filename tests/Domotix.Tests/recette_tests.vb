@@ -6,17 +6,15 @@ Imports ZalviVo.DomotixProperties
 ''' </summary>
 Public Class recette_tests
     Implements IDisposable
-    Private dialog As New info2_dialog
-    Private program_dialog As i_dialog
+    Private dialog As New test_dialog
 
     Public Sub New()
         test_env.start_program()
-        program_dialog = cls_binder.dialog_manager
-        cls_binder.dialog_manager = dialog
+        dialog.install()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        cls_binder.dialog_manager = program_dialog
+        dialog.Dispose()
     End Sub
 
     ''' <summary>
@@ -86,9 +84,7 @@ Public Class recette_tests
         Assert.Equal("1", run("select_category", "Desserts")(0).get_info(cls_listview_data.C_LIST_ITEM_IS_FAVORITE))
 
         cls_binder.execute("recette.remove_from_favorites", 3, Nothing)
-        Dim l_referer = cls_binder.h_modules.get_item_by_name("recette")
-        l_referer.objet.Dispose()
-        l_referer.objet = Nothing
+        test_env.restart("recette")
 
         Assert.Equal({"Mousse au chocolat"}, names(run("show_favorites")))
         Assert.Contains("La recette a été enlevée des favoris", dialog.infos)
@@ -106,68 +102,6 @@ Public Class recette_tests
         Assert.Contains("Cuire 35 minutes au four", l_text)
     End Sub
 
-End Class
-
-''' <summary>
-''' Dialogs answered from queues, as a user would answer them; the messages shown are kept.
-''' </summary>
-Public Class info2_dialog
-    Implements i_dialog
-
-    Public keyboard As New Queue(Of String)
-    Public choices As New Queue(Of Integer)
-    Public infos As New List(Of String)
-
-    Public Function show_keyboard(ByVal e_msg As String, ByVal e_default_value As String) As String Implements i_dialog.show_keyboard
-        Return If(keyboard.Count > 0, keyboard.Dequeue, "")
-    End Function
-    Public Function show_choice(ByVal e_msg As String, ByVal e_choices As ArrayList) As Integer Implements i_dialog.show_choice
-        Return If(choices.Count > 0, choices.Dequeue, -1)
-    End Function
-    Public Sub show_info(ByVal e_msg As String) Implements i_dialog.show_info
-        infos.Add(e_msg)
-    End Sub
-    Public Function show_yes_no(ByVal e_msg As String) As Boolean Implements i_dialog.show_yes_no
-        Return True
-    End Function
-    Public Sub show_wait(ByVal e_msg As String) Implements i_dialog.show_wait
-    End Sub
-    Public Sub close_wait() Implements i_dialog.close_wait
-    End Sub
-    Public Function show_numeric(ByVal e_msg As String, ByVal e_min As Integer, ByVal e_max As Integer, ByVal e_default_value As Integer, ByVal e_unity As String, ByVal e_step As Integer) As Integer Implements i_dialog.show_numeric
-        Return e_default_value
-    End Function
-    Public Sub show_alert(ByVal e_img As Drawing.Image, ByVal e_msg As String, ByVal e_delay As Integer) Implements i_dialog.show_alert
-    End Sub
-    Public Function show_date(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_date
-        Return e_default_value
-    End Function
-    Public Function show_hour(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_hour
-        Return e_default_value
-    End Function
-    Public Function show_selector(ByVal e_msg As String, ByVal e_choices As ArrayList, Optional ByVal e_selected_items As ArrayList = Nothing) As ArrayList Implements i_dialog.show_selector
-        Return New ArrayList
-    End Function
-    Public Function show_directory_selector(ByVal e_msg As String) As String Implements i_dialog.show_directory_selector
-        Return ""
-    End Function
-    Public Function show_file_selector(ByVal e_msg As String) As String Implements i_dialog.show_file_selector
-        Return ""
-    End Function
-    Public Function show_image_selector(ByVal e_msg As String) As String Implements i_dialog.show_image_selector
-        Return ""
-    End Function
-    Public Function show_shortcut(ByVal e_msg As String, ByVal e_default_shortcut As String) As String Implements i_dialog.show_shortcut
-        Return e_default_shortcut
-    End Function
-    Public Sub show_sound() Implements i_dialog.show_sound
-    End Sub
-    Public Function show_sorter(ByVal e_msg As String, ByVal e_values As ArrayList) As ArrayList Implements i_dialog.show_sorter
-        Return e_values
-    End Function
-    Public Function show_image_searcher(ByVal e_msg As String, ByVal e_keyword As String) As Drawing.Image Implements i_dialog.show_image_searcher
-        Return Nothing
-    End Function
 End Class
 
 ''' <summary>

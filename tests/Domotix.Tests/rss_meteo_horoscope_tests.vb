@@ -42,88 +42,15 @@ Public Class info_plugins
     End Function
 End Class
 
-''' <summary>
-''' Answers the module's dialogs from queues filled by the test, as a user would, and keeps the
-''' messages it was shown; the program's dialogs come back at Dispose.
-''' </summary>
-Public Class dialog_answers
-    Implements i_dialog, IDisposable
-
-    Public keyboard As New Queue(Of String)
-    Public choices As New Queue(Of Integer)
-    Public yes_no As New Queue(Of Boolean)
-    Public infos As New List(Of String)
-    Private program_dialog As i_dialog = cls_binder.dialog_manager
-
-    Public Sub New()
-        cls_binder.dialog_manager = Me
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        cls_binder.dialog_manager = program_dialog
-    End Sub
-
-    Public Function show_keyboard(ByVal e_msg As String, ByVal e_default_value As String) As String Implements i_dialog.show_keyboard
-        Return If(keyboard.Count > 0, keyboard.Dequeue, "")
-    End Function
-    Public Function show_choice(ByVal e_msg As String, ByVal e_choices As ArrayList) As Integer Implements i_dialog.show_choice
-        Return If(choices.Count > 0, choices.Dequeue, -1)
-    End Function
-    Public Function show_yes_no(ByVal e_msg As String) As Boolean Implements i_dialog.show_yes_no
-        Return yes_no.Count > 0 AndAlso yes_no.Dequeue
-    End Function
-    Public Sub show_info(ByVal e_msg As String) Implements i_dialog.show_info
-        infos.Add(e_msg)
-    End Sub
-    Public Sub show_wait(ByVal e_msg As String) Implements i_dialog.show_wait
-    End Sub
-    Public Sub close_wait() Implements i_dialog.close_wait
-    End Sub
-    Public Function show_numeric(ByVal e_msg As String, ByVal e_min As Integer, ByVal e_max As Integer, ByVal e_default_value As Integer, ByVal e_unity As String, ByVal e_step As Integer) As Integer Implements i_dialog.show_numeric
-        Return e_default_value
-    End Function
-    Public Sub show_alert(ByVal e_img As Drawing.Image, ByVal e_msg As String, ByVal e_delay As Integer) Implements i_dialog.show_alert
-    End Sub
-    Public Function show_date(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_date
-        Return e_default_value
-    End Function
-    Public Function show_hour(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_hour
-        Return e_default_value
-    End Function
-    Public Function show_selector(ByVal e_msg As String, ByVal e_choices As ArrayList, Optional ByVal e_selected_items As ArrayList = Nothing) As ArrayList Implements i_dialog.show_selector
-        Return e_selected_items
-    End Function
-    Public Function show_directory_selector(ByVal e_msg As String) As String Implements i_dialog.show_directory_selector
-        Return ""
-    End Function
-    Public Function show_file_selector(ByVal e_msg As String) As String Implements i_dialog.show_file_selector
-        Return ""
-    End Function
-    Public Function show_image_selector(ByVal e_msg As String) As String Implements i_dialog.show_image_selector
-        Return ""
-    End Function
-    Public Function show_shortcut(ByVal e_msg As String, ByVal e_default_shortcut As String) As String Implements i_dialog.show_shortcut
-        Return e_default_shortcut
-    End Function
-    Public Sub show_sound() Implements i_dialog.show_sound
-    End Sub
-    Public Function show_sorter(ByVal e_msg As String, ByVal e_values As ArrayList) As ArrayList Implements i_dialog.show_sorter
-        Return e_values
-    End Function
-    Public Function show_image_searcher(ByVal e_msg As String, ByVal e_keyword As String) As Drawing.Image Implements i_dialog.show_image_searcher
-        Return Nothing
-    End Function
-End Class
-
 Public Class rss_tests
     Implements IDisposable
-    Private dialog As dialog_answers
+    Private dialog As New test_dialog
     Private Const garden_url As String = "http://www.garden-news.example/rss.xml"
 
     Public Sub New()
         info_plugins.init()
         info_plugins.restart("rss", True)
-        dialog = New dialog_answers
+        dialog.install()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -234,12 +161,12 @@ End Class
 
 Public Class meteo_tests
     Implements IDisposable
-    Private dialog As dialog_answers
+    Private dialog As New test_dialog
 
     Public Sub New()
         info_plugins.init()
         info_plugins.restart("meteo", True)
-        dialog = New dialog_answers
+        dialog.install()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

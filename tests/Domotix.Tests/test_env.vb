@@ -122,6 +122,16 @@ Public Class test_env
         Return e_condition()
     End Function
 
+    ''' <summary>
+    ''' Drops the module as the program does when it quits; the next use creates it again from its
+    ''' files, as a new start of the program does.
+    ''' </summary>
+    Public Shared Sub restart(ByVal e_module As String)
+        Dim l_referer = cls_binder.h_modules.get_item_by_name(e_module)
+        l_referer.objet.Dispose()
+        l_referer.objet = Nothing
+    End Sub
+
     Public Shared Function new_temp_dir() As String
         Dim l_dir As String = Path.Combine(Path.GetTempPath, "dmtx_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(l_dir)
@@ -160,4 +170,129 @@ Public Class test_target
             Return GetHashCode()
         End Get
     End Property
+End Class
+
+''' <summary>
+''' Answers the dialogs as a user would: each question takes the next of answers, whatever its
+''' kind, else the next of the queue of its kind, else the cancelled answer (no, -1, "", the value
+''' offered); an answer that is a Func(Of ArrayList, Object) is given the values shown. Each dialog
+''' is kept in calls ("kind:message"), each info in infos. A strict one throws when a question
+''' finds no answer, as none was expected.
+''' </summary>
+Public Class test_dialog
+    Implements i_dialog, IDisposable
+
+    Public answers, keyboard, choices, yes_no, directories, files, images As New Queue(Of Object)
+    Public calls, infos As New List(Of String)
+    Public searched_image As Drawing.Image
+    Public strict, waiting As Boolean
+    Private previous As i_dialog
+
+    ''' <summary>
+    ''' Answers in place of the dialogs answering now (the program's, once started) until Dispose.
+    ''' </summary>
+    Public Sub install()
+        If Not cls_binder.dialog_manager Is Me Then previous = cls_binder.dialog_manager
+        cls_binder.dialog_manager = Me
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If cls_binder.dialog_manager Is Me Then cls_binder.dialog_manager = previous
+    End Sub
+
+    ''' <summary>
+    ''' Drops the answers left and queues e_answers.
+    ''' </summary>
+    Public Sub answer_with(ByVal ParamArray e_answers As Object())
+        answers = New Queue(Of Object)(e_answers)
+    End Sub
+
+    Public Function has_call(ByVal e_start As String) As Boolean
+        SyncLock calls
+            Return calls.Exists(Function(c) c.StartsWith(e_start))
+        End SyncLock
+    End Function
+
+    Private Function answer(ByVal e_call As String, ByVal e_queue As Queue(Of Object), ByVal e_cancel As Object, Optional ByVal e_values As ArrayList = Nothing) As Object
+        Dim l_answer As Object = e_cancel
+        SyncLock calls
+            calls.Add(e_call)
+            If answers.Count > 0 Then
+                l_answer = answers.Dequeue
+            ElseIf Not IsNothing(e_queue) AndAlso e_queue.Count > 0 Then
+                l_answer = e_queue.Dequeue
+            ElseIf strict Then
+                Throw New InvalidOperationException("No answer for " & e_call)
+            End If
+        End SyncLock
+        If TypeOf l_answer Is Func(Of ArrayList, Object) Then Return CType(l_answer, Func(Of ArrayList, Object))(e_values)
+        Return l_answer
+    End Function
+
+    ''' <summary>
+    ''' Keeps a dialog that asks nothing, and e_info when it is an info.
+    ''' </summary>
+    Private Sub tell(ByVal e_call As String, Optional ByVal e_info As String = Nothing)
+        SyncLock calls
+            calls.Add(e_call)
+            If Not IsNothing(e_info) Then infos.Add(e_info)
+        End SyncLock
+    End Sub
+
+    Public Function show_yes_no(ByVal e_msg As String) As Boolean Implements i_dialog.show_yes_no
+        Return CBool(answer("yes_no:" & e_msg, yes_no, False))
+    End Function
+    Public Sub show_wait(ByVal e_msg As String) Implements i_dialog.show_wait
+        tell("wait:" & e_msg)
+        waiting = True
+    End Sub
+    Public Sub close_wait() Implements i_dialog.close_wait
+        tell("close_wait")
+        waiting = False
+    End Sub
+    Public Function show_choice(ByVal e_msg As String, ByVal e_choices As ArrayList) As Integer Implements i_dialog.show_choice
+        Return CInt(answer("choice:" & e_msg, choices, -1, e_choices))
+    End Function
+    Public Function show_numeric(ByVal e_msg As String, ByVal e_min As Integer, ByVal e_max As Integer, ByVal e_default_value As Integer, ByVal e_unity As String, ByVal e_step As Integer) As Integer Implements i_dialog.show_numeric
+        Return Math.Min(e_max, CInt(answer("numeric:" & e_msg, Nothing, e_default_value)))
+    End Function
+    Public Sub show_info(ByVal e_msg As String) Implements i_dialog.show_info
+        tell("info:" & e_msg, e_msg)
+    End Sub
+    Public Function show_keyboard(ByVal e_msg As String, ByVal e_default_value As String) As String Implements i_dialog.show_keyboard
+        Return CStr(answer("keyboard:" & e_msg, keyboard, ""))
+    End Function
+    Public Sub show_alert(ByVal e_img As Drawing.Image, ByVal e_msg As String, ByVal e_delay As Integer) Implements i_dialog.show_alert
+        tell("alert:" & e_msg)
+    End Sub
+    Public Function show_date(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_date
+        Return CDate(answer("date:" & e_msg, Nothing, e_default_value))
+    End Function
+    Public Function show_hour(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_hour
+        Return CDate(answer("hour:" & e_msg, Nothing, e_default_value))
+    End Function
+    Public Function show_selector(ByVal e_msg As String, ByVal e_choices As ArrayList, Optional ByVal e_selected_items As ArrayList = Nothing) As ArrayList Implements i_dialog.show_selector
+        Return CType(answer("selector:" & e_msg, Nothing, New ArrayList, e_choices), ArrayList)
+    End Function
+    Public Function show_directory_selector(ByVal e_msg As String) As String Implements i_dialog.show_directory_selector
+        Return CStr(answer("directory:" & e_msg, directories, ""))
+    End Function
+    Public Function show_file_selector(ByVal e_msg As String) As String Implements i_dialog.show_file_selector
+        Return CStr(answer("file:" & e_msg, files, ""))
+    End Function
+    Public Function show_image_selector(ByVal e_msg As String) As String Implements i_dialog.show_image_selector
+        Return CStr(answer("image:" & e_msg, images, ""))
+    End Function
+    Public Function show_shortcut(ByVal e_msg As String, ByVal e_default_shortcut As String) As String Implements i_dialog.show_shortcut
+        Return CStr(answer("shortcut:" & e_msg, Nothing, e_default_shortcut))
+    End Function
+    Public Sub show_sound() Implements i_dialog.show_sound
+        tell("sound")
+    End Sub
+    Public Function show_sorter(ByVal e_msg As String, ByVal e_values As ArrayList) As ArrayList Implements i_dialog.show_sorter
+        Return CType(answer("sorter:" & e_msg, Nothing, e_values, e_values), ArrayList)
+    End Function
+    Public Function show_image_searcher(ByVal e_msg As String, ByVal e_keyword As String) As Drawing.Image Implements i_dialog.show_image_searcher
+        Return CType(answer("image_searcher:" & e_msg, Nothing, searched_image), Drawing.Image)
+    End Function
 End Class

@@ -11,7 +11,6 @@ Public Class tv_tests
 
     Private programs_dir As String
     Private dialog As New test_dialog
-    Private program_dialog As i_dialog
 
     Public Sub New()
         test_env.init()
@@ -23,12 +22,11 @@ Public Class tv_tests
         If Not cls_binder.h_modules.get_item_by_name("tv").is_loaded AndAlso Directory.Exists(Path.Combine(Application.StartupPath, "pref/tv")) Then
             Directory.Delete(Path.Combine(Application.StartupPath, "pref/tv"), True)
         End If
-        program_dialog = cls_binder.dialog_manager
-        cls_binder.dialog_manager = dialog
+        dialog.install()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        cls_binder.dialog_manager = program_dialog
+        dialog.Dispose()
     End Sub
 
     ''' <summary>
@@ -132,7 +130,7 @@ Public Class tv_tests
         run("set_records_directory", Nothing, True, l_dir)
         run("stop", Nothing)
         run("toggle_record", Nothing)
-        Assert.Contains(dialog.messages, Function(m) m.Contains("regardez d'abord une chaine"))
+        Assert.Contains(dialog.calls, Function(m) m.Contains("regardez d'abord une chaine"))
 
         run("show_channel", channels(0)("list_item_code"))
         run("toggle_record", Nothing)
@@ -189,75 +187,4 @@ Public Class tv_tests
         Assert.Equal(e_codes, String.Join(",", channels.Select(Function(c) c("list_item_code"))))
     End Sub
 
-End Class
-
-''' <summary>
-''' Answers the dialogs as a user would, each with the next answer queued (a Func answers from the
-''' values shown), and keeps the messages shown.
-''' </summary>
-Public Class test_dialog
-    Implements i_dialog
-
-    Public answers As New Queue(Of Object)
-    Public messages As New List(Of String)
-
-    Private Function reply(ByVal e_msg As String, ByVal e_default As Object, Optional ByVal e_values As ArrayList = Nothing) As Object
-        messages.Add(e_msg)
-        If answers.Count = 0 Then Return e_default
-        Dim l_answer As Object = answers.Dequeue
-        If TypeOf l_answer Is Func(Of ArrayList, Object) Then Return CType(l_answer, Func(Of ArrayList, Object))(e_values)
-        Return l_answer
-    End Function
-
-    Public Function show_yes_no(ByVal e_msg As String) As Boolean Implements i_dialog.show_yes_no
-        Return CBool(reply(e_msg, False))
-    End Function
-    Public Sub show_wait(ByVal e_msg As String) Implements i_dialog.show_wait
-    End Sub
-    Public Sub close_wait() Implements i_dialog.close_wait
-    End Sub
-    Public Function show_choice(ByVal e_msg As String, ByVal e_choices As ArrayList) As Integer Implements i_dialog.show_choice
-        Return CInt(reply(e_msg, -1, e_choices))
-    End Function
-    Public Function show_numeric(ByVal e_msg As String, ByVal e_min As Integer, ByVal e_max As Integer, ByVal e_default_value As Integer, ByVal e_unity As String, ByVal e_step As Integer) As Integer Implements i_dialog.show_numeric
-        Return CInt(reply(e_msg, -1))
-    End Function
-    Public Sub show_info(ByVal e_msg As String) Implements i_dialog.show_info
-        messages.Add(e_msg)
-    End Sub
-    Public Function show_keyboard(ByVal e_msg As String, ByVal e_default_value As String) As String Implements i_dialog.show_keyboard
-        Return CStr(reply(e_msg, ""))
-    End Function
-    Public Sub show_alert(ByVal e_img As Drawing.Image, ByVal e_msg As String, ByVal e_delay As Integer) Implements i_dialog.show_alert
-        messages.Add(e_msg)
-    End Sub
-    Public Function show_date(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_date
-        Return CDate(reply(e_msg, e_default_value))
-    End Function
-    Public Function show_hour(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_hour
-        Return CDate(reply(e_msg, e_default_value))
-    End Function
-    Public Function show_selector(ByVal e_msg As String, ByVal e_choices As ArrayList, Optional ByVal e_selected_items As ArrayList = Nothing) As ArrayList Implements i_dialog.show_selector
-        Return CType(reply(e_msg, New ArrayList, e_choices), ArrayList)
-    End Function
-    Public Function show_directory_selector(ByVal e_msg As String) As String Implements i_dialog.show_directory_selector
-        Return CStr(reply(e_msg, ""))
-    End Function
-    Public Function show_file_selector(ByVal e_msg As String) As String Implements i_dialog.show_file_selector
-        Return CStr(reply(e_msg, ""))
-    End Function
-    Public Function show_image_selector(ByVal e_msg As String) As String Implements i_dialog.show_image_selector
-        Return CStr(reply(e_msg, ""))
-    End Function
-    Public Function show_shortcut(ByVal e_msg As String, ByVal e_default_shortcut As String) As String Implements i_dialog.show_shortcut
-        Return CStr(reply(e_msg, ""))
-    End Function
-    Public Sub show_sound() Implements i_dialog.show_sound
-    End Sub
-    Public Function show_sorter(ByVal e_msg As String, ByVal e_values As ArrayList) As ArrayList Implements i_dialog.show_sorter
-        Return CType(reply(e_msg, Nothing, e_values), ArrayList)
-    End Function
-    Public Function show_image_searcher(ByVal e_msg As String, ByVal e_keyword As String) As Drawing.Image Implements i_dialog.show_image_searcher
-        Return CType(reply(e_msg, Nothing), Drawing.Image)
-    End Function
 End Class

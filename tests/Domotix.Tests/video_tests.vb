@@ -6,7 +6,7 @@ Imports ZalviVo.DomotixProperties
 ''' and by the DirectShow stand-in (the default player), film information from the web stand-in.
 ''' </summary>
 Public Class video_tests
-    Private dialog As New answering_dialog
+    Private dialog As New test_dialog
 
     Public Sub New()
         test_env.init()
@@ -45,7 +45,7 @@ Public Class video_tests
     Public Sub film_in_a_chosen_folder_is_indexed_with_the_film_site_information()
         Dim l_dir As String = test_env.new_temp_dir
         Dim l_film As String = media_env.make_film(l_dir, "Alien.avi", 1, 25)
-        dialog.choice_texts.Enqueue("(libre)")
+        dialog.choices.Enqueue(New Func(Of ArrayList, Object)(Function(l) l.IndexOf("(libre)")))
         dialog.directories.Enqueue(l_dir)
 
         run("set_directories")
@@ -165,7 +165,7 @@ Public Class video_tests
         Dim l_dir As String = test_env.new_temp_dir
         Dim l_film As String = media_env.make_film(l_dir, "Alien.avi", 1, 25)
         media_env.make_ant_catalog(l_dir)
-        dialog.choice_texts.Enqueue("(libre)")
+        dialog.choices.Enqueue(New Func(Of ArrayList, Object)(Function(l) l.IndexOf("(libre)")))
         dialog.directories.Enqueue(l_dir)
         run("set_directories")
         Assert.True(media_env.wait_for(Function() "Alien".Equals(edited(l_film, "title"))))
@@ -272,11 +272,7 @@ Public Class media_env
     End Sub
 
     Public Shared Function wait_for(ByVal e_condition As Func(Of Boolean), Optional ByVal e_seconds As Integer = 20) As Boolean
-        Dim l_end As Date = Now.AddSeconds(e_seconds)
-        While Not e_condition() And Now < l_end
-            Threading.Thread.Sleep(100)
-        End While
-        Return e_condition()
+        Return test_env.wait_for(e_condition, e_seconds)
     End Function
 
     ''' <summary>
@@ -308,88 +304,5 @@ Public Class media_env
             "<Movie TranslatedTitle=""Playtime"" MediaLabel=""" & e_label & "8"" Director=""Jacques Tati"" Category=""Comédie"" Year=""1967""/>" & _
             "</Contents></Catalog></AntMovieCatalog>")
         Return l_path
-    End Function
-End Class
-
-''' <summary>
-''' The dialogs as a user answers them: each answer is taken from its queue (none: cancel), and
-''' each message shown is kept.
-''' </summary>
-Public Class answering_dialog
-    Implements i_dialog
-
-    Public choices As New Queue(Of Integer)
-    ''' <summary>
-    ''' A choice answered by its text (the first that reads so), before the choices by number.
-    ''' </summary>
-    Public choice_texts As New Queue(Of String)
-    Public keyboard As New Queue(Of String)
-    Public directories As New Queue(Of String)
-    Public files As New Queue(Of String)
-    Public images As New Queue(Of String)
-    Public searched_image As Drawing.Image
-    Public infos As New List(Of String)
-
-    Private Shared Function take(Of T)(ByVal e_queue As Queue(Of T), ByVal e_default As T) As T
-        SyncLock e_queue
-            If e_queue.Count = 0 Then Return e_default
-            Return e_queue.Dequeue
-        End SyncLock
-    End Function
-
-    Public Function show_yes_no(ByVal e_msg As String) As Boolean Implements i_dialog.show_yes_no
-        Return True
-    End Function
-    Public Sub show_wait(ByVal e_msg As String) Implements i_dialog.show_wait
-    End Sub
-    Public Sub close_wait() Implements i_dialog.close_wait
-    End Sub
-    Public Function show_choice(ByVal e_msg As String, ByVal e_choices As ArrayList) As Integer Implements i_dialog.show_choice
-        Dim l_text As String = take(choice_texts, CStr(Nothing))
-        If Not IsNothing(l_text) Then Return Array.FindIndex(e_choices.ToArray, Function(c) c.ToString = l_text)
-        Return take(choices, -1)
-    End Function
-    Public Function show_numeric(ByVal e_msg As String, ByVal e_min As Integer, ByVal e_max As Integer, ByVal e_default_value As Integer, ByVal e_unity As String, ByVal e_step As Integer) As Integer Implements i_dialog.show_numeric
-        Return e_default_value
-    End Function
-    Public Sub show_info(ByVal e_msg As String) Implements i_dialog.show_info
-        SyncLock infos
-            infos.Add(e_msg)
-        End SyncLock
-    End Sub
-    Public Function show_keyboard(ByVal e_msg As String, ByVal e_default_value As String) As String Implements i_dialog.show_keyboard
-        Return take(keyboard, "")
-    End Function
-    Public Sub show_alert(ByVal e_img As Drawing.Image, ByVal e_msg As String, ByVal e_delay As Integer) Implements i_dialog.show_alert
-        show_info(e_msg)
-    End Sub
-    Public Function show_date(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_date
-        Return e_default_value
-    End Function
-    Public Function show_hour(ByVal e_msg As String, ByVal e_default_value As Date) As Date Implements i_dialog.show_hour
-        Return e_default_value
-    End Function
-    Public Function show_selector(ByVal e_msg As String, ByVal e_choices As ArrayList, Optional ByVal e_selected_items As ArrayList = Nothing) As ArrayList Implements i_dialog.show_selector
-        Return New ArrayList
-    End Function
-    Public Function show_directory_selector(ByVal e_msg As String) As String Implements i_dialog.show_directory_selector
-        Return take(directories, "")
-    End Function
-    Public Function show_file_selector(ByVal e_msg As String) As String Implements i_dialog.show_file_selector
-        Return take(files, "")
-    End Function
-    Public Function show_image_selector(ByVal e_msg As String) As String Implements i_dialog.show_image_selector
-        Return take(images, "")
-    End Function
-    Public Function show_shortcut(ByVal e_msg As String, ByVal e_default_shortcut As String) As String Implements i_dialog.show_shortcut
-        Return e_default_shortcut
-    End Function
-    Public Sub show_sound() Implements i_dialog.show_sound
-    End Sub
-    Public Function show_sorter(ByVal e_msg As String, ByVal e_values As ArrayList) As ArrayList Implements i_dialog.show_sorter
-        Return e_values
-    End Function
-    Public Function show_image_searcher(ByVal e_msg As String, ByVal e_keyword As String) As Drawing.Image Implements i_dialog.show_image_searcher
-        Return searched_image
     End Function
 End Class

@@ -5,7 +5,7 @@ Imports ZalviVo
 ''' libvlc from the web stand-in's streams.
 ''' </summary>
 Public Class webtv_tests
-    Private dialog As New answering_dialog
+    Private dialog As New test_dialog
 
     Public Sub New()
         test_env.init()
@@ -85,6 +85,7 @@ Public Class webtv_tests
         Assert.Equal(6, CType(l_edited("img"), Drawing.Image).Height)
         Assert.Contains(l_num & " Arte HD", listed("country\Allemagne"))
 
+        dialog.yes_no.Enqueue(True)
         run("delete_webtv", l_num)
         Assert.DoesNotContain(l_num & " Arte HD", listed("all"))
     End Sub
