@@ -10,11 +10,11 @@ Public Class communication_tests
     Implements IDisposable
 
     Private Shared server As communication_module
-    Private dialog As New apps_dialog
+    Private dialog As New test_dialog
 
     Public Sub New()
         test_env.start_program()
-        cls_binder.dialog_manager = dialog
+        dialog.install()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -101,24 +101,24 @@ Public Class communication_tests
         link(e_format)
         cls_binder.execute("communication_module.server_execute", "navigator.show_screen|system", Nothing)
         Assert.True(test_env.wait_for(Function() AlriLor.cls_navigator.current_screen.name = "system"))
-        cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
+        cls_binder.execute("navigator.show_previous_screen", "", Nothing)
     End Sub
 
     <Theory, InlineData(0), InlineData(1)>
     Public Sub client_joining_and_leaving_is_shown_on_the_server(ByVal e_format As Integer)
         link(e_format)
-        Assert.True(test_env.wait_for(Function() dialog.shown.Contains("salon connecté")), "join")
-        SyncLock dialog.shown
-            dialog.shown.Clear()
+        Assert.True(test_env.wait_for(Function() dialog.has_call("alert:salon connecté")), "join")
+        SyncLock dialog.calls
+            dialog.calls.Clear()
         End SyncLock
         restart()
-        Assert.True(test_env.wait_for(Function() dialog.shown.Contains("Déconnexion de salon")), "leave")
+        Assert.True(test_env.wait_for(Function() dialog.has_call("alert:Déconnexion de salon")), "leave")
     End Sub
 
     <Fact>
     Public Sub a_server_that_is_not_there_is_told()
         configure(0, port(2))
         restart()
-        Assert.Contains("Impossible de joindre le serveur !", dialog.shown)
+        Assert.True(dialog.has_call("alert:Impossible de joindre le serveur !"))
     End Sub
 End Class
