@@ -11,15 +11,21 @@ Public Class communication_tests
 
     Private Shared server As communication_module
     Private dialog As New test_dialog
+    Private linked As Boolean
 
     Public Sub New()
         test_env.start_program()
         dialog.install()
     End Sub
 
+    ''' <summary>
+    ''' Waits for the server to show the last hello, then unlinks the program's module.
+    ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
+        If linked Then test_env.wait_for(Function() dialog.has_call("alert:salon connecté"))
         dialog.answers.Enqueue(0)
         cls_binder.execute("communication_module.set_mode_value", "", Nothing)
+        restart()
         dialog.Dispose()
     End Sub
 
@@ -68,6 +74,7 @@ Public Class communication_tests
         End If
         configure(e_format, port(0))
         restart()
+        linked = True
     End Sub
 
     <Fact>

@@ -130,6 +130,7 @@ Public Class test_env
         Dim l_referer = cls_binder.h_modules.get_item_by_name(e_module)
         l_referer.objet.Dispose()
         l_referer.objet = Nothing
+        l_referer.is_loaded = False
     End Sub
 
     Public Shared Function new_temp_dir() As String
