@@ -120,7 +120,7 @@ Public Class video_tests
         Assert.Contains("after_video_start", l_events)
         Assert.True(CBool(prop("is_stop")))
         Assert.Equal("short", prop("current_title"))
-        Assert.Contains(l_short, listed("progress\progress_seen\"))
+        Assert.True(media_env.wait_for(Function() listed("progress\progress_seen\").Contains(l_short)))
         run("play_file", Path.Combine(l_dir, "missing.avi"))
         Assert.True(media_env.wait_for(Function() CBool(prop("is_stop"))))
         media_env.run(Sub() Exit Sub)
@@ -142,7 +142,7 @@ Public Class video_tests
         Assert.True(CBool(prop("is_playing")))
         run("set_progress_purcent", "100")
         Assert.True(media_env.wait_for(Function() CBool(prop("is_stop"))))
-        Assert.Contains(l_film, listed("progress\progress_seen\"))
+        Assert.True(media_env.wait_for(Function() listed("progress\progress_seen\").Contains(l_film)))
         run("play_file", Path.Combine(l_dir, "missing.avi"))
         Assert.Contains(dialog.infos, Function(i) i.Contains("missing.avi"))
     End Sub
@@ -228,7 +228,7 @@ Public Class video_tests
         Assert.Equal("first", prop("current_title"))
         Assert.True(media_env.wait_for(Function() "second".Equals(prop("current_title"))))
         Assert.True(media_env.wait_for(Function() CBool(prop("is_stop"))))
-        Assert.Contains(l_second, listed("progress\progress_seen\"))
+        Assert.True(media_env.wait_for(Function() listed("progress\progress_seen\").Contains(l_second)))
     End Sub
 
 End Class
