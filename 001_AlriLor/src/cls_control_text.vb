@@ -321,7 +321,10 @@ Public Class cls_control_text : Inherits cls_control
     Public Overrides Sub reset()
 
         'Démarrage du timer responsable du défilement du texte
-        If Not IsNothing(Me.font) Then Me.text_width = working_graphic.MeasureString(Me.text, Me.font).Width
+        ' The players' timer threads reach this too: libgdiplus measures on the shared surface one at a time
+        SyncLock working_graphic
+            If Not IsNothing(Me.font) Then Me.text_width = working_graphic.MeasureString(Me.text, Me.font).Width
+        End SyncLock
         Me.scrolling_repeat_no = 0
         Me.offset = 0
         Me.is_animated = True
