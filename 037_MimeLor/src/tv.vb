@@ -288,6 +288,7 @@ Public Class tv
     Private Sub obj_tv_sources_evt_source_has_change(ByVal e_src_name As String) Handles obj_tv_sources.evt_source_has_change
         ' The source name is persisted before loading so that the next start-up reactivates it.
         pref.set_param("tv_source", e_src_name)
+        pref.save()
         cls_binder.dialog_manager.show_wait(cls_translation.get_translation("tv", "loading_tv_source", e_src_name))
 
         cls_log.log(cls_log.enum_log_criticity.info, "TV: remplissage de la liste des chaines")

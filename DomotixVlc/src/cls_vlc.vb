@@ -80,6 +80,8 @@ Public Class cls_vlc
         If h_media = IntPtr.Zero Then Return [Error].Generic
         If Not IsNothing(e_options) Then
             For Each l_option As String In e_options
+                ' A :sout chain names the recording's file the Windows way too.
+                If l_option.StartsWith(":sout") Then l_option = l_option.Replace("\"c, IO.Path.DirectorySeparatorChar)
                 libvlc_media_add_option(h_media, l_option)
             Next
         End If

@@ -125,7 +125,7 @@ Public Class tv_tests
 
     <Fact>
     Public Sub manual_record_of_the_channel_shown_is_listed_then_deleted()
-        Dim l_dir As String = test_env.new_temp_dir & "/"
+        Dim l_dir As String = test_env.new_temp_dir & "\" ' as the folder dialog gives it
         select_source("NeufTV")
         run("set_records_directory", Nothing, True, l_dir)
         run("stop", Nothing)
