@@ -174,6 +174,20 @@ Public Class tv_tests
         Assert.Equal(0, CType(prop("list_records"), col_listview_data).Cast(Of cls_listview_data).Where(Function(l) l.t_info("list_item_record_type").ToString = "scheduled").Count)
     End Sub
 
+    <Fact>
+    Public Sub a_kept_notification_asks_when_its_programme_starts_then_switches_to_its_channel()
+        select_source("NeufTV")
+        Dim l_code As String = channels(1)("list_item_code").ToString
+        test_env.restart("tv")
+        File.WriteAllText(Path.Combine(Application.StartupPath, "pref/tv/notifications.xml"), "<ds_notifications><tbl_notifications><not_num>1</not_num><not_channel>" & l_code & "</not_channel><not_title>Journal</not_title><not_time_start>" & Now.AddMinutes(-1).ToString("s") & "</not_time_start><not_time_stop>" & Now.AddHours(1).ToString("s") & "</not_time_stop></tbl_notifications></ds_notifications>")
+        dialog.yes_no.Enqueue(True)
+        AlriLor.cls_navigator.main_form.Invoke(Sub() cls_binder.h_modules.get_item_by_name("tv").objet.ToString())
+        Assert.True(test_env.wait_for(Function() "TV Deux".Equals(prop("current_author"))))
+        Assert.True(dialog.has_call("yes_no:Journal commence à"))
+        Assert.Equal("tv", AlriLor.cls_navigator.current_screen.name)
+        run("stop", Nothing)
+    End Sub
+
     <Theory>
     <InlineData("K!TV", "TV Un,TV Deux,TV Trois", "1,2,4")>
     <InlineData("ProgDVB", "TV Un,TV Deux,Radio Une,TV Trois", "1,2,3,4")>
