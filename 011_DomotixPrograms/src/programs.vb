@@ -188,9 +188,9 @@ Public Class programs
         ' e_param names the command the shortcut is for, and the selector starts from an empty
         ' value.
         l_shortcut = ZalviVo.cls_binder.dialog_manager.show_shortcut(DomotixTools.cls_translation.get_translation("programs", "set_shortcut_for_command", e_param.ToString), "")
-        ' Unlike the other edits, the catalogue is not reloaded and the fields are not refreshed
-        ' after this.
+        ' The catalogue is not reloaded; the shortcut list is shown again.
         current_program_to_edit.set_shortcut(e_param.ToString, l_shortcut)
+        prog_shortcuts.value = current_program_to_edit.shortcut_list
     End Sub
 
     Public Sub set_program_hook(ByVal e_param As Object, ByVal e_param2 As Object)
