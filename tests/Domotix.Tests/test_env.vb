@@ -79,7 +79,7 @@ Public Class test_env
     ''' process is gone: the test host is killed at the end of a run, so no exit handler runs.
     ''' </summary>
     Public Shared Function start_stub(ByVal e_exe As String, ByVal e_arguments As String) As Process
-        Dim l_command As String = "mono '" & Path.Combine(Application.StartupPath, e_exe) & "' " & e_arguments & " & p=$!; " & _
+        Dim l_command As String = "mono '" & Path.Combine(Application.StartupPath, e_exe) & "' " & e_arguments & " > /dev/null & p=$!; " & _
             "while kill -0 " & Process.GetCurrentProcess.Id & " && kill -0 $p; do sleep 1; done 2>/dev/null; kill $p"
         Return Process.Start(New ProcessStartInfo("bash", "-c """ & l_command & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
     End Function
