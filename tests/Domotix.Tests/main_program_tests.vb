@@ -14,17 +14,17 @@ Public Class main_program_tests
     End Sub
 
     ''' <summary>
-    ''' Runs a dialog call on its own thread as a module would, answers it with e_answer once the
-    ''' dialog screen is open, and returns what the call returned.
+    ''' Runs a dialog call on the program's thread as the skin's functions do, answers it there with
+    ''' e_answer once the dialog screen is open, and returns what the call returned.
     ''' </summary>
     Private Function answer(Of T)(ByVal e_show As Func(Of T), ByVal e_dialog As String, ByVal e_answer As Action) As T
-        Dim l_task As Threading.Tasks.Task(Of T) = Threading.Tasks.Task.Run(e_show)
+        Dim l_call As IAsyncResult = cls_navigator.main_form.BeginInvoke(e_show)
         Assert.True(test_env.wait_for(Function() Not IsNothing(cls_navigator.current_dialog) AndAlso cls_navigator.current_dialog.name = e_dialog), e_dialog & " not opened")
         Threading.Thread.Sleep(300)
-        e_answer()
-        Assert.True(l_task.Wait(10000), e_dialog & " not answered")
+        cls_navigator.main_form.Invoke(e_answer)
+        Assert.True(l_call.AsyncWaitHandle.WaitOne(10000), e_dialog & " not answered")
         Assert.True(test_env.wait_for(Function() IsNothing(cls_navigator.current_dialog)))
-        Return l_task.Result
+        Return CType(cls_navigator.main_form.EndInvoke(l_call), T)
     End Function
 
     ''' <summary>
@@ -82,12 +82,12 @@ Public Class main_program_tests
                    Return True
                End Function, "dialog_info", calls("dialog_info.validate|"))
 
-        l_dialog.show_wait("...")
+        cls_navigator.main_form.Invoke(Sub() l_dialog.show_wait("..."))
         Assert.Equal("dialog_wait", cls_navigator.current_dialog.name)
-        l_dialog.close_wait()
+        cls_navigator.main_form.Invoke(Sub() l_dialog.close_wait())
         Assert.Null(cls_navigator.current_dialog)
 
-        l_dialog.show_alert(Nothing, "alerte", 1)
+        cls_navigator.main_form.Invoke(Sub() l_dialog.show_alert(Nothing, "alerte", 1))
         Assert.True(test_env.wait_for(Function() cls_navigator.main_form.Controls("Uc_alert").Visible))
         Assert.True(test_env.wait_for(Function() Not cls_navigator.main_form.Controls("Uc_alert").Visible, 5))
     End Sub

@@ -29,7 +29,7 @@ Public Class main_web_tests
         Dim l_folder As String = Path.Combine(Application.StartupPath, "skin/dark")
         If Directory.Exists(l_folder) Then Directory.Delete(l_folder, True)
 
-        Assert.True(l_dark.install(l_skins.skins_folder))
+        Assert.True(CBool(cls_navigator.main_form.Invoke(Function() l_dark.install(l_skins.skins_folder))))
 
         Assert.True(File.Exists(Path.Combine(l_folder, "skin_info.xml")))
         Assert.True(File.Exists(Path.Combine(l_folder, "home_menu.xml")))
@@ -50,10 +50,10 @@ Public Class main_web_tests
         Dim l_bad As New cls_skin
         l_bad.name = "bad"
         l_bad.zip_url = "http://images.google.fr/images?q=x"
-        Dim l_task As Threading.Tasks.Task(Of Boolean) = Threading.Tasks.Task.Run(Function() l_bad.install(l_skins.skins_folder))
+        Dim l_call As IAsyncResult = cls_navigator.main_form.BeginInvoke(Function() l_bad.install(l_skins.skins_folder))
         Assert.True(test_env.wait_for(Function() Not IsNothing(cls_navigator.current_dialog) AndAlso cls_navigator.current_dialog.name = "dialog_info"))
-        cls_binder.execute("dialog_info.validate", "", Nothing)
-        Assert.False(l_task.Result)
+        cls_navigator.main_form.Invoke(Sub() cls_binder.execute("dialog_info.validate", "", Nothing))
+        Assert.False(CBool(cls_navigator.main_form.EndInvoke(l_call)))
         Assert.False(Directory.Exists(Path.Combine(l_skins.skins_folder, "bad")))
     End Sub
 
@@ -78,13 +78,13 @@ Public Class main_web_tests
 
     <Fact>
     Public Sub image_search_returns_the_chosen_picture()
-        Dim l_task As Threading.Tasks.Task(Of Drawing.Image) = Threading.Tasks.Task.Run(Function() cls_binder.dialog_manager.show_image_searcher("?", "tulipe"))
+        Dim l_call As IAsyncResult = cls_navigator.main_form.BeginInvoke(Function() cls_binder.dialog_manager.show_image_searcher("?", "tulipe"))
         Assert.True(test_env.wait_for(Function() Not IsNothing(cls_navigator.current_dialog) AndAlso cls_navigator.current_dialog.name = "dialog_image_searcher", 20))
         Threading.Thread.Sleep(300)
-        cls_binder.execute("dialog_image_searcher.validate", "", Nothing)
+        cls_navigator.main_form.Invoke(Sub() cls_binder.execute("dialog_image_searcher.validate", "", Nothing))
 
-        Assert.True(l_task.Wait(10000))
-        Assert.Equal(200, l_task.Result.Width)
+        Assert.True(l_call.AsyncWaitHandle.WaitOne(10000))
+        Assert.Equal(200, CType(cls_navigator.main_form.EndInvoke(l_call), Drawing.Image).Width)
     End Sub
 
 End Class

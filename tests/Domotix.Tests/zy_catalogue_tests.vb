@@ -18,9 +18,9 @@ Public Class zy_catalogue_tests
         Next
         ' Loading every module for the catalogue may bring up their messages (a missing database
         ' …): the user acknowledges each.
-        Dim l_task As Threading.Tasks.Task = Threading.Tasks.Task.Run(Sub() cls_binder.execute("binder_module.create_catalog", "", Nothing))
-        While Not l_task.Wait(200)
-            If Not IsNothing(cls_navigator.current_dialog) AndAlso cls_navigator.current_dialog.name = "dialog_info" Then cls_binder.execute("dialog_info.validate", "", Nothing)
+        Dim l_call As IAsyncResult = cls_navigator.main_form.BeginInvoke(Sub() cls_binder.execute("binder_module.create_catalog", "", Nothing))
+        While Not l_call.AsyncWaitHandle.WaitOne(200)
+            If Not IsNothing(cls_navigator.current_dialog) AndAlso cls_navigator.current_dialog.name = "dialog_info" Then cls_navigator.main_form.Invoke(Sub() cls_binder.execute("dialog_info.validate", "", Nothing))
         End While
         cls_binder.execute("navigator.create_catalog", "", Nothing)
 
