@@ -6,14 +6,16 @@ Imports ZalviVo
 Partial Public Class cls_dialog
 
     Public Sub show_alert(ByVal e_img As Image, ByVal e_msg As String, ByVal e_delay As Integer) Implements i_dialog.show_alert
+        ' Alerts come from socket and timer threads too: the message is set, measured and shown on
+        ' the window's thread.
+        If main_form.InvokeRequired Then
+            main_form.Invoke(Sub() show_alert(e_img, e_msg, e_delay))
+            Exit Sub
+        End If
         alert.message.value = e_msg
         alert.image.value = e_img
         handler = New dlg_alert(AddressOf main_form.show_alert)
-        If main_form.InvokeRequired Then
-            main_form.Invoke(handler)
-        Else
-            handler.Invoke()
-        End If
+        handler.Invoke()
         ' A new alert restarts the delay of the one still shown.
         If IsNothing(tim_alert) Then
             tim_alert = New Threading.Timer(timerDelegate, Nothing, e_delay * 1000, Threading.Timeout.Infinite)
