@@ -162,6 +162,24 @@ Public MustInherit Class cls_site
         Return Path.Combine(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "web_data"), e_folder)
     End Function
 
+    ''' <summary>
+    ''' A JPEG picture of e_width x e_height showing the words.
+    ''' </summary>
+    Protected Shared Function text_picture(ByVal e_words As String, ByVal e_width As Integer, ByVal e_height As Integer) As Byte()
+        Using l_bitmap As New Drawing.Bitmap(e_width, e_height)
+            Using l_graphics As Drawing.Graphics = Drawing.Graphics.FromImage(l_bitmap)
+                l_graphics.Clear(Drawing.Color.FromArgb(40 + (e_words.Length * 37) Mod 160, 60, 120))
+                Using l_font As New Drawing.Font("Arial", 12)
+                    l_graphics.DrawString(e_words, l_font, Drawing.Brushes.White, New Drawing.RectangleF(6, 6, e_width - 12, e_height - 12))
+                End Using
+            End Using
+            Using l_stream As New MemoryStream
+                l_bitmap.Save(l_stream, Drawing.Imaging.ImageFormat.Jpeg)
+                Return l_stream.ToArray
+            End Using
+        End Using
+    End Function
+
     Protected Shared Function not_found(ByVal e_request As cls_request) As cls_response
         Return New cls_response(404, "text/plain", "Not found: " & e_request.url.ToString)
     End Function

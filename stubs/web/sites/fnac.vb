@@ -36,24 +36,9 @@ Public Class fnac
         For Each l_product As String In l_products
             Dim l_fields As String() = l_product.Split(";"c)
             If e_request.host = "multimedia.fnac.com" AndAlso e_request.url.AbsolutePath.EndsWith("/" & picture_folder(l_fields(0)) & l_fields(0) & ".jpg") Then
-                Return New cls_response(200, "image/jpeg", picture(l_fields(1) & " - " & l_fields(2)))
+                Return New cls_response(200, "image/jpeg", text_picture(l_fields(1) & " - " & l_fields(2), 200, 200))
             End If
         Next
         Return not_found(e_request)
-    End Function
-
-    Private Shared Function picture(ByVal e_text As String) As Byte()
-        Using l_bitmap As New Drawing.Bitmap(200, 200)
-            Using l_graphics As Drawing.Graphics = Drawing.Graphics.FromImage(l_bitmap)
-                l_graphics.Clear(Drawing.Color.FromArgb(90, 30 + (e_text.Length * 29) Mod 180, 140))
-                Using l_font As New Drawing.Font("Arial", 16)
-                    l_graphics.DrawString(e_text, l_font, Drawing.Brushes.White, New Drawing.RectangleF(10, 10, 180, 180))
-                End Using
-            End Using
-            Using l_stream As New MemoryStream
-                l_bitmap.Save(l_stream, Drawing.Imaging.ImageFormat.Jpeg)
-                Return l_stream.ToArray
-            End Using
-        End Using
     End Function
 End Class

@@ -44,7 +44,7 @@ Public Class webradio
                     Return station_list()
                 ElseIf l_path.StartsWith("/webradio/radio_logo/") AndAlso l_path.EndsWith(".jpg") Then
                     Dim l_station As XmlElement = find("num", Path.GetFileNameWithoutExtension(l_path))
-                    If Not IsNothing(l_station) Then Return New cls_response(200, "image/jpeg", text_picture(l_station.GetAttribute("name")))
+                    If Not IsNothing(l_station) Then Return New cls_response(200, "image/jpeg", text_picture(l_station.GetAttribute("name"), 160, 120))
                 End If
             Case "streams.webradio-service.example"
                 If l_path.EndsWith(".pls") Then
@@ -143,23 +143,5 @@ Public Class webradio
             l_page.Append("<td><font face=""Arial, Helvetica"" size=""2"" color=""#FFFFFF"">" & l_station.GetAttribute("bitrate") & "</font></td></tr>" & vbLf)
         Next
         Return New cls_response(200, "text/html", l_page.Append("</table></body></html>").ToString)
-    End Function
-
-    ''' <summary>
-    ''' A small JPEG picture showing the words.
-    ''' </summary>
-    Public Shared Function text_picture(ByVal e_words As String) As Byte()
-        Using l_bitmap As New Drawing.Bitmap(160, 120)
-            Using l_graphics As Drawing.Graphics = Drawing.Graphics.FromImage(l_bitmap)
-                l_graphics.Clear(Drawing.Color.FromArgb(40 + (e_words.Length * 37) Mod 160, 60, 120))
-                Using l_font As New Drawing.Font("Arial", 12)
-                    l_graphics.DrawString(e_words, l_font, Drawing.Brushes.White, New Drawing.RectangleF(6, 6, 148, 108))
-                End Using
-            End Using
-            Using l_stream As New MemoryStream
-                l_bitmap.Save(l_stream, Drawing.Imaging.ImageFormat.Jpeg)
-                Return l_stream.ToArray
-            End Using
-        End Using
     End Function
 End Class
