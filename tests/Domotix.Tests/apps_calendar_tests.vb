@@ -121,7 +121,7 @@ Public Class apps_calendar_tests
             cls_binder.execute("domotix_calendar.update_current_rdv_" & l_method, Nothing, Nothing)
         Next
 
-        Dim l_timer As Threading.Timer = CType(cls_binder.h_modules.get_item_by_name("domotix_calendar").objet.GetType.GetField("tim", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(cls_binder.h_modules.get_item_by_name("domotix_calendar").objet), Threading.Timer)
+        Dim l_timer As Threading.Timer = CType(test_env.field(cls_binder.h_modules.get_item_by_name("domotix_calendar").objet, "tim"), Threading.Timer)
         Dim l_text As String = "Rappel : le " & Date.Today.ToShortDateString & " à " & l_hour.ToString("HH:mm") & " : Appeler Paul"
         l_timer.Change(0, 60000)
         Assert.True(test_env.wait_for(Function() dialog.infos.Contains(l_text)))

@@ -77,7 +77,7 @@ Public Class autoshutdown_tests
     ''' </summary>
     Private Shared Function tick(ByVal e_condition As Func(Of Boolean), Optional ByVal e_module As Object = Nothing) As Boolean
         If IsNothing(e_module) Then e_module = cls_binder.h_modules.get_item_by_name("autoshutdown").objet
-        Dim l_timer As Threading.Timer = e_module.GetType.GetField("tim", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(e_module)
+        Dim l_timer As Threading.Timer = test_env.field(e_module, "tim")
         l_timer.Change(0, Threading.Timeout.Infinite)
         Return test_env.wait_for(e_condition, 5)
     End Function
@@ -241,7 +241,7 @@ Public Class text_to_speach_tests
         Dim l_wave As String = Path.Combine(Application.StartupPath, "speech_output.wav")
         File.Delete(l_wave)
         cls_binder.execute("text_to_speach.speak", e_text, Nothing)
-        Dim l_thread As Threading.Thread = speech.GetType.GetField("t", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(speech)
+        Dim l_thread As Threading.Thread = test_env.field(speech, "t")
         If e_stop_after > 0 AndAlso Not l_thread.Join(e_stop_after * 1000) Then cls_binder.execute("text_to_speach.stop", "", Nothing)
         Assert.True(l_thread.Join(60000))
         Dim l_sox As Process = Process.Start(New ProcessStartInfo("soxi", "-D """ & l_wave & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})

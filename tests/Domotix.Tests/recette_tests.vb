@@ -23,7 +23,7 @@ Public Class recette_tests
     Private Function run(ByVal e_method As String, Optional ByVal e_param As Object = Nothing) As col_listview_data
         cls_binder.execute("recette." & e_method, e_param, Nothing)
         Dim l_module As Object = cls_binder.h_modules.get_item_by_name("recette").objet
-        Dim l_thread As Threading.Thread = l_module.GetType.GetField("t_urls", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(l_module)
+        Dim l_thread As Threading.Thread = test_env.field(l_module, "t_urls")
         If Not IsNothing(l_thread) Then l_thread.Join(5000)
         Return CType(cls_binder.get_property("recette", "list_recettes"), cls_property_list).value
     End Function

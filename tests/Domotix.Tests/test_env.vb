@@ -133,6 +133,13 @@ Public Class test_env
         l_referer.is_loaded = False
     End Sub
 
+    ''' <summary>
+    ''' The private field e_name of e_object (a module's worker thread or timer).
+    ''' </summary>
+    Public Shared Function field(ByVal e_object As Object, ByVal e_name As String) As Object
+        Return e_object.GetType.GetField(e_name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(e_object)
+    End Function
+
     Public Shared Function new_temp_dir() As String
         Dim l_dir As String = Path.Combine(Path.GetTempPath, "dmtx_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(l_dir)
