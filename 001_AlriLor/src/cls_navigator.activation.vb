@@ -3,6 +3,8 @@
 ''' </summary>
 Partial Public Class cls_navigator
 
+    Private Shared dialog_under_wait As cls_screen
+
     ''' <summary>
     ''' Runs e_sub on the main form's thread, directly while the form has no window yet.
     ''' </summary>
@@ -61,6 +63,9 @@ Partial Public Class cls_navigator
             Exit Sub
         End If
         If Not IsNothing(current_dialog) Then current_dialog.is_active = False
+        ' A wait shown over a dialog whose code waits for its answer (a long folder listing) gives
+        ' that dialog back when it closes.
+        If locked_dialog AndAlso Not l_locked Then dialog_under_wait = current_dialog
         current_dialog = l_dialog
         locked_dialog = l_locked
         handler_dialog_operations = AddressOf show_current_dialog
@@ -89,6 +94,11 @@ Partial Public Class cls_navigator
         If IsNothing(current_dialog) Then Exit Sub
         If locked_dialog AndAlso Not IsNothing(e_param) Then Exit Sub
         current_dialog.is_active = False
+        If Not IsNothing(dialog_under_wait) Then
+            open_dialog(dialog_under_wait.name & "**", Nothing)
+            dialog_under_wait = Nothing
+            Exit Sub
+        End If
         current_dialog = Nothing
         locked_dialog = False
         handler_dialog_operations = AddressOf hide_dialog_form

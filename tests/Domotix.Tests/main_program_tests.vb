@@ -93,6 +93,26 @@ Public Class main_program_tests
     End Sub
 
     <Fact>
+    Public Sub folder_dialog_stays_open_with_the_listing_of_a_long_folder()
+        Dim l_folder As String = test_env.new_temp_dir()
+        For l_index As Integer = 1 To 150
+            Directory.CreateDirectory(Path.Combine(l_folder, "d" & l_index))
+        Next
+        Dim l_shown As String = Nothing
+        Dim l_listed As Integer
+        Assert.Equal(l_folder, answer(Function() cls_binder.dialog_manager.show_directory_selector("?"), "dialog_directory_selector",
+                                      Sub()
+                                          Dim l_list As Object = cls_navigator.current_dialog.controls.get_control_by_name("list")
+                                          cls_binder.execute("navigator.execute_param", "screen.dialog_directory_selector.list.goto@" & l_folder, Nothing)
+                                          If cls_navigator.dialog_form.Visible AndAlso Not IsNothing(cls_navigator.current_dialog) Then l_shown = cls_navigator.current_dialog.name
+                                          l_listed = CType(test_env.field(l_list, "displayed_data"), ZalviVo.DomotixProperties.col_listview_data).Count
+                                          cls_binder.execute("dialog_directory_selector.validate", l_folder, Nothing)
+                                      End Sub))
+        Assert.Equal("dialog_directory_selector", l_shown)
+        Assert.Equal(151, l_listed)
+    End Sub
+
+    <Fact>
     Public Sub main_window_full_screen_reload_and_osd()
         cls_binder.execute("window.toggle_fullscreen", "", Nothing)
         Assert.True(cls_navigator.main_form.is_fullscreen)
