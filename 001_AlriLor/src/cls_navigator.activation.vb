@@ -46,6 +46,8 @@ Partial Public Class cls_navigator
         For l_index As Integer = main_form.Controls.Count - 1 To 0 Step -1
             If Not "special".Equals(main_form.Controls(l_index).Tag) Then main_form.Controls.RemoveAt(l_index)
         Next
+        ' A hosted control removed with the focus (the tv's) leaves the keys to nobody.
+        If main_form.Visible Then main_form.Focus()
         current_screen.add_special_controls(main_form)
     End Sub
 

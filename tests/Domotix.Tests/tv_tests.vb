@@ -124,6 +124,18 @@ Public Class tv_tests
     End Sub
 
     <Fact>
+    Public Sub keys_reach_the_channels_screen_left_from_the_tv_screen()
+        select_source("NeufTV")
+        Dim l_form As AlriLor.frm_main = AlriLor.cls_navigator.main_form
+        cls_binder.execute("navigator.show_screen", "tv", Nothing)
+        ' The tv control has the keys, as once the user has clicked the picture.
+        l_form.Invoke(Sub() CType(prop("tv_ctrl"), Control).Focus())
+        cls_binder.execute("navigator.show_screen", "tv_channels", Nothing)
+        Assert.True(CBool(l_form.Invoke(Function() l_form.Focused)))
+        cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
+    End Sub
+
+    <Fact>
     Public Sub manual_record_of_the_channel_shown_is_listed_then_deleted()
         Dim l_dir As String = test_env.new_temp_dir & "\" ' as the folder dialog gives it
         select_source("NeufTV")
