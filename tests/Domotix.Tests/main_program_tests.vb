@@ -56,6 +56,12 @@ Public Class main_program_tests
         Assert.NotSame(l_first, cls_navigator.current_screen.controls.active_control)
         cls_binder.execute("navigator.show_previous_screen", "", Nothing)
         Assert.Equal("home_menu", cls_navigator.current_screen.name)
+        ' Left and Right move by place, between home_menu's columns.
+        cls_binder.execute("navigator.select_control_by_name", "parameters", Nothing)
+        MimeTec.cls_remote_base.launch_evt_action_received(MimeTec.enum_action_commands.remote_btn_right)
+        Assert.Equal("autoshutdown", cls_navigator.current_screen.controls.active_control.name)
+        MimeTec.cls_remote_base.launch_evt_action_received(MimeTec.enum_action_commands.remote_btn_left)
+        Assert.Equal("parameters", cls_navigator.current_screen.controls.active_control.name)
 
         ' events.xml runs navigator.reset_idletime when binder_module raises dmtx_start.
         cls_navigator.last_function_time.value = "0"
@@ -68,7 +74,7 @@ Public Class main_program_tests
         Dim l_dialog As i_dialog = cls_binder.dialog_manager
         Assert.True(answer(Function() l_dialog.show_yes_no("?"), "dialog_yes_no", calls("dialog_yes_no.do_yes|")))
         Assert.Equal(2, answer(Function() l_dialog.show_choice("?", New ArrayList({"a", "b", "c"})), "dialog_choice", calls("dialog_choice.validate|2")))
-        Assert.Equal(57, answer(Function() l_dialog.show_numeric("?", 0, 100, 5, "%", 1), "dialog_numeric", calls("dialog_numeric.add_number|7", "dialog_numeric.validate|")))
+        Assert.Equal(57, answer(Function() l_dialog.show_numeric("?", 0, 100, 5, "%", 1), "dialog_numeric", calls("dialog_numeric.add_number|7", "dialog_numeric.add_number|8", "navigator.execute_param|navigator.select_control_by_name@delete|navigator.current_control_validate", "dialog_numeric.validate|")))
         Assert.Equal("ab", answer(Function() l_dialog.show_keyboard("?", "a"), "dialog_keyboard", calls("dialog_keyboard.add_char|b", "dialog_keyboard.validate|")))
         Assert.Equal(Now.Date.AddDays(1), answer(Function() l_dialog.show_date("?", Now), "dialog_date", calls("dialog_date.validate|101")))
         Assert.Equal(New Date(1, 1, 1, 7, 5, 0), answer(Function() l_dialog.show_hour("?", Now), "dialog_hour", calls("navigator.execute_param|screen.dialog_hour.hour.select_index@7|screen.dialog_hour.minute.select_index@5|dialog_hour.validate")))
