@@ -148,8 +148,13 @@ Public Class cinema
         End Select
 
         ' Cleared before the result is checked, so a download that returns Nothing leaves an empty
-        ' list.
+        ' list. The screen is told: the film it showed is blanked key by key, then the list pushed.
+        For Each l_key As Object In New ArrayList(list_films.current_item.value.Keys)
+            list_films.current_item.value(l_key) = ""
+        Next
+        list_films.current_item.update_your_target()
         list_films.clear(Nothing, Nothing)
+        list_films.update_your_target()
 
         ' is_downloading must be reset on every exit, or it stays True.
         If IsNothing(movie_col) Then
@@ -231,6 +236,7 @@ Public Class cinema
 
         ZalviVo.cls_binder.dialog_manager.show_wait(DomotixTools.cls_translation.get_translation(Me.module_name, "downloading_trailers"))
         list_trailers.clear()
+        list_trailers.update_your_target()
 
         Me.obj_trailer.search_argument = title
         Me.obj_trailer.search()

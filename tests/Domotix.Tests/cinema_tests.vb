@@ -83,6 +83,7 @@ Public Class cinema_tests
             Assert.Equal({"Le Grand Voyage", "Mon Voisin le Chef"}, column(l_films, "list_item_title"))
             Assert.Equal("Pathé Bellecour", l_films(1).get_info("list_item_cinema"))
             Assert.Contains(": 17:00, ", l_films(1).get_info("list_item_cinema_hours"))
+            Assert.StartsWith(WeekdayName(Weekday(Now), True, FirstDayOfWeek.Sunday) & ": ", l_films(1).get_info("list_item_cinema_hours"))
             Assert.Null(l_films(1).get_info("list_item_img"))
             test_env.restart("cinema")
         Next
@@ -98,6 +99,19 @@ Public Class cinema_tests
 
         cls_binder.execute("cinema.get_trailers", "Film inconnu", Nothing)
         Assert.Empty(list("list_trailers"))
+        Assert.Equal(0, CType(cls_binder.get_property("cinema", "list_trailers"), cls_property_list).count.value)
+    End Sub
+
+    <Fact>
+    Public Sub an_unknown_cinema_empties_the_film_shown()
+        Dim l_shown As New test_target
+        cls_binder.execute("navigator.show_screen", "cinema_films", Nothing)
+        cls_binder.bind_property_to_src("cinema.list_films.current_item[list_item_title]", l_shown)
+        films("current_week")
+        Assert.Equal("Le Grand Voyage", l_shown.values("cinema.list_films.current_item[list_item_title]"))
+        films("9999")
+        Assert.Equal("", l_shown.values("cinema.list_films.current_item[list_item_title]"))
+        cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
     End Sub
 
     <Fact>
