@@ -227,7 +227,7 @@ Partial Public Class cls_film_search_fr
           Next
 
           'assign information
-          If l_day >= System.DateTime.Now.DayOfWeek Then
+          If l_day >= Weekday(System.DateTime.Now, FirstDayOfWeek.Sunday) Then
             ' The film number from the id is used as an index into l_list, so it must follow the
             ' page's film order. Indexes past the end are skipped.
             If l_film < l_list.Count Then
