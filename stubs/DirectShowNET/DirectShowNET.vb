@@ -3,7 +3,8 @@
 ' (cls_dvd_player) call. DirectShow can't be had here: a FilterGraph hands its file on to Debian's
 ' libvlc, which plays it into the owner window, and reports the position, the length and the end
 ' (EC_COMPLETE) as a filter graph does. There is no DVD navigator: IsCorrectDirectXVersion answers
-' False, as on a PC without DirectX 8.1, and the DVD interfaces are declared only.
+' False, as on a PC without DirectX 8.1, and the DVD interfaces are declared only. A file in which
+' libvlc finds no track is refused (VFW_E_CANNOT_RENDER), as DirectShow refuses what no filter renders.
 Imports System.Runtime.InteropServices
 
 Public Enum DsEvCode
@@ -83,6 +84,7 @@ Public Class FilterGraph
 
     Private Const E_ABORT As Integer = &H80004004
     Private Const E_FAIL As Integer = &H80004005
+    Private Const VFW_E_CANNOT_RENDER As Integer = &H80040218
     Private Shared h_vlc As IntPtr
     Private h_player As IntPtr
     Private h_owner As IntPtr
@@ -93,6 +95,14 @@ Public Class FilterGraph
         If h_vlc = IntPtr.Zero Then h_vlc = libvlc_new(2, New String() {"--no-xlib", "--quiet"})
         If h_vlc = IntPtr.Zero Then Return E_FAIL
         Dim l_media As IntPtr = libvlc_media_new_path(h_vlc, file.Replace("\"c, IO.Path.DirectorySeparatorChar))
+        libvlc_media_parse(l_media)
+        Dim l_tracks As IntPtr
+        Dim l_count As UInteger = libvlc_media_tracks_get(l_media, l_tracks)
+        libvlc_media_tracks_release(l_tracks, l_count)
+        If l_count = 0 Then
+            libvlc_media_release(l_media)
+            Return VFW_E_CANNOT_RENDER
+        End If
         h_player = libvlc_media_player_new_from_media(l_media)
         libvlc_media_release(l_media)
         Return If(h_player = IntPtr.Zero, E_FAIL, 0)
@@ -187,6 +197,12 @@ Public Class FilterGraph
     <DllImport("libvlc")> Private Shared Function libvlc_media_new_path(ByVal instance As IntPtr, ByVal path As String) As IntPtr
     End Function
     <DllImport("libvlc")> Private Shared Sub libvlc_media_release(ByVal media As IntPtr)
+    End Sub
+    <DllImport("libvlc")> Private Shared Sub libvlc_media_parse(ByVal media As IntPtr)
+    End Sub
+    <DllImport("libvlc")> Private Shared Function libvlc_media_tracks_get(ByVal media As IntPtr, <Out()> ByRef tracks As IntPtr) As UInteger
+    End Function
+    <DllImport("libvlc")> Private Shared Sub libvlc_media_tracks_release(ByVal tracks As IntPtr, ByVal count As UInteger)
     End Sub
     <DllImport("libvlc")> Private Shared Function libvlc_media_player_new_from_media(ByVal media As IntPtr) As IntPtr
     End Function

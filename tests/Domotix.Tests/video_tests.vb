@@ -145,6 +145,9 @@ Public Class video_tests
         Assert.True(media_env.wait_for(Function() listed("progress\progress_seen\").Contains(l_film)))
         run("play_file", Path.Combine(l_dir, "missing.avi"))
         Assert.Contains(dialog.infos, Function(i) i.Contains("missing.avi"))
+        File.WriteAllText(Path.Combine(l_dir, "text.avi"), "pas un film")
+        run("play_file", Path.Combine(l_dir, "text.avi"))
+        Assert.Contains(dialog.infos, Function(i) i.Contains("text.avi"))
     End Sub
 
     <Fact>
