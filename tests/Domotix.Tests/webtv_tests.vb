@@ -84,6 +84,9 @@ Public Class webtv_tests
         Assert.Equal("http://tv.webtv.example/arte", l_edited("url"))
         Assert.Equal(6, CType(l_edited("img"), Drawing.Image).Height)
         Assert.Contains(l_num & " Arte HD", listed("country\Allemagne"))
+        Dim l_vlc As Object = CObj(cls_binder.h_modules.get_item_by_name("webtv").objet).obj_vlc
+        run("play", l_num)
+        Assert.True(media_env.wait_for(Function() l_vlc.PositionGet = -1, 10))
 
         dialog.yes_no.Enqueue(True)
         run("delete_webtv", l_num)

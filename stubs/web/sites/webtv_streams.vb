@@ -1,7 +1,8 @@
 ''' <summary>
-''' The web TV streams of the catalogue that ships with the webtv module (host tv.webtv.example):
-''' each channel address /&lt;name&gt; gives a 20 second video (YUV4MPEG2, 64x48 at 10 frames a
-''' second) whose picture takes its colour from the channel's name.
+''' The web TV streams of the catalogue that ships with the webtv module (host tv.webtv.example),
+''' read from that catalogue (web_data\webtv_streams\domotix_webtv.xml): each channel address
+''' /&lt;name&gt; gives a 20 second video (YUV4MPEG2, 64x48 at 10 frames a second) whose picture
+''' takes its colour from the channel's name; any other address is not found.
 ''' </summary>
 Public Class webtv_streams
     Inherits cls_site
@@ -14,7 +15,13 @@ Public Class webtv_streams
 
     Public Overrides Function answer(ByVal e_request As cls_request) As cls_response
         Dim l_name As String = e_request.url.AbsolutePath.Trim("/"c)
-        If l_name = "" Then Return not_found(e_request)
+        Dim l_catalogue As New XmlDocument
+        l_catalogue.Load(Path.Combine(data_path("webtv_streams"), "domotix_webtv.xml"))
+        Dim l_known As Boolean = False
+        For Each l_url As XmlNode In l_catalogue.SelectNodes("/ds_webtv/tbl_webtv/wtv_url")
+            If New Uri(l_url.InnerText).Host = e_request.url.Host AndAlso New Uri(l_url.InnerText).AbsolutePath.Trim("/"c) = l_name Then l_known = True
+        Next
+        If l_name = "" Or Not l_known Then Return not_found(e_request)
         Dim l_luma As Byte = CByte(40 + Math.Abs(l_name.GetHashCode) Mod 180)
         Using l_video As New MemoryStream
             Dim l_head As Byte() = Encoding.ASCII.GetBytes("YUV4MPEG2 W64 H48 F10:1 Ip A1:1 C420jpeg" & vbLf)
