@@ -129,7 +129,8 @@ Public MustInherit Class cls_file_indexer_base
                 ' The watcher starts only after the folder has been scanned. Files it reports are
                 ' passed on but not counted in nb_file_detected.
                 fsw = New FileSystemWatcher
-                fsw.Path = root
+                ' Watched under the system's own separators: a chosen folder is kept as "<path>\".
+                fsw.Path = root.Replace("\"c, Path.DirectorySeparatorChar)
                 fsw.Filter = "*.*"
                 fsw.IncludeSubdirectories = True
                 AddHandler fsw.Created, AddressOf fsw_file_created

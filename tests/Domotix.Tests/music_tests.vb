@@ -41,10 +41,16 @@ Public Class music_tests
         dialog.answer_with("RAIN")
         Assert.Equal({"Slow Rain"}, music_test_env.texts(explorer.get_file_list("search")))
 
-        Dim l_new As String = Path.Combine(test_env.new_temp_dir, "d.mp3")
-        music_test_env.write_mp3(l_new, "Last Call", "Blue Quartet", "Blue Nights", "Jazz", 3)
-        File.Move(l_new, Path.Combine(folder, "rock", "d.mp3"))
-        Assert.True(test_env.wait_for(Function() explorer.get_file_list("artist\Blue Quartet").Count = 2))
+        Dim l_watched As String = test_env.new_temp_dir
+        music_test_env.write_mp3(Path.Combine(l_watched, "d.mp3"), "Last Call", "Blue Quartet", "Blue Nights", "(80)", 3)
+        dialog.answer_with(1, l_watched & "\", -1)
+        cls_binder.execute("music.set_directories", Nothing, Nothing)
+        Assert.True(test_env.wait_for(Function() dialog.has_call("alert:1 ")))
+        Assert.Equal({"Blue Quartet"}, music_test_env.texts(explorer.get_folder_list("genre\Folk")))
+        Dim l_new As String = Path.Combine(test_env.new_temp_dir, "e.mp3")
+        music_test_env.write_mp3(l_new, "First Call", "Blue Quartet", "Blue Nights", "Jazz", 3)
+        File.Move(l_new, Path.Combine(l_watched, "e.mp3"))
+        Assert.True(test_env.wait_for(Function() explorer.get_file_list("artist\Blue Quartet").Count = 3))
     End Sub
 
     <Fact>
