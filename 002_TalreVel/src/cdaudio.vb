@@ -58,6 +58,8 @@ Public Class cdaudio
     End Sub
     Public Overrides Sub create_objects()
         MyBase.create_objects()
+        ' The CD texts (here and in cls_rip_cd) are in the music module's file, which this module reads too.
+        cls_translation.register_file("music", module_directory & "translation_music.xml")
 
         ' Both detection events share one handler. The shared detection instance is disposed in
         ' Dispose.

@@ -187,7 +187,7 @@ Public Class cdaudio_tests
         Dim l_folder As String = test_env.new_temp_dir
         dialog.answer_with(True, "")
         cls_binder.execute("cdaudio.rip_cd", Nothing, Nothing)
-        Assert.Contains(DomotixTools.cls_translation.get_translation("music", "error_destination_directory_required"), dialog.infos)
+        Assert.Contains("Aucun dossier choisi : rien n'est extrait.", dialog.infos)
 
         dialog.answer_with(True, l_folder, 1)
         cls_binder.execute("cdaudio.rip_cd", Nothing, Nothing)
