@@ -4,7 +4,8 @@
 '   stub_cd insert <xmcd file> [drive folder]   writes the disc that the xmcd entry describes (its
 '       track offsets and length): disc.raw, the disc's audio from sector 0 (44.1 kHz, 16-bit
 '       stereo, 2352 bytes a sector; a tone a track), then a TrackNN.cda entry a track (the RIFF
-'       CDDA entry Windows lists for an audio CD: track number, start sector, length in sectors).
+'       CDDA entry Windows lists for an audio CD: track number, start sector, length in sectors),
+'       in a folder beside the drive that then takes the drive's place whole, as a disc comes.
 '   stub_cd eject [drive folder]                empties the drive.
 Module stub_cd
 
@@ -37,8 +38,9 @@ Module stub_cd
             If l_text.StartsWith("Disc length:") Then l_length = CInt(l_text.Substring(12).Trim.Split(" "c)(0))
         Next
         l_offsets.Add(l_length * 75)
-        Directory.CreateDirectory(e_drive)
-        Using l_disc As New FileStream(Path.Combine(e_drive, "disc.raw"), FileMode.Create)
+        Dim l_disc_folder As String = e_drive.TrimEnd("/"c, "\"c) & ".inserting"
+        Directory.CreateDirectory(l_disc_folder)
+        Using l_disc As New FileStream(Path.Combine(l_disc_folder, "disc.raw"), FileMode.Create)
             For l_track As Integer = 0 To l_offsets.Count - 2
                 write_tone(l_disc, (l_offsets(l_track + 1) - l_offsets(l_track)) * 588, 440 * (l_track + 2) / 2)
             Next
@@ -46,7 +48,7 @@ Module stub_cd
         For l_track As Integer = 0 To l_offsets.Count - 2
             Dim l_start As Integer = l_offsets(l_track) - 150
             Dim l_sectors As Integer = l_offsets(l_track + 1) - l_offsets(l_track)
-            Using l_writer As New BinaryWriter(File.Create(Path.Combine(e_drive, "Track" & (l_track + 1).ToString("00") & ".cda")))
+            Using l_writer As New BinaryWriter(File.Create(Path.Combine(l_disc_folder, "Track" & (l_track + 1).ToString("00") & ".cda")))
                 l_writer.Write(Text.Encoding.ASCII.GetBytes("RIFF"))
                 l_writer.Write(36)
                 l_writer.Write(Text.Encoding.ASCII.GetBytes("CDDAfmt "))
@@ -60,6 +62,8 @@ Module stub_cd
                 l_writer.Write(msf(l_sectors))
             End Using
         Next
+        If Directory.Exists(e_drive) Then Directory.Delete(e_drive, True)
+        Directory.Move(l_disc_folder, e_drive)
     End Sub
 
     ''' <summary>

@@ -159,6 +159,18 @@ Public Class cdaudio_tests
     End Sub
 
     <Fact>
+    Public Sub a_long_disc_is_listed_whole_once_inserted()
+        Assert.NotNull(cls_binder.h_modules.get_item_by_name("cdaudio").objet)
+        drive("eject")
+        Dim l_entry As String = Path.Combine(test_env.new_temp_dir, "long")
+        File.WriteAllText(l_entry, "#" & vbTab & "150" & vbLf & "#" & vbTab & "45150" & vbLf & "# Disc length: 1200 seconds" & vbLf)
+        drive("insert """ & l_entry & """")
+        Assert.True(test_env.wait_for(Function() music_test_env.flag("cdaudio", "cd_audio_inserted") AndAlso music_test_env.list("cdaudio", "list_tracks").Count = 2, 15))
+        drive("eject")
+        Assert.True(test_env.wait_for(Function() Not music_test_env.flag("cdaudio", "cd_audio_inserted"), 15))
+    End Sub
+
+    <Fact>
     Public Sub a_track_plays_pauses_resumes_seeks_goes_to_next_and_previous_and_stops()
         insert_disc()
         CType(music_test_env.prop("cdaudio", "list_tracks"), cls_property_list).value.selected_index = 0
