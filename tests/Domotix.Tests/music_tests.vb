@@ -153,6 +153,7 @@ Public Class cdaudio_tests
         Assert.Equal({"Opening in A", "Middle in C", "Closing in E"}, music_test_env.list("cdaudio", "list_tracks"))
         Assert.Equal("00:10", l_tracks.value(1).t_info("list_item_duration"))
         Assert.Equal("The Test Tones", music_test_env.text("cdaudio", "current_author"))
+        Assert.True(test_env.wait_for(Function() Not IsNothing(CType(music_test_env.prop("cdaudio", "current_cover"), cls_property_image).value)))
 
         drive("eject")
         Assert.True(test_env.wait_for(Function() Not music_test_env.flag("cdaudio", "cd_audio_inserted") AndAlso l_tracks.value.Count = 0, 15))

@@ -60,7 +60,7 @@ Public Class webradio_tests
         cls_binder.execute("webradio.add_radio_from_search", 1, Nothing)
         Assert.Equal("Jazz Club Paris", edited("list_item_name"))
         Assert.Equal("Jazz", edited("list_item_category"))
-        Assert.True(File.Exists(logo(edited("list_item_num"))))
+        Assert.Equal(200, Drawing.Image.FromStream(File.OpenRead(logo(edited("list_item_num")))).Width)
         cls_binder.execute("webradio.play_url", edited("list_item_url"), Nothing)
         Assert.Equal("Paris Swing", music_test_env.text("webradio", "current_author"))
         cls_binder.execute("webradio.stop", Nothing, Nothing)

@@ -1,7 +1,8 @@
 ''' <summary>
-''' The image search the image-searcher dialog reads: a result page with one dyn.Img(...) entry per
-''' colour listed in web_data\images\colors.txt, and the thumbnails and pictures it names, drawn in
-''' that colour with the query written on them.
+''' The image search the image-searcher dialog, the cover and the radio logo searches read: a result
+''' page with one dyn.Img(...) entry per colour listed in web_data\images\colors.txt, its picture an
+''' http….jpg link, and the thumbnails and pictures it names, drawn in that colour with the query
+''' written on them.
 ''' </summary>
 Public Class images
     Inherits cls_site
@@ -18,15 +19,14 @@ Public Class images
                 Dim l_page As New StringBuilder("<html><body><script>")
                 For Each l_line As String In File.ReadAllLines(Path.Combine(data_path("images"), "colors.txt"))
                     Dim l_id As String = Web.HttpUtility.UrlEncode(e_request.query("q") & "|" & l_line.Split(";"c)(0))
-                    l_page.Append("dyn.Img(""/imgres"",""r"",""" & l_id & """,""http://images.google.fr/full?id=" & l_id & """,""200"",""200"",""" & _
+                    l_page.Append("dyn.Img(""/imgres"",""r"",""" & l_id & """,""http://images.google.fr/full/" & l_id & ".jpg"",""200"",""200"",""" & _
                         l_line.Split(";"c)(0) & """,""x"",""x"",""" & e_request.query("q") & " " & l_line.Split(";"c)(0) & " - 200 x 200"",""x"",""x"",""x"",""x"",""http://images.google.fr/thumb"",""x"",0);" & vbLf)
                 Next
                 Return New cls_response(200, "text/html", l_page.Append("</script></body></html>").ToString)
             Case "/thumb"
                 Return picture(e_request.query("q").Replace("tbn:", ""), 80)
-            Case "/full"
-                Return picture(e_request.query("id"), 200)
         End Select
+        If e_request.url.AbsolutePath Like "/full/*.jpg" Then Return picture(Web.HttpUtility.UrlDecode(e_request.url.AbsolutePath.Substring(6).Replace(".jpg", "")), 200)
         Return not_found(e_request)
     End Function
 
@@ -46,8 +46,8 @@ Public Class images
                 l_g.DrawString(l_parts(0), New Drawing.Font("arial", 10), Drawing.Brushes.White, 4, 4)
             End Using
             Using l_stream As New MemoryStream
-                l_bitmap.Save(l_stream, Drawing.Imaging.ImageFormat.Png)
-                Return New cls_response(200, "image/png", l_stream.ToArray)
+                l_bitmap.Save(l_stream, Drawing.Imaging.ImageFormat.Jpeg)
+                Return New cls_response(200, "image/jpeg", l_stream.ToArray)
             End Using
         End Using
     End Function
