@@ -41,10 +41,16 @@ Public Class music_tests
         dialog.answer_with("RAIN")
         Assert.Equal({"Slow Rain"}, music_test_env.texts(explorer.get_file_list("search")))
 
-        Dim l_new As String = Path.Combine(test_env.new_temp_dir, "d.mp3")
-        music_test_env.write_mp3(l_new, "Last Call", "Blue Quartet", "Blue Nights", "Jazz", 3)
-        File.Move(l_new, Path.Combine(folder, "rock", "d.mp3"))
-        Assert.True(test_env.wait_for(Function() explorer.get_file_list("artist\Blue Quartet").Count = 2))
+        Dim l_watched As String = test_env.new_temp_dir
+        music_test_env.write_mp3(Path.Combine(l_watched, "d.mp3"), "Last Call", "Blue Quartet", "Blue Nights", "(80)", 3)
+        dialog.answer_with(1, l_watched & "\", -1)
+        cls_binder.execute("music.set_directories", Nothing, Nothing)
+        Assert.True(test_env.wait_for(Function() dialog.has_call("alert:1 ")))
+        Assert.Equal({"Blue Quartet"}, music_test_env.texts(explorer.get_folder_list("genre\Folk")))
+        Dim l_new As String = Path.Combine(test_env.new_temp_dir, "e.mp3")
+        music_test_env.write_mp3(l_new, "First Call", "Blue Quartet", "Blue Nights", "Jazz", 3)
+        File.Move(l_new, Path.Combine(l_watched, "e.mp3"))
+        Assert.True(test_env.wait_for(Function() explorer.get_file_list("artist\Blue Quartet").Count = 3))
     End Sub
 
     <Fact>
@@ -147,9 +153,22 @@ Public Class cdaudio_tests
         Assert.Equal({"Opening in A", "Middle in C", "Closing in E"}, music_test_env.list("cdaudio", "list_tracks"))
         Assert.Equal("00:10", l_tracks.value(1).t_info("list_item_duration"))
         Assert.Equal("The Test Tones", music_test_env.text("cdaudio", "current_author"))
+        Assert.True(test_env.wait_for(Function() Not IsNothing(CType(music_test_env.prop("cdaudio", "current_cover"), cls_property_image).value)))
 
         drive("eject")
         Assert.True(test_env.wait_for(Function() Not music_test_env.flag("cdaudio", "cd_audio_inserted") AndAlso l_tracks.value.Count = 0, 15))
+    End Sub
+
+    <Fact>
+    Public Sub a_long_disc_is_listed_whole_once_inserted()
+        Assert.NotNull(cls_binder.h_modules.get_item_by_name("cdaudio").objet)
+        drive("eject")
+        Dim l_entry As String = Path.Combine(test_env.new_temp_dir, "long")
+        File.WriteAllText(l_entry, "#" & vbTab & "150" & vbLf & "#" & vbTab & "45150" & vbLf & "# Disc length: 1200 seconds" & vbLf)
+        drive("insert """ & l_entry & """")
+        Assert.True(test_env.wait_for(Function() music_test_env.flag("cdaudio", "cd_audio_inserted") AndAlso music_test_env.list("cdaudio", "list_tracks").Count = 2, 15))
+        drive("eject")
+        Assert.True(test_env.wait_for(Function() Not music_test_env.flag("cdaudio", "cd_audio_inserted"), 15))
     End Sub
 
     <Fact>
@@ -181,7 +200,7 @@ Public Class cdaudio_tests
         Dim l_folder As String = test_env.new_temp_dir
         dialog.answer_with(True, "")
         cls_binder.execute("cdaudio.rip_cd", Nothing, Nothing)
-        Assert.Contains(DomotixTools.cls_translation.get_translation("music", "error_destination_directory_required"), dialog.infos)
+        Assert.Contains("Aucun dossier choisi : rien n'est extrait.", dialog.infos)
 
         dialog.answer_with(True, l_folder, 1)
         cls_binder.execute("cdaudio.rip_cd", Nothing, Nothing)
