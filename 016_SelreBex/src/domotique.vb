@@ -250,16 +250,16 @@ Public Class domotique
         Dim obj_scenario As cls_scenario
         Dim l_data, l_data_enable_all, l_data_disable_all As ZalviVo.DomotixProperties.cls_listview_data
 
-        list_component.clear()
+        list_component.value.Clear()
         'Pour chaque component
         For Each obj_component In obj_component_manager.components
             l_data = New ZalviVo.DomotixProperties.cls_listview_data(obj_component)
-            list_component.add_item(l_data)
+            list_component.add_item(l_data, False)
         Next
         'Pour chaque scénario
         For Each obj_scenario In obj_component_manager.scenarios
             l_data = New ZalviVo.DomotixProperties.cls_listview_data(obj_scenario)
-            list_component.add_item(l_data)
+            list_component.add_item(l_data, False)
         Next
         'Pour chaque piece
         For Each obj_room In obj_component_manager.rooms
@@ -277,7 +277,7 @@ Public Class domotique
                 l_data_enable_all.t_info.Add("list_item_state", "0")
                 l_data_enable_all.t_info.Add("list_item_is_on", "0")
                 l_data_enable_all.t_info.Add("list_item_nature", cls_component_base.enum_component_nature.light_room.ToString)
-                list_component.add_item(l_data_enable_all)
+                list_component.add_item(l_data_enable_all, False)
 
                 l_data_disable_all = New ZalviVo.DomotixProperties.cls_listview_data
                 l_data_disable_all.t_info.Add("list_item_num", "room_" & obj_room.num & "_dark")
@@ -289,7 +289,7 @@ Public Class domotique
                 l_data_disable_all.t_info.Add("list_item_is_on", "0")
                 l_data_disable_all.t_info.Add("list_item_nature", cls_component_base.enum_component_nature.dark_room.ToString)
 
-                list_component.add_item(l_data_disable_all)
+                list_component.add_item(l_data_disable_all, False)
 
             End If
         Next
