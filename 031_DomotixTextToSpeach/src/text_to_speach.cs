@@ -134,6 +134,7 @@ namespace DomotixTextToSpeach
             {
                 pref.set_param("voice_index", Conversions.ToString(resultat));
                 pref.save();
+                this.oVoice = null;
 
                 // The name is read back from the just-saved index, so the property matches what
                 // t_speak will select.
@@ -191,6 +192,7 @@ namespace DomotixTextToSpeach
                 }
 
                 pref.save();
+                oVoice = null;
 
                 // The property shows the chosen label, not the numeric rate stored in preferences.
                 speed.value = Conversions.ToString(collection[resultat]);
@@ -234,7 +236,7 @@ namespace DomotixTextToSpeach
         public void t_speak()
         {
             // The voice object is built once and reused; voice, volume and speed prefs are read
-            // only here, so changes to them take effect only after stop clears oVoice.
+            // only here, so changes to them take effect once stop or a new choice clears oVoice.
             if (oVoice is null)
             {
                 oVoice = new SpeechLib.SpVoiceClass();
