@@ -106,7 +106,7 @@ Public Class domotix_calendar
         ' 35 days later, giving 36 rows.
         Dim l_last_date As Date = l_day.AddDays(35)
 
-        lst_month.clear()
+        lst_month.value.Clear()
 
         While l_day <= l_last_date
             Dim l_row As New cls_listview_data()
@@ -139,8 +139,10 @@ Public Class domotix_calendar
             lst_month.add_item(l_row, False)
         End While
 
-        ' The target is updated once, after all rows have been added.
+        ' The target is updated once, after all rows have been added. The grid keeps its selected
+        ' place, and the current item is the new row there.
         lst_month.update_your_target()
+        lst_month.value.selected_index = lst_month.value.selected_index
     End Sub
 
     Private Sub update_rdv_list(ByVal e_param As Object, ByVal e_param2 As Object)
@@ -158,7 +160,7 @@ Public Class domotix_calendar
         For Each l_row In col_row
             Dim l_data As New cls_listview_data()
             l_data.add_info("list_item_num", l_row.cal_num)
-            l_data.add_info("list_item_category", l_row.cal_category)
+            l_data.add_info("list_item_category", cls_translation.get_translation(module_name, l_row.cal_category))
             l_data.add_info("list_item_hour", l_row.cal_heure)
             l_data.add_info("list_item_date", l_row.cal_date)
             l_data.add_info("list_item_subject", l_row.cal_subject)
@@ -366,6 +368,7 @@ Public Class domotix_calendar
         Dim l_num As Integer = CInt(e_param)
         obj_calendar.delete_from_num(l_num)
         current_day_rdv_count.value = obj_calendar.get_date_rdv_count(Date.Now.Date)
+        update_month_list(Nothing, Nothing)
     End Sub
 
     Private Sub delete_day(ByVal e_param As Object, ByVal e_param2 As Object)
@@ -379,6 +382,7 @@ Public Class domotix_calendar
         If cls_binder.dialog_manager.show_yes_no(cls_translation.get_translation(module_name, "confirm_delete_day")) Then
             obj_calendar.delete_from_date(l_date)
             current_day_rdv_count.value = obj_calendar.get_date_rdv_count(Date.Now.Date)
+            update_month_list(Nothing, Nothing)
         End If
     End Sub
 
