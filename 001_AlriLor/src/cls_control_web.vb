@@ -86,13 +86,13 @@ Public Class cls_control_web
     End Sub
 
     Private Sub ctrl_web_evt_page_has_change(ByVal e_url As String)
-        ' url always follows the browser. The page object and title are only updated after a bound
+        ' url and title always follow the browser. The page object is only updated after a bound
         ' page has arrived.
         url.value = ctrl_web.get_current_url()
+        title.value = ctrl_web.get_current_page_title()
 
         If Not IsNothing(current_page) Then
             current_page.url = url.value
-            title.value = ctrl_web.get_current_page_title()
             current_page.title = title.value
         End If
     End Sub
