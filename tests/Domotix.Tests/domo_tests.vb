@@ -251,6 +251,25 @@ Public Class domo_tests
         Assert.Equal(75, unit("E1"))
     End Sub
 
+    <Fact>
+    Public Sub level_buttons_act_on_the_component_chosen_in_the_list_command_after_command()
+        test_env.start_program()
+        dialog.install()
+        Dim l_room As String = add_room("Garage")
+        add_component(l_room, "X10 LM12", "Baladeuse", "G1")
+        add_component(l_room, "X10 LM12", "Néon", "G2")
+        cls_binder.execute("navigator.show_screen", "domotique", Nothing)
+        Dim l_controls = AlriLor.cls_navigator.get_screen_by_name("domotique").controls
+
+        AlriLor.cls_navigator.main_form.Invoke(Sub()
+                                                    CType(l_controls.get_control_by_name("components"), AlriLor.cls_control_listview).current_index = rows("list_component").FindIndex(Function(r) CStr(r("list_item_name")) = "Néon")
+                                                    l_controls.get_control_by_name("level75").do_ok()
+                                                    l_controls.get_control_by_name("minus").do_ok()
+                                                End Sub)
+        Assert.Equal(50, unit("G2"))
+        Assert.Equal(50, state("Néon"))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         dialog.Dispose()
     End Sub
