@@ -258,13 +258,11 @@ Public Class text_to_speach_tests
     Public Sub chosen_speed_and_voice_apply_and_are_kept_across_a_restart()
         misc_env.dialog.answers.Enqueue(4)
         cls_binder.execute("text_to_speach.select_speed", "", Nothing)
-        cls_binder.execute("text_to_speach.stop", "", Nothing)
         Dim l_fast As Double = speak("Bonjour, le film commence.")
         misc_env.dialog.answers.Enqueue(0)
         cls_binder.execute("text_to_speach.select_speed", "", Nothing)
         misc_env.dialog.answers.Enqueue(2)
         cls_binder.execute("text_to_speach.select_voice", "", Nothing)
-        cls_binder.execute("text_to_speach.stop", "", Nothing)
         Assert.True(speak("Bonjour, le film commence.") > l_fast * 1.5)
 
         Dim l_again As Object = misc_env.reload("text_to_speach")
