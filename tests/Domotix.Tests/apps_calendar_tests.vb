@@ -93,15 +93,24 @@ Public Class apps_calendar_tests
         Assert.Equal("heures", rdv()("cal_notification_range"))
         cls_binder.execute("domotix_calendar.add_rdv", l_day.ToShortDateString, Nothing)
         Assert.Equal(3, rdv_count(l_day))
+        Assert.Contains("Famille", CType(apps_env.prop("domotix_calendar", "lst_rdv"), cls_property_list).value.Cast(Of cls_listview_data).Select(Function(d) CStr(d.t_info("list_item_category"))))
+        While IsNothing(day_row(l_day))
+            cls_binder.execute("domotix_calendar.next_month", Nothing, Nothing)
+        End While
+        Dim l_month As cls_property_list = CType(apps_env.prop("domotix_calendar", "lst_month"), cls_property_list)
+        l_month.value.selected_index = l_month.value.Cast(Of cls_listview_data).First(Function(d) d.t_info("list_item_date") = l_day.ToShortDateString).index
 
         cls_binder.execute("domotix_calendar.delete_rdv", l_num, Nothing)
         Assert.Equal(2, rdv_count(l_day))
+        Assert.Equal(2, CInt(day_row(l_day)("list_item_rdv_count")))
         dialog.answers.Enqueue(False)
         dialog.answers.Enqueue(True)
         cls_binder.execute("domotix_calendar.delete_day", l_day.ToShortDateString, Nothing)
         Assert.Equal(2, rdv_count(l_day))
         cls_binder.execute("domotix_calendar.delete_day", l_day.ToShortDateString, Nothing)
         Assert.Equal(0, rdv_count(l_day))
+        Assert.Equal(0, CInt(day_row(l_day)("list_item_rdv_count")))
+        Assert.Equal(l_day.ToShortDateString, l_month.current_item.value("list_item_date"))
     End Sub
 
     Private Function rdv_count(ByVal e_day As Date) As Integer
