@@ -134,3 +134,17 @@ Public Class internet_tests
     End Sub
 
 End Class
+
+''' <summary>
+''' The internet screen's first opening, which loads the home page (first_enter_screen): this class
+''' runs before internet_tests, which opens other pages.
+''' </summary>
+Public Class internet_home_tests
+    <Fact>
+    Public Sub the_screen_opens_on_the_home_page_with_its_title()
+        info_plugins.init()
+        cls_binder.execute("navigator.show_screen", "internet", Nothing)
+        Dim l_web As cls_control_web = CType(cls_navigator.get_screen_by_name("internet").controls.get_control_by_name("web"), cls_control_web)
+        Assert.True(test_env.wait_for(Function() l_web.title.value = "Portail de la maison"), l_web.url.value & " " & l_web.title.value)
+    End Sub
+End Class
