@@ -6,7 +6,12 @@ Module main
     Sub Main(ByVal e_args As String())
         If e_args.Length > 0 Then
             Try
-                Process.GetProcessById(CInt(e_args(0))).WaitForExit()
+                ' Mono's WaitForExit returns at once for a process that is not this one's child: the
+                ' process is looked for again until it is gone, which throws.
+                Do
+                    Process.GetProcessById(CInt(e_args(0))).WaitForExit()
+                    Threading.Thread.Sleep(200)
+                Loop
             Catch ex As ArgumentException
             End Try
         End If
