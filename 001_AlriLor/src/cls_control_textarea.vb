@@ -28,6 +28,10 @@ Public Class cls_control_textarea
         Dim l_format As New StringFormat()
         l_format.FormatFlags = StringFormatFlags.LineLimit
 
+        ' This is the area height divided by the height of one line, rounded by CInt. For example,
+        ' 200 / 18 = 11.1 gives 11. displayed_item_count must already exist from
+        ' declare_properties.
+        displayed_item_count.value = CInt((e_area.Height / e_g.MeasureString("A", font).Height))
         ' Assigning g goes through the property setter, which wraps the text again with this
         ' Graphics. create_t_ligne exits while g is Nothing, so no wrapping happens before the
         ' first draw.
@@ -38,10 +42,6 @@ Public Class cls_control_textarea
             e_g.DrawString(displayed_text, font, New SolidBrush(shadow_color), New RectangleF(e_area.X + 2, e_area.Y + 2, e_area.Width, e_area.Height), l_format)
         End If
         e_g.DrawString(displayed_text, font, New SolidBrush(color), New RectangleF(e_area.X, e_area.Y, e_area.Width, e_area.Height), l_format)
-        ' This is the area height divided by the height of one line, rounded by CInt. For example,
-        ' 200 / 18 = 11.1 gives 11. displayed_item_count must already exist from
-        ' declare_properties.
-        displayed_item_count.value = CInt((e_area.Height / e_g.MeasureString("A", font).Height))
         ' This compares against the total line count and ignores the scroll position.
         If displayed_item_count.value >= t_ligne.Count Then
             has_more_pages.value = False
@@ -126,6 +126,7 @@ Public Class cls_control_textarea
     Private _g As System.Drawing.Graphics
     Private enable_scroll As Boolean = True
     Private always_show_end As Boolean = False
+    Private is_scrolled As Boolean = False
 
     ''' <summary>
     ''' Setting text always returns to the first line. Through the index setter this updates
@@ -138,6 +139,7 @@ Public Class cls_control_textarea
         Set(ByVal Value As String)
             _text = Value
             first_displayed_line_index = 0
+            is_scrolled = False
         End Set
     End Property
     Public color As System.Drawing.Color = System.Drawing.Color.Black
@@ -173,9 +175,9 @@ Public Class cls_control_textarea
         Dim t_mot() As String
         t_ligne.Clear()
         Try
-            ' Surrounding each CrLf with spaces makes it a separate word, so it can end a line on
-            ' its own.
-            Dim l_text As String = text.Replace(vbCrLf, " " & vbCrLf & " ")
+            ' Surrounding each line end (CrLf, or Lf as Mono's AppendLine writes) with spaces makes
+            ' it a separate CrLf word, so it can end a line on its own.
+            Dim l_text As String = text.Replace(vbCrLf, vbLf).Replace(vbLf, " " & vbCrLf & " ")
             t_mot = l_text.Split(New [Char]() {" "c})
             Dim mot_index As Integer = 0
             While mot_index < t_mot.Length
@@ -205,11 +207,12 @@ Public Class cls_control_textarea
     Private Sub set_displayed_text()
         If enable_scroll Then
             create_t_ligne()
-            If always_show_end Then
+            If always_show_end AndAlso Not is_scrolled Then
+                ' Until the user scrolls from there (a new text goes back to the end).
                 ' Starts far enough down to show the last lines. With 30 lines and 11 visible, it
                 ' starts at 30 - 11 - 2 = 17. The backing field is written directly, so
                 ' current_line is not updated and the setter does not run again.
-                ' displayed_item_count comes from the previous draw.
+                ' displayed_item_count comes from the draw under way.
                 _first_displayed_line_index = t_ligne.Count - displayed_item_count.value - 2
                 If _first_displayed_line_index < 0 Then _first_displayed_line_index = 0
             End If
@@ -308,6 +311,7 @@ Public Class cls_control_textarea
                 _first_displayed_line_index = 0
             End If
             current_line.value = _first_displayed_line_index
+            is_scrolled = True
             set_displayed_text()
 
         End Set
