@@ -124,6 +124,66 @@ Public Class main_program_tests
         Assert.Equal("keyboard", l_pref.get_param("current_remote"))
         Assert.Equal("10;20;800;600", l_pref.get_param("window_bounds"))
         cls_binder.execute("parameter.toggle_high_priority", "", Nothing)
+
+        ' The next start's window, placed as main does before it loads, keeps the size kept.
+        Assert.Equal(New Drawing.Size(800, 600), cls_navigator.main_form.Invoke(Function()
+                                                                                     Dim l_form As New frm_main
+                                                                                     RemoveHandler cls_navigator.evt_current_screen_has_changed, AddressOf l_form.handler_current_screen_has_changed
+                                                                                     l_param.set_main_form_position(l_form)
+                                                                                     l_form.Show()
+                                                                                     l_form.stop_draw()
+                                                                                     Dim l_size As Drawing.Size = l_form.Size
+                                                                                     l_form.Dispose()
+                                                                                     Return l_size
+                                                                                 End Function))
+    End Sub
+
+    <Fact>
+    Public Sub mce_remote_is_chosen_hooked_and_started_again_as_the_next_start_does()
+        Try
+            cls_binder.execute("parameter.select_remote", "mce", Nothing)
+            Assert.NotEqual(0, MimeTec.cls_mce_remote.hHook)
+            ' main's apply_parameters at the next start, with the remote kept in pref.
+            ZalviVo.cls_control.select_remote(New DomotixTools.cls_pref(Path.Combine(Application.StartupPath, "pref/parameter/pref_parameter.xml")).get_param("current_remote"))
+            Assert.NotEqual(0, MimeTec.cls_mce_remote.hHook)
+        Finally
+            cls_binder.execute("parameter.select_remote", "keyboard", Nothing)
+        End Try
+        Assert.Equal(0, MimeTec.cls_mce_remote.hHook)
+    End Sub
+
+    <Fact>
+    Public Sub restarter_starts_domotix_once_the_old_one_has_ended()
+        Dim l_dir As String = test_env.new_temp_dir()
+        File.Copy(Path.Combine(Application.StartupPath, "DomotixRestarter.exe"), Path.Combine(l_dir, "DomotixRestarter.exe"))
+        Dim l_started As String = Path.Combine(l_dir, "started")
+        Using l_old As Process = Process.Start("sleep", "2")
+            ' The Domotix it starts tells whether the old one still runs.
+            File.WriteAllText(Path.Combine(l_dir, "AlriLor.exe"), "#!/bin/sh" & vbLf & "if kill -0 " & l_old.Id & "; then echo running; else echo ended; fi > " & l_started & vbLf)
+            Process.Start("chmod", "+x " & Path.Combine(l_dir, "AlriLor.exe")).WaitForExit()
+            Process.Start("mono", """" & Path.Combine(l_dir, "DomotixRestarter.exe") & """ " & l_old.Id)
+            Assert.True(test_env.wait_for(Function() File.Exists(l_started) AndAlso File.ReadAllText(l_started) <> ""))
+        End Using
+        Assert.Equal("ended", File.ReadAllText(l_started).Trim)
+    End Sub
+
+    <Fact>
+    Public Sub system_log_shows_its_last_lines_and_scrolls()
+        cls_binder.execute("navigator.show_screen", "system", Nothing)
+        Dim l_log As cls_control_textarea = CType(cls_navigator.current_screen.controls.get_control_by_name("log"), cls_control_textarea)
+        cls_log.log(cls_log.enum_log_criticity.info, "system log end")
+        Dim l_shown As Func(Of String) = Function() CStr(test_env.field(l_log, "displayed_text"))
+        ' From the lines that fill the area to the last one.
+        Assert.True(test_env.wait_for(Function() l_shown().Contains("info : system log end" & vbCrLf)))
+        Dim l_end As String = l_shown()
+        Assert.InRange(l_end.Split(New Char() {vbLf(0)}).Length, 2, l_log.displayed_item_count.value + 3)
+
+        cls_navigator.main_form.Invoke(Sub() cls_navigator.execute_screen_function("screen.system.log.scroll_up", "", ""))
+        ' One line more at the top, shown once drawn again.
+        Assert.True(test_env.wait_for(Function() l_shown().EndsWith(l_end) AndAlso l_shown() <> l_end))
+        cls_navigator.main_form.Invoke(Sub() cls_navigator.execute_screen_function("screen.system.log.scroll_down", "", ""))
+        Assert.True(test_env.wait_for(Function() l_shown() = l_end))
+        cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
     End Sub
 
     <Fact>
