@@ -20,7 +20,11 @@ Imports System.IO
 Public Module stub_viewer
     Private form As Form
     Private picture As Label
-    Private exe_path As String = Reflection.Assembly.GetEntryAssembly.Location
+    ''' <summary>
+    ''' Its own path, written the Windows way when the source started it so (Mono then looks for
+    ''' the libraries beside it in no folder).
+    ''' </summary>
+    Private exe_path As String = Reflection.Assembly.GetEntryAssembly.Location.Replace("\"c, Path.DirectorySeparatorChar)
     Private exe_dir As String = Path.GetDirectoryName(exe_path)
     Private channels As New Dictionary(Of String, String)
     Private typed As String = ""
@@ -29,6 +33,7 @@ Public Module stub_viewer
     Private recorder As Object
 
     Public Sub Main(ByVal e_args As String())
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve, Function(s, e) Reflection.Assembly.LoadFrom(Path.Combine(exe_dir, New Reflection.AssemblyName(e.Name).Name & ".dll"))
         Dim l_name As String = Path.GetFileName(exe_path).ToLower
         Dim l_channel As String = Array.Find(e_args, Function(a) a.ToUpper.StartsWith("/CH:"))
         If l_name = "progdvb.exe" AndAlso Not IsNothing(l_channel) Then

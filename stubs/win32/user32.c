@@ -117,7 +117,25 @@ int MoveWindow(void *hwnd, int x, int y, int w, int h, int repaint)
     x_flush();
     return 1;
 }
-long SendMessageA(void *hwnd, int msg, long wparam, long lparam) { return 0; }
+/* WM_CLOSE (0x10) asks the window to close as its window manager would (WM_DELETE_WINDOW); other
+   messages reach no window. */
+long SendMessageA(void *hwnd, int msg, long wparam, long lparam)
+{
+    struct { int type; unsigned long serial; int send_event; void *display; XID window, message_type; int format; long data[5]; char pad[96]; } event = {0};
+    XID (*intern)(void *, const char *, int);
+    int (*send)(void *, XID, int, long, void *);
+    if (msg != 0x10 || !hwnd || !x_open()) return 0;
+    intern = dlsym(dlopen("libX11.so.6", RTLD_LAZY), "XInternAtom");
+    send = dlsym(dlopen("libX11.so.6", RTLD_LAZY), "XSendEvent");
+    event.type = 33; /* ClientMessage */
+    event.window = (XID)hwnd;
+    event.message_type = intern(dpy, "WM_PROTOCOLS", 0);
+    event.format = 32;
+    event.data[0] = intern(dpy, "WM_DELETE_WINDOW", 0);
+    send(dpy, (XID)hwnd, 0, 0, &event);
+    x_flush();
+    return 0;
+}
 int GetWindowLongA(void *hwnd, int index) { return 0; }
 int SetWindowLongA(void *hwnd, int index, int value) { return 0; }
 /* The buttons pressed and released at the cursor are made on the X display through the XTest
