@@ -201,4 +201,40 @@ Public Class tv_tests
         Assert.Equal(e_codes, String.Join(",", channels.Select(Function(c) c("list_item_code"))))
     End Sub
 
+    ''' <summary>
+    ''' Each viewer, started from the folder its Configurer dialog chose, shows its window (found by
+    ''' its title) inside the TV screen until stopped; ProgDVB, asked by /CH:, shows the channel's
+    ''' name there. K!TV and PouchinTV are asked by SendKeys, which reaches no other program here.
+    ''' </summary>
+    <Theory>
+    <InlineData("K!TV", "K!TV", False)>
+    <InlineData("ProgDVB", "ProgDVB", True)>
+    <InlineData("PouchinTV", "Pouchin TV Mod", False)>
+    Public Sub program_driven_source_shows_its_viewer_inside_the_tv_screen_until_stopped(ByVal e_source As String, ByVal e_title As String, ByVal e_shows_channel As Boolean)
+        select_source(e_source)
+        run("configure_current_source", Nothing, 0, True, programs_dir & If(e_source = "PouchinTV", e_title, e_source) & "/")
+        AlriLor.cls_navigator.main_form.Invoke(Sub() cls_binder.execute("navigator.show_screen", "tv", Nothing))
+        run("show_channel", channels(1)("list_item_code"))
+        Assert.True(test_env.wait_for(Function() DomotixTools.cls_api.FindWindow(Nothing, e_title) <> IntPtr.Zero))
+        If e_shows_channel Then Assert.True(test_env.wait_for(Function() screen_has_text(CType(prop("tv_ctrl"), Control))))
+        run("stop", Nothing)
+        Assert.True(test_env.wait_for(Function() DomotixTools.cls_api.FindWindow(Nothing, e_title) = IntPtr.Zero))
+    End Sub
+
+    ''' <summary>
+    ''' Whether white text is drawn on the screen inside e_ctrl (the part on the screen).
+    ''' </summary>
+    Private Shared Function screen_has_text(ByVal e_ctrl As Control) As Boolean
+        Dim l_rect As Drawing.Rectangle = Drawing.Rectangle.Intersect(Screen.PrimaryScreen.Bounds, CType(e_ctrl.Invoke(Function() e_ctrl.RectangleToScreen(e_ctrl.ClientRectangle)), Drawing.Rectangle))
+        Using l_shot As New Drawing.Bitmap(l_rect.Width, l_rect.Height)
+            Drawing.Graphics.FromImage(l_shot).CopyFromScreen(l_rect.Location, Drawing.Point.Empty, l_rect.Size)
+            For l_x As Integer = 0 To l_rect.Width - 1 Step 2
+                For l_y As Integer = l_rect.Height \ 4 To l_rect.Height * 3 \ 4 Step 2
+                    If l_shot.GetPixel(l_x, l_y).GetBrightness > 0.9 Then Return True
+                Next
+            Next
+        End Using
+        Return False
+    End Function
+
 End Class

@@ -148,6 +148,20 @@ Public Class video_tests
     End Sub
 
     <Fact>
+    Public Sub mpc_player_set_to_its_folder_shows_the_film_in_its_window_until_stopped()
+        choose_player(2)
+        dialog.yes_no.Enqueue(True)
+        dialog.directories.Enqueue(Path.Combine(Application.StartupPath, "mpc") & "/")
+        run("configure_video_player")
+        Dim l_film As String = media_env.make_film(test_env.new_temp_dir, "mpc.avi", 60, 5)
+        run("play_file", l_film)
+        Assert.True(media_env.wait_for(Function() DomotixTools.cls_api.FindWindow(Nothing, "mpc.avi - Media Player Classic") <> IntPtr.Zero))
+        Assert.True(CBool(prop("is_playing")))
+        run("stop")
+        Assert.True(media_env.wait_for(Function() DomotixTools.cls_api.FindWindow(Nothing, "mpc.avi - Media Player Classic") = IntPtr.Zero))
+    End Sub
+
+    <Fact>
     Public Sub chosen_player_is_kept_shown_and_configured()
         choose_player(1)
         Assert.Equal("vlc", prop("video_player_type"))
