@@ -7,11 +7,12 @@
 ' - mplayerc.exe /play "<file>" /minimized: "<file name> - Media Player Classic", the film played
 '   through Debian's libvlc (DomotixVlc); space pauses and resumes. It is not minimized: a minimized
 '   window would be embedded unseen.
-' - K!TV.exe -mtv -mnb -x= -y=, PouchinTVMod.exe: "K!TV", "Pouchin TV Mod", the channel whose number
-'   is typed (digits typed within two seconds make one number), by the name its channel file gives
-'   (K!TV: Plugins\S_WDM or S_Bt8x8\*.set beside it; PouchinTV: chaines.xml in the user's
-'   application data folder). K!TV's ZoomOut plug-in: Ctrl+Space records the picture shown into
-'   ZoomOut.avi in the PathAviFile folder of Plugins\ZoomOut\ZoomOut.ini, Ctrl+Enter ends it.
+' - K!TV.exe -mtv -mnb -x=<left> -y=<top> (where it opens), PouchinTVMod.exe: "K!TV",
+'   "Pouchin TV Mod", the channel whose number is typed (digits typed within two seconds make one
+'   number), by the name its channel file gives (K!TV: Plugins\S_WDM or S_Bt8x8\*.set beside it;
+'   PouchinTV: chaines.xml in the user's application data folder). K!TV's ZoomOut plug-in:
+'   Ctrl+Space records the picture shown into ZoomOut.avi in the PathAviFile folder of
+'   Plugins\ZoomOut\ZoomOut.ini, Ctrl+Enter ends it.
 ' - ProgDvb.exe: "ProgDVB", the channels of Channels\Channels.dat beside it. A start with /CH:<n>
 '   hands the number to the running one (through the file ProgDvb.exe.channel beside it) and ends.
 Imports System.Drawing
@@ -51,6 +52,9 @@ Public Module stub_viewer
             Case "k!tv.exe"
                 form.Text = "K!TV"
                 read_ktv_channels()
+                Dim l_x As String = Array.Find(e_args, Function(a) a.StartsWith("-x="))
+                Dim l_y As String = Array.Find(e_args, Function(a) a.StartsWith("-y="))
+                If Not IsNothing(l_x) And Not IsNothing(l_y) Then form.StartPosition = FormStartPosition.Manual : form.Location = New Point(CInt(l_x.Substring(3)), CInt(l_y.Substring(3)))
             Case "pouchintvmod.exe"
                 form.Text = "Pouchin TV Mod"
                 For Each l_node As Xml.XmlNode In load_xml(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Pouchin TV Mod", "chaines.xml")).DocumentElement.ChildNodes
