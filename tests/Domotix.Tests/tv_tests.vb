@@ -128,8 +128,10 @@ Public Class tv_tests
         select_source("NeufTV")
         Dim l_form As AlriLor.frm_main = AlriLor.cls_navigator.main_form
         cls_binder.execute("navigator.show_screen", "tv", Nothing)
-        ' The tv control has the keys, as once the user has clicked the picture.
-        l_form.Invoke(Sub() CType(prop("tv_ctrl"), Control).Focus())
+        ' The window is the active one and the tv control has the keys, as once the user has clicked
+        ' the picture.
+        DomotixTools.cls_api.SetForegroundWindow(CType(l_form.Invoke(Function() l_form.Handle), IntPtr))
+        Assert.True(test_env.wait_for(Function() CBool(l_form.Invoke(Function() l_form.Controls.Cast(Of Control).First(Function(l_ctrl) Not "special".Equals(l_ctrl.Tag)).Focus()))))
         cls_binder.execute("navigator.show_screen", "tv_channels", Nothing)
         Assert.True(CBool(l_form.Invoke(Function() l_form.Focused)))
         cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
@@ -231,6 +233,7 @@ Public Class tv_tests
         If e_shows_channel Then Assert.True(test_env.wait_for(Function() screen_has_text(CType(prop("tv_ctrl"), Control))))
         run("stop", Nothing)
         Assert.True(test_env.wait_for(Function() DomotixTools.cls_api.FindWindow(Nothing, e_title) = IntPtr.Zero))
+        cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
     End Sub
 
     ''' <summary>
