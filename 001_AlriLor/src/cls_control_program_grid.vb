@@ -102,7 +102,7 @@ Public Class cls_control_program_grid : Inherits cls_control
         End Set
     End Property
     Private program_list As col_listview_data
-    Private displayed_programs_list As col_listview_data
+    Private displayed_programs_list As New col_listview_data
     Private show_lines As Boolean
     Private lines_color As Color
     Private t_areas As Hashtable
@@ -134,6 +134,7 @@ Public Class cls_control_program_grid : Inherits cls_control
         control_on_empty = New cls_control_container(name, "", e_screen)
         channel_list = New ArrayList
         t_areas = New Hashtable
+        _hour_start = Today.AddHours(Now.Hour)
         can_focus = True
         interact_on_clic = True
     End Sub

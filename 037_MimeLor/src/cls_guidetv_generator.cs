@@ -28,6 +28,7 @@ namespace MimeLor
         {
             xml_file_url = "http://epg-files.example/upload/EPG/XMLTV/complet.zip";
             conn_string = "Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:Database Locking Mode=1;Data Source=XXXX;Mode=Share Deny None;Jet OLEDB:Engine Type=5;Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:System database=;Jet OLEDB:SFP=False;persist security info=False;Extended Properties=;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Don't Copy Locale on Compact=False;User ID=Admin;Jet OLEDB:Global Bulk Transactions=1";
+            conn = new OleDbConnection();
             // e_directory must end with a path separator, because the file names are appended
             // directly to it.
             db_path = e_directory + "tv_prog.mdb";
@@ -36,6 +37,11 @@ namespace MimeLor
 
         public bool create_database()
         {
+            // After the first call "XXXX" is gone, so later calls leave the connection string
+            // unchanged.
+            conn_string = conn_string.Replace("XXXX", db_path);
+            conn.ConnectionString = conn_string;
+
             generation_progress.value = "Téléchargement";
 
             string file_path = directory + "xmltv.zip";
@@ -52,17 +58,6 @@ namespace MimeLor
             }
 
             generation_progress.value = "Chargement des données";
-            // Jet opens only an existing database file; the connection is made once the guide is
-            // unpacked and the file is there.
-            if (!System.IO.File.Exists(db_path))
-            {
-                generation_progress.value = "Erreur lors du chargement des données";
-                return false;
-            }
-            // After the first call "XXXX" is gone, so later calls leave the connection string
-            // unchanged.
-            conn_string = conn_string.Replace("XXXX", db_path);
-            conn = new OleDbConnection(conn_string);
             if (!xml_to_access())
             {
                 generation_progress.value = "Erreur lors du chargement des données";
@@ -324,10 +319,9 @@ namespace MimeLor
             day = e_txt.Substring(6, 2);
             string hour = e_txt.Substring(8, 2);
             string minute = e_txt.Substring(10, 2);
-            // Builds "dd\MM\yyyy HH:mm" and relies on DateType.FromString and the current culture
-            // to read it. Any timezone offset after the first 12 characters is ignored. For
-            // example, "20240131205000 +0100" becomes "31\01\2024 20:50".
-            return DateType.FromString(day + "\\" + month + "\\" + year + " " + hour + ":" + minute);
+            // Any timezone offset after the first 12 characters is ignored. For example,
+            // "20240131205000 +0100" becomes 31 January 2024 20:50.
+            return new DateTime(int.Parse(year), int.Parse(month), int.Parse(day), int.Parse(hour), int.Parse(minute), 0);
         }
     }
 }

@@ -1,4 +1,3 @@
-Imports System.Data.OleDb
 Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
@@ -8,7 +7,7 @@ Namespace MimeLor
 ''' module (tbl_channel: chan_name, chan_image; tbl_program: prog_num autonumber, prog_day,
 ''' prog_time_start, prog_time_stop, prog_title, prog_duration, prog_category, prog_year,
 ''' prog_summary, prog_channel, prog_actors, prog_director, prog_age_limit, prog_image), and the
-''' Shared functions read it. Without that database the guide is empty.
+''' Shared functions read it.
 ''' </summary>
 Public Class cls_program_manager
     Implements IDisposable
@@ -29,24 +28,20 @@ Public Class cls_program_manager
     End Property
 
     ''' <summary>
-    ''' Rows of e_sql, its ? marks taking e_params in order; an empty table when the database is
-    ''' missing or the query fails.
+    ''' Rows of e_sql, its ? marks taking e_params in order; an empty table when the query fails.
     ''' </summary>
     Private Shared Function query(ByVal e_sql As String, ByVal ParamArray e_params() As Object) As DataTable
         Dim l_table As New DataTable
-        If Not IO.File.Exists(db_path) Then Return l_table
         Try
-            Using l_conn As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & db_path)
-                Dim l_cmd As New OleDbCommand(e_sql, l_conn)
+            Using l_conn As IDbConnection = System.Data.OleDb.cls_jet.open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & db_path)
+                Dim l_cmd As IDbCommand = l_conn.CreateCommand
+                l_cmd.CommandText = e_sql
                 For Each l_param As Object In e_params
-                    If TypeOf l_param Is Date Then
-                        l_cmd.Parameters.Add("?", OleDbType.Date).Value = l_param
-                    Else
-                        l_cmd.Parameters.AddWithValue("?", l_param)
-                    End If
+                    Dim l_parameter As IDbDataParameter = l_cmd.CreateParameter
+                    l_parameter.Value = l_param
+                    l_cmd.Parameters.Add(l_parameter)
                 Next
-                Dim l_adapter As New OleDbDataAdapter(l_cmd)
-                l_adapter.Fill(l_table)
+                l_table.Load(l_cmd.ExecuteReader)
             End Using
         Catch ex As Exception
             cls_log.log(cls_log.enum_log_criticity.error, "Guide TV: " & ex.Message)

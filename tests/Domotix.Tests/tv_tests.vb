@@ -162,16 +162,22 @@ Public Class tv_tests
     End Sub
 
     <Fact>
-    Public Sub guide_is_downloaded_and_unpacked_but_not_loaded_without_its_database()
-        Dim l_xml As String = Path.Combine(Application.StartupPath, "plugins/037_MimeLor/complet.xml")
-        If File.Exists(l_xml) Then File.Delete(l_xml)
+    Public Sub guide_is_loaded_and_lists_each_channel_from_its_current_programme_then_a_later_one_is_recorded()
         run("update_guide", Nothing)
-        Assert.Contains("<display-name>TV Deux</display-name>", File.ReadAllText(l_xml))
-        Assert.Contains(Today.ToString("yyyyMMdd") & "200000", File.ReadAllText(l_xml))
-        Assert.Equal("Erreur lors du chargement des données", prop("generation_progress"))
-        Assert.Equal(0, CType(prop("list_programs"), col_listview_data).Count)
-        run("record_program", 1)
-        Assert.Equal(0, CType(prop("list_records"), col_listview_data).Cast(Of cls_listview_data).Where(Function(l) l.t_info("list_item_record_type").ToString = "scheduled").Count)
+        Assert.Equal("", prop("generation_progress"))
+        select_source("NeufTV")
+        run("fill_guide", Nothing)
+        Dim l_programs As List(Of Hashtable) = CType(prop("list_programs"), col_listview_data).Cast(Of cls_listview_data).Select(Function(l) l.t_info).ToList
+        Assert.Equal("TV Un,TV Deux,TV Trois", String.Join(",", l_programs.Select(Function(p) p("list_item_channel")).Distinct))
+        Dim l_two As List(Of Hashtable) = l_programs.Where(Function(p) p("list_item_channel").ToString = "TV Deux").ToList
+        Assert.InRange(Now, CDate(l_two(0)("list_item_start")), CDate(l_two(0)("list_item_stop")))
+
+        ' The programme on air has begun: the next one is recorded.
+        run("record_program", l_two(1)("list_item_num"))
+        Dim l_record As Hashtable = CType(prop("list_records"), col_listview_data).Cast(Of cls_listview_data).Last.t_info
+        Assert.Equal("scheduled", l_record("list_item_record_type").ToString)
+        Assert.Equal("TV Deux", l_record("list_item_channel_name").ToString)
+        Assert.Contains(l_two(1)("list_item_title").ToString, File.ReadAllText(Path.Combine(Application.StartupPath, "pref/tv/records.xml")))
     End Sub
 
     <Fact>
