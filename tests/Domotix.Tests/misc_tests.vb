@@ -336,6 +336,13 @@ Public Class photo_tests
         Assert.Equal("a,b", names(explorer.get_file_list(l_months(1).path)))
     End Sub
 
+    <Fact>
+    Public Sub pictures_of_a_month_come_with_their_thumbnails_read_back_from_the_database()
+        Dim l_items As col_explorer_item = explorer.get_file_list("month\2021-03-01")
+        Assert.Equal(New Drawing.Size(110, 80), CType(l_items(0).image, Drawing.Image).Size)
+        Assert.True(File.Exists(Path.Combine(Application.StartupPath, "pref/photo/picture_thumb.mdb")))
+    End Sub
+
     ''' <summary>
     ''' The height of the picture shown, 0 while none is (the module disposes the last one first).
     ''' </summary>
@@ -378,8 +385,8 @@ Public Class photo_tests
 End Class
 
 ''' <summary>
-''' The Deezer player plug-in (018), with a playlist saved by an earlier run; its song library is
-''' a Jet database, which can't be opened here.
+''' The Deezer player plug-in (018), with a playlist saved by an earlier run and the song library
+''' of its deezer.zip.
 ''' </summary>
 Public Class deezer_tests
     Implements IDisposable
@@ -418,6 +425,20 @@ Public Class deezer_tests
         Assert.True(misc_env.prop("deezer", "is_stop"))
         Assert.False(misc_env.prop("deezer", "is_playing"))
         Assert.EndsWith("nopage.html", l_player.get_current_url())
+    End Sub
+
+    <Fact>
+    Public Sub songs_found_by_title_or_artist_are_added_to_the_playlist()
+        misc_env.dialog.answers.Enqueue("nuit")
+        cls_binder.execute("deezer.search", "", Nothing)
+        Dim l_found As List(Of Hashtable) = CType(cls_binder.get_property("deezer", "list_search"), cls_property_list).value.Cast(Of cls_listview_data).Select(Function(l) l.t_info).ToList
+        Assert.Equal("Minuit,Étoile filante", String.Join(",", l_found.Select(Function(l) l("list_item_title"))))
+
+        cls_binder.execute("deezer.add_to_playlist", l_found(1)("list_item_id"), Nothing)
+        Dim l_playlist As col_listview_data = CType(cls_binder.get_property("deezer", "playlist"), cls_property_list).value
+        Assert.Equal("Clara Nuit", l_playlist(3).t_info("list_item_artist"))
+        Assert.Equal("Étoile filante", l_playlist(3).t_info("list_item_title"))
+        cls_binder.execute("deezer.playlist.remove_item", "3", Nothing)
     End Sub
 
     <Fact>
