@@ -137,6 +137,7 @@ Public Class cls_control_program_grid : Inherits cls_control
         _hour_start = Today.AddHours(Now.Hour)
         can_focus = True
         interact_on_clic = True
+        interact_on_mouse_move = True
     End Sub
 
     ''' <summary>
@@ -650,9 +651,21 @@ Public Class cls_control_program_grid : Inherits cls_control
     End Sub
 
     Public Overrides Sub do_ok()
+        execute_program_functions(Me.domotix_function_validate)
+    End Sub
+
+    ''' <summary>
+    ''' The option functions (the remote's Menu, a right click) take the selected program's fields
+    ''' as the validate functions do.
+    ''' </summary>
+    Public Overrides Sub do_option()
+        execute_program_functions(Me.domotix_function_option)
+    End Sub
+
+    Private Sub execute_program_functions(ByVal e_functions As col_function)
         Dim tmp_function As cls_function
         Dim tmp_value As String
-        For Each tmp_function In Me.domotix_function_validate
+        For Each tmp_function In e_functions
             If tmp_function.get_param_value.Length > 0 Then
                 tmp_value = tmp_function.get_param_value
                 If tmp_function.get_param_value.StartsWith("list_item") Then
