@@ -409,9 +409,10 @@ Public Class cls_control_program_grid : Inherits cls_control
 
     Public Overrides Sub update_my_information(ByVal e_name As String, ByRef e_value As Object)
         MyBase.update_my_information(e_name, e_value)
-        ' Only a col_listview_data value rebuilds channels and time bounds. channel_start,
-        ' hour_start and the selection are not reset.
+        ' Only a col_listview_data value rebuilds channels and time bounds, and starts the hours
+        ' again at the current hour. channel_start and the selection are not reset.
         If TypeOf e_value Is col_listview_data Then
+            _hour_start = Today.AddHours(Now.Hour)
             ' Sentinels. On an empty list they stay at MaxValue and MinValue, so both hour moves
             ' do nothing.
             first_prog_time_start = DateTime.MaxValue
