@@ -102,7 +102,7 @@ Public Class cls_control_program_grid : Inherits cls_control
         End Set
     End Property
     Private program_list As col_listview_data
-    Private displayed_programs_list As col_listview_data
+    Private displayed_programs_list As New col_listview_data
     Private show_lines As Boolean
     Private lines_color As Color
     Private t_areas As Hashtable
@@ -134,8 +134,10 @@ Public Class cls_control_program_grid : Inherits cls_control
         control_on_empty = New cls_control_container(name, "", e_screen)
         channel_list = New ArrayList
         t_areas = New Hashtable
+        _hour_start = Today.AddHours(Now.Hour)
         can_focus = True
         interact_on_clic = True
+        interact_on_mouse_move = True
     End Sub
 
     ''' <summary>
@@ -407,9 +409,10 @@ Public Class cls_control_program_grid : Inherits cls_control
 
     Public Overrides Sub update_my_information(ByVal e_name As String, ByRef e_value As Object)
         MyBase.update_my_information(e_name, e_value)
-        ' Only a col_listview_data value rebuilds channels and time bounds. channel_start,
-        ' hour_start and the selection are not reset.
+        ' Only a col_listview_data value rebuilds channels and time bounds, and starts the hours
+        ' again at the current hour. channel_start and the selection are not reset.
         If TypeOf e_value Is col_listview_data Then
+            _hour_start = Today.AddHours(Now.Hour)
             ' Sentinels. On an empty list they stay at MaxValue and MinValue, so both hour moves
             ' do nothing.
             first_prog_time_start = DateTime.MaxValue
@@ -649,9 +652,21 @@ Public Class cls_control_program_grid : Inherits cls_control
     End Sub
 
     Public Overrides Sub do_ok()
+        execute_program_functions(Me.domotix_function_validate)
+    End Sub
+
+    ''' <summary>
+    ''' The option functions (the remote's Menu, a right click) take the selected program's fields
+    ''' as the validate functions do.
+    ''' </summary>
+    Public Overrides Sub do_option()
+        execute_program_functions(Me.domotix_function_option)
+    End Sub
+
+    Private Sub execute_program_functions(ByVal e_functions As col_function)
         Dim tmp_function As cls_function
         Dim tmp_value As String
-        For Each tmp_function In Me.domotix_function_validate
+        For Each tmp_function In e_functions
             If tmp_function.get_param_value.Length > 0 Then
                 tmp_value = tmp_function.get_param_value
                 If tmp_function.get_param_value.StartsWith("list_item") Then
