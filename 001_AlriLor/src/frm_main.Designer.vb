@@ -69,7 +69,7 @@ Partial Public Class frm_main
         Me.KeyPreview = True
         Me.Name = "frm_main"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
-        Me.Text = "Lorvelor"
+        Me.Text = "Domotix"
         Me.ResumeLayout(False)
 
     End Sub

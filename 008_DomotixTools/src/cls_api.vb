@@ -14,6 +14,7 @@ Public Class cls_api
     Private Const WS_THICKFRAME As Integer = &H40000
 
     Public Delegate Function KeyboardHookDelegate(ByVal Code As Integer, ByVal wParam As Integer, ByRef lParam As Integer) As Integer
+    Private Delegate Function EnumWindowsProc(ByVal hwnd As IntPtr, ByVal lParam As IntPtr) As Boolean
 
     <DllImport("user32", EntryPoint:="FindWindowA", CharSet:=CharSet.Ansi)> _
     Private Shared Function FindWindowA(ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
@@ -28,6 +29,9 @@ Public Class cls_api
     Public Declare Function SetWindowsHookEx Lib "user32" Alias "SetWindowsHookExA" (ByVal idHook As Integer, ByVal lpfn As KeyboardHookDelegate, ByVal hmod As IntPtr, ByVal dwThreadId As Integer) As Integer
     Public Declare Function UnhookWindowsHookEx Lib "user32" (ByVal hHook As Integer) As Integer
     Public Declare Function CallNextHookEx Lib "user32" (ByVal hHook As Integer, ByVal nCode As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
+    Private Declare Function EnumWindows Lib "user32" (ByVal lpEnumFunc As EnumWindowsProc, ByVal lParam As IntPtr) As Boolean
+    Private Declare Function GetWindowThreadProcessId Lib "user32" (ByVal hwnd As IntPtr, ByRef lpdwProcessId As Integer) As Integer
+    Private Declare Function GetWindowText Lib "user32" Alias "GetWindowTextA" (ByVal hwnd As IntPtr, ByVal lpString As StringBuilder, ByVal cch As Integer) As Integer
     Private Declare Function GetWindowLong Lib "user32" Alias "GetWindowLongA" (ByVal hwnd As IntPtr, ByVal nIndex As Integer) As Integer
     Private Declare Function SetWindowLong Lib "user32" Alias "SetWindowLongA" (ByVal hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
     Public Declare Function GetDriveType Lib "kernel32" Alias "GetDriveTypeA" (ByVal nDrive As String) As Integer
@@ -44,6 +48,21 @@ Public Class cls_api
     ''' </summary>
     Public Shared Function FindWindow(ByRef lpClassName As String, ByRef lpWindowName As String) As IntPtr
         Return FindWindowA(lpClassName, lpWindowName)
+    End Function
+
+    ''' <summary>
+    ''' Title of the first titled top-level window of a process, "" when it has none yet (what
+    ''' Process.MainWindowTitle gives on Windows, and Mono does not).
+    ''' </summary>
+    Public Shared Function get_main_window_title(ByVal e_process_id As Integer) As String
+        Dim r_title As New StringBuilder(256)
+        EnumWindows(Function(l_hwnd, l_param)
+                        Dim l_id As Integer
+                        GetWindowThreadProcessId(l_hwnd, l_id)
+                        If l_id = e_process_id Then GetWindowText(l_hwnd, r_title, r_title.Capacity)
+                        Return r_title.Length = 0
+                    End Function, IntPtr.Zero)
+        Return r_title.ToString
     End Function
 
     ''' <summary>

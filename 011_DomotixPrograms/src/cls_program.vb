@@ -393,8 +393,8 @@ error_no_shortcut:
         t_choice.Add(cls_translation.get_translation("programs", "type_window_name"))
         Dim result_choice As Integer = cls_binder.dialog_manager.show_choice(cls_translation.get_translation("programs", "window_name"), t_choice)
 
-        ' Choice 0 starts the program and waits 5 s before reading MainWindowTitle. The title
-        ' is empty if no main window exists by then, and the process is killed either way.
+        ' Choice 0 starts the program and waits 5 s before reading its main window's title. The
+        ' title is empty if no main window exists by then, and the process is killed either way.
         If result_choice = 0 Then
             'demander à charger le programme pour lire son nom de fenêtre
             Dim proc As New Process()
@@ -405,7 +405,7 @@ error_no_shortcut:
             End With
             proc.Start()
             System.Threading.Thread.Sleep(5000)
-            Dim new_window_name As String = proc.MainWindowTitle
+            Dim new_window_name As String = cls_api.get_main_window_title(proc.Id)
             proc.Kill()
             cls_binder.dialog_manager.close_wait()
             If new_window_name = "" Then

@@ -1,6 +1,7 @@
 /* Stand-in for user32.dll, built into libuser32.so beside the program: there are no Windows
    windows here. The calls on a window (find one by its title, raise it and give it the focus,
-   read which has the focus, put it inside another, move it) and the mouse buttons answer from
+   read which has the focus, put it inside another, move it, list the top-level windows with their
+   title and process) and the mouse buttons answer from
    the X display, through libX11 loaded at run time, a handle being the X window id; with no
    display they fail as Windows does for a missing window, and so do the other window calls.
    Registered messages and hooks are kept as Windows keeps them. */
@@ -22,6 +23,9 @@ static int (*x_reparent)(void *, XID, XID, int, int);
 static int (*x_move_resize)(void *, XID, int, int, unsigned int, unsigned int);
 static int (*x_sync)(void *, int);
 static void *(*x_error_handler)(void *);
+static unsigned long (*x_intern_atom)(void *, const char *, int);
+static int (*x_get_property)(void *, XID, unsigned long, long, long, int, unsigned long, unsigned long *, int *,
+                             unsigned long *, unsigned long *, unsigned char **);
 
 static int ignore_error(void *display, void *event) { return 0; }
 
@@ -36,6 +40,7 @@ static int x_open(void)
     x_set_focus = dlsym(x11, "XSetInputFocus"); x_get_focus = dlsym(x11, "XGetInputFocus");
     x_reparent = dlsym(x11, "XReparentWindow"); x_move_resize = dlsym(x11, "XMoveResizeWindow");
     x_sync = dlsym(x11, "XSync"); x_error_handler = dlsym(x11, "XSetErrorHandler");
+    x_intern_atom = dlsym(x11, "XInternAtom"); x_get_property = dlsym(x11, "XGetWindowProperty");
     open_display = dlsym(x11, "XOpenDisplay");
     dpy = open_display(0);
     return dpy != 0;
@@ -86,6 +91,53 @@ void *FindWindowA(const char *class_name, const char *window_name)
 void *FindWindowW(const void *class_name, const void *window_name) { return 0; }
 void *FindWindow(const char *class_name, const char *window_name) { return FindWindowA(class_name, window_name); }
 int ShowWindow(void *hwnd, int cmd) { return 0; }
+/* The top-level windows (the root's children), until the callback returns 0. */
+int EnumWindows(int (*proc)(void *, void *), void *lparam)
+{
+    XID root, parent, *children = 0;
+    unsigned int count = 0, i;
+    if (!proc || !x_open() || !x_query_tree(dpy, x_root(dpy), &root, &parent, &children, &count)) return 0;
+    for (i = 0; i < count && proc((void *)children[i], lparam); i++);
+    if (children) x_free(children);
+    return 1;
+}
+/* The process is the window's _NET_WM_PID, its main thread's id the same number (as on Linux); 0
+   for a window without it. */
+unsigned int GetWindowThreadProcessId(void *hwnd, unsigned int *process_id)
+{
+    unsigned long type, count, after;
+    unsigned char *data = 0;
+    unsigned int pid = 0;
+    int format;
+    void *previous;
+    if (!hwnd || !x_open()) return 0;
+    previous = x_error_handler(ignore_error);
+    if (x_get_property(dpy, (XID)hwnd, x_intern_atom(dpy, "_NET_WM_PID", 0), 0, 1, 0, 6 /* XA_CARDINAL */, &type,
+                       &format, &count, &after, &data) == 0 && data && count == 1)
+        pid = (unsigned int)*(unsigned long *)data;
+    x_sync(dpy, 0);
+    x_error_handler(previous);
+    if (data) x_free(data);
+    if (process_id) *process_id = pid;
+    return pid;
+}
+/* The window's title, cut to fit the buffer; its length, 0 when it has none. */
+int GetWindowTextA(void *hwnd, char *text, int max)
+{
+    char *name = 0;
+    void *previous;
+    if (!text || max <= 0) return 0;
+    *text = 0;
+    if (!hwnd || !x_open()) return 0;
+    previous = x_error_handler(ignore_error);
+    if (x_fetch_name(dpy, (XID)hwnd, &name) && name) {
+        strncat(text, name, max - 1);
+        x_free(name);
+    }
+    x_sync(dpy, 0);
+    x_error_handler(previous);
+    return strlen(text);
+}
 int SetForegroundWindow(void *hwnd)
 {
     if (!hwnd || !x_open()) return 0;

@@ -126,6 +126,35 @@ Public Class apps_programs_tests
         cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
     End Sub
 
+    <Fact>
+    Public Sub keys_come_back_after_a_shortcut_sent_to_the_program_control()
+        cls_binder.execute("navigator.show_screen", "programs_embedded", Nothing)
+        For Each l_function As String In New String() {"send_shortcut", "start", "send_shortcut", "stop"}
+            cls_navigator.main_form.Invoke(New Action(Sub() cls_navigator.execute_screen_function("screen.programs_embedded.prog." & l_function, "^q", "")))
+            Assert.True(MimeTec.cls_keyboard_remote.enable_keyboard_event, l_function)
+            Assert.Equal(window(cls_navigator.main_form.Text), DomotixTools.cls_api.GetForegroundWindow)
+        Next
+        Assert.True(test_env.wait_for(Function() window("xclock").Equals(IntPtr.Zero)))
+        cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
+    End Sub
+
+    <Theory>
+    <InlineData("exec xclock -title apps_found", "Domotix a trouvé la fenêtre apps_found", "apps_found")>
+    <InlineData("exec sleep 30", "Impossible de trouver le nom de la fenêtre", "apps_clock")>
+    Public Sub window_name_is_found_by_starting_the_program(ByVal e_line As String, ByVal e_info As String, ByVal e_name As String)
+        create("Horloge3")
+        script("found.sh", e_line)
+        dialog.answer_with(folder & "found.sh", 0)
+        cls_binder.execute("programs.set_program_path", Nothing, Nothing)
+        cls_binder.execute("programs.set_program_window_name", Nothing, Nothing)
+        Assert.Equal(e_info, dialog.infos.Last)
+        Dim l_xml As New Xml.XmlDocument
+        l_xml.Load(Application.StartupPath & "/pref/programs/programs/Horloge3.xml")
+        Assert.Equal(e_name, l_xml.SelectSingleNode("/program/window_name").InnerText)
+        dialog.answer_with(True)
+        cls_binder.execute("programs.delete_program", "Horloge3", Nothing)
+    End Sub
+
     <Runtime.InteropServices.DllImport("libX11.so.6")>
     Private Shared Function XOpenDisplay(ByVal e_name As IntPtr) As IntPtr
     End Function

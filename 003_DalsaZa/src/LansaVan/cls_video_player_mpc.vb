@@ -49,7 +49,7 @@ Namespace LansaVan
             Me.BackColor = Drawing.Color.Black
             ' The host window is found by its title and gets the focus back after each keystroke
             ' sent to MPC.
-            domotix_handle = cls_api.FindWindow(Nothing, "Lorvelor")
+            domotix_handle = cls_api.FindWindow(Nothing, "Domotix")
 
             Dim s_pref_file As String = Application.StartupPath & "\pref\pref_mpc.xml"
 
