@@ -26,7 +26,7 @@ Public Class apps_mail_tests
             End Using
         Catch ex As Exception
             test_env.start_stub("stub_pop3.exe", pop3_port & " '" & mailbox & "'")
-            Threading.Thread.Sleep(1500)
+            Assert.True(test_env.wait_for(Function() test_env.listening(pop3_port)))
         End Try
         dialog.answers.Enqueue(True)
         cls_binder.execute("mail.empty_db", Nothing, Nothing)

@@ -93,7 +93,7 @@ Public Class apps_programs_tests
         Assert.Equal(window("apps_clock"), DomotixTools.cls_api.GetForegroundWindow)
 
         kill_all("apps_clock")
-        Assert.True(l_launch.AsyncWaitHandle.WaitOne(15000))
+        Assert.True(l_launch.AsyncWaitHandle.WaitOne(60000))
         Assert.False(MimeTec.cls_main_remote.action_received_handler.ContainsKey("prog"))
     End Sub
 

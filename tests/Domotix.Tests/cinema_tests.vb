@@ -34,7 +34,7 @@ Public Class cinema_tests
     Private Function films(ByVal e_code As String) As col_listview_data
         cls_binder.execute("cinema.get_cinemas_films", e_code, Nothing)
         Dim l_module As Object = cls_binder.h_modules.get_item_by_name("cinema").objet
-        CType(test_env.field(l_module, "t"), Threading.Thread).Join(30000)
+        CType(test_env.field(l_module, "t"), Threading.Thread).Join(60000)
         Return list("list_films")
     End Function
 

@@ -59,7 +59,8 @@ Public Class communication_tests
     End Sub
 
     ''' <summary>
-    ''' Starts the server endpoint once, then links the program's module to it as a client.
+    ''' Starts the server endpoint once, then links the program's module to it as a client (the
+    ''' module's restart says goodbye, then hello).
     ''' </summary>
     Private Sub link(ByVal e_format As Integer)
         If IsNothing(server) Then
@@ -70,10 +71,13 @@ Public Class communication_tests
             l_pref.set_param("client_port", port(1).ToString)
             l_pref.save()
             server = New communication_module("", l_dir)
-            Threading.Thread.Sleep(500)
+            Assert.True(test_env.wait_for(Function() test_env.listening(port(0))))
         End If
         configure(e_format, port(0))
         restart()
+        ' The server has dropped the bindings of the module's goodbye, and the module listens for the
+        ' values the server sends, before it binds.
+        Assert.True(test_env.wait_for(Function() dialog.has_call("alert:Déconnexion de salon") AndAlso dialog.has_call("alert:salon connecté") AndAlso test_env.listening(port(1))))
         linked = True
     End Sub
 

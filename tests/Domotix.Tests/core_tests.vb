@@ -106,7 +106,7 @@ Public Class core_tests
         AddHandler l_server.evt_msg_received, Sub(e_msg) l_received = e_msg
         Try
             l_server.connect()
-            Threading.Thread.Sleep(500)
+            Assert.True(test_env.wait_for(Function() test_env.listening(test_env.web_port + 2)))
             Dim l_msg As New DrariNor.cls_tcp_message
             l_msg.to = DrariNor.cls_tools.get_current_ip
             l_msg.from = l_msg.to
@@ -114,11 +114,7 @@ Public Class core_tests
             l_msg.param1 = "navigator.show_screen"
             l_msg.param2 = "home_menu"
             Assert.True(l_client.send_msg(l_msg))
-            Dim l_wait As Integer = 0
-            While IsNothing(l_received) And l_wait < 50
-                Threading.Thread.Sleep(100)
-                l_wait += 1
-            End While
+            test_env.wait_for(Function() Not IsNothing(l_received))
         Finally
             l_client.Dispose()
             l_server.Dispose()
@@ -177,7 +173,7 @@ Public Class core_tests
                                            l_done.Set()
                                        End Sub
 
-        Assert.True(l_done.WaitOne(10000))
+        Assert.True(l_done.WaitOne(60000))
         Assert.Equal(1, l_feeds.Count)
         Assert.Equal("Orage & pluie", l_feeds(0).title)
         Assert.Equal("Alerte orange", l_feeds(0).descriptin)

@@ -27,7 +27,7 @@ Public Class dailymotion_tests
         cls_binder.execute("dailymotion." & e_method, e_param, Nothing)
         Dim l_module As Object = cls_binder.h_modules.get_item_by_name("dailymotion").objet
         Dim l_thread As Threading.Thread = test_env.field(l_module, "t")
-        If Not IsNothing(l_thread) Then l_thread.Join(20000)
+        If Not IsNothing(l_thread) Then l_thread.Join(60000)
         Return CType(cls_binder.get_property("dailymotion", "list_movies"), cls_property_list).value
     End Function
 

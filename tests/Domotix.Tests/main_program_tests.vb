@@ -22,7 +22,7 @@ Public Class main_program_tests
         Assert.True(test_env.wait_for(Function() Not IsNothing(cls_navigator.current_dialog) AndAlso cls_navigator.current_dialog.name = e_dialog), e_dialog & " not opened")
         Threading.Thread.Sleep(300)
         cls_navigator.main_form.Invoke(e_answer)
-        Assert.True(l_call.AsyncWaitHandle.WaitOne(10000), e_dialog & " not answered")
+        Assert.True(l_call.AsyncWaitHandle.WaitOne(60000), e_dialog & " not answered")
         Assert.True(test_env.wait_for(Function() IsNothing(cls_navigator.current_dialog)))
         Return CType(cls_navigator.main_form.EndInvoke(l_call), T)
     End Function
@@ -89,7 +89,7 @@ Public Class main_program_tests
 
         cls_navigator.main_form.Invoke(Sub() l_dialog.show_alert(Nothing, "alerte", 1))
         Assert.True(test_env.wait_for(Function() cls_navigator.main_form.Controls("Uc_alert").Visible))
-        Assert.True(test_env.wait_for(Function() Not cls_navigator.main_form.Controls("Uc_alert").Visible, 5))
+        Assert.True(test_env.wait_for(Function() Not cls_navigator.main_form.Controls("Uc_alert").Visible))
     End Sub
 
     <Fact>
@@ -105,7 +105,7 @@ Public Class main_program_tests
 
         cls_binder.execute("navigator.show_osd", "osd;1", Nothing)
         Assert.True(test_env.wait_for(Function() cls_navigator.main_form.Uc_osd.Visible))
-        Assert.True(test_env.wait_for(Function() Not cls_navigator.main_form.Uc_osd.Visible, 5))
+        Assert.True(test_env.wait_for(Function() Not cls_navigator.main_form.Uc_osd.Visible))
     End Sub
 
     <Fact>

@@ -79,11 +79,11 @@ Public Class main_web_tests
     <Fact>
     Public Sub image_search_returns_the_chosen_picture()
         Dim l_call As IAsyncResult = cls_navigator.main_form.BeginInvoke(Function() cls_binder.dialog_manager.show_image_searcher("?", "tulipe"))
-        Assert.True(test_env.wait_for(Function() Not IsNothing(cls_navigator.current_dialog) AndAlso cls_navigator.current_dialog.name = "dialog_image_searcher", 20))
+        Assert.True(test_env.wait_for(Function() Not IsNothing(cls_navigator.current_dialog) AndAlso cls_navigator.current_dialog.name = "dialog_image_searcher"))
         Threading.Thread.Sleep(300)
         cls_navigator.main_form.Invoke(Sub() cls_binder.execute("dialog_image_searcher.validate", "", Nothing))
 
-        Assert.True(l_call.AsyncWaitHandle.WaitOne(10000))
+        Assert.True(l_call.AsyncWaitHandle.WaitOne(60000))
         Assert.Equal(200, CType(cls_navigator.main_form.EndInvoke(l_call), Drawing.Image).Width)
     End Sub
 

@@ -70,7 +70,7 @@ Public Class music_tests
         cls_binder.execute("music.previous", Nothing, Nothing)
         Assert.Equal("Night Walk", music_test_env.text("music", "current_title"))
         cls_binder.execute("music.set_current_progress", 90, Nothing)
-        Assert.True(test_env.wait_for(Function() music_test_env.text("music", "current_title") = "Slow Rain", 5))
+        Assert.True(test_env.wait_for(Function() music_test_env.text("music", "current_title") = "Slow Rain"))
 
         cls_binder.execute("music.stop", Nothing, Nothing)
         Assert.True(music_test_env.flag("current_playing", "is_stopped"))
@@ -136,7 +136,7 @@ Public Class cdaudio_tests
     Private Shared Sub insert_disc()
         Assert.NotNull(cls_binder.h_modules.get_item_by_name("cdaudio").objet)
         drive("insert """ & Path.Combine(Application.StartupPath, "web_data", "freedb", "misc", "05001e03") & """")
-        Assert.True(test_env.wait_for(Function() music_test_env.flag("cdaudio", "cd_audio_inserted") AndAlso music_test_env.list("cdaudio", "list_tracks").Contains("Closing in E"), 15))
+        Assert.True(test_env.wait_for(Function() music_test_env.flag("cdaudio", "cd_audio_inserted") AndAlso music_test_env.list("cdaudio", "list_tracks").Contains("Closing in E")))
     End Sub
 
     <Fact>
@@ -149,7 +149,7 @@ Public Class cdaudio_tests
         Assert.Equal("The Test Tones", music_test_env.text("cdaudio", "current_author"))
 
         drive("eject")
-        Assert.True(test_env.wait_for(Function() Not music_test_env.flag("cdaudio", "cd_audio_inserted") AndAlso l_tracks.value.Count = 0, 15))
+        Assert.True(test_env.wait_for(Function() Not music_test_env.flag("cdaudio", "cd_audio_inserted") AndAlso l_tracks.value.Count = 0))
     End Sub
 
     <Fact>

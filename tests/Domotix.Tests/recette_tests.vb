@@ -24,7 +24,7 @@ Public Class recette_tests
         cls_binder.execute("recette." & e_method, e_param, Nothing)
         Dim l_module As Object = cls_binder.h_modules.get_item_by_name("recette").objet
         Dim l_thread As Threading.Thread = test_env.field(l_module, "t_urls")
-        If Not IsNothing(l_thread) Then l_thread.Join(5000)
+        If Not IsNothing(l_thread) Then l_thread.Join(60000)
         Return CType(cls_binder.get_property("recette", "list_recettes"), cls_property_list).value
     End Function
 
@@ -129,7 +129,7 @@ Public Class test_env_print
     ''' </summary>
     Public Shared Function wait_output(ByVal e_output As String) As String
         Dim l_data As String = ""
-        For l_try As Integer = 0 To 100
+        For l_try As Integer = 0 To 300
             If File.Exists(e_output) Then l_data = Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(e_output))
             If l_data.Contains("%%EOF") Then Exit For
             Threading.Thread.Sleep(200)

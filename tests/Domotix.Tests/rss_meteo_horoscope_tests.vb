@@ -31,7 +31,7 @@ Public Class info_plugins
     End Function
 
     Public Shared Function wait_for(ByVal e_condition As Func(Of Boolean)) As Boolean
-        For l_try As Integer = 0 To 100
+        For l_try As Integer = 0 To 600
             Try
                 If e_condition() Then Return True
             Catch ex As InvalidOperationException

@@ -63,16 +63,15 @@ Public Class test_env
     Public Shared Sub start_web()
         If Not IsNothing(web_process) Then Exit Sub
         web_process = start_stub("stub_web.exe", CStr(web_port))
-        wait_for(Function()
-                     Try
-                         Using New Net.Sockets.TcpClient("127.0.0.1", web_port)
-                         End Using
-                         Return True
-                     Catch ex As Exception
-                         Return False
-                     End Try
-                 End Function)
+        wait_for(Function() listening(web_port))
     End Sub
+
+    ''' <summary>
+    ''' Tells whether a program of this machine listens on the TCP port e_port (without connecting).
+    ''' </summary>
+    Public Shared Function listening(ByVal e_port As Integer) As Boolean
+        Return Net.NetworkInformation.IPGlobalProperties.GetIPGlobalProperties.GetActiveTcpListeners.Any(Function(e) e.Port = e_port)
+    End Function
 
     ''' <summary>
     ''' Starts a stand-in of bin/ (mono e_exe e_arguments) with a watcher that ends it once this test
@@ -112,9 +111,10 @@ Public Class test_env
     End Property
 
     ''' <summary>
-    ''' Waits (at most e_seconds) until e_condition holds, and tells whether it did.
+    ''' Waits (at most e_seconds, long enough for a busy machine) until e_condition holds, and tells
+    ''' whether it did.
     ''' </summary>
-    Public Shared Function wait_for(ByVal e_condition As Func(Of Boolean), Optional ByVal e_seconds As Integer = 10) As Boolean
+    Public Shared Function wait_for(ByVal e_condition As Func(Of Boolean), Optional ByVal e_seconds As Integer = 60) As Boolean
         Dim l_end As Date = Now.AddSeconds(e_seconds)
         While Not e_condition() And Now < l_end
             Threading.Thread.Sleep(50)

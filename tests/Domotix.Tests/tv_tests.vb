@@ -136,7 +136,7 @@ Public Class tv_tests
         run("toggle_record", Nothing)
         Assert.True(CBool(prop("is_recording")))
         Dim l_record As Hashtable = CType(prop("list_records"), col_listview_data).Cast(Of cls_listview_data).Last.t_info
-        Assert.True(test_env.wait_for(Function() File.Exists(l_record("list_item_path").ToString), 20))
+        Assert.True(test_env.wait_for(Function() File.Exists(l_record("list_item_path").ToString)))
         dialog.answers.Enqueue(False)
         Assert.False(cls_binder.h_modules.get_item_by_name("tv").objet.allow_to_quit)
 

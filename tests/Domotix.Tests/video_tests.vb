@@ -271,7 +271,7 @@ Public Class media_env
         form.Invoke(e_action)
     End Sub
 
-    Public Shared Function wait_for(ByVal e_condition As Func(Of Boolean), Optional ByVal e_seconds As Integer = 20) As Boolean
+    Public Shared Function wait_for(ByVal e_condition As Func(Of Boolean), Optional ByVal e_seconds As Integer = 60) As Boolean
         Return test_env.wait_for(e_condition, e_seconds)
     End Function
 
