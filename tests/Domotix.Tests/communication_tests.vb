@@ -46,6 +46,9 @@ Public Class communication_tests
         For Each l_method As String In New String() {"server_ip", "server_port", "client_port", "network_name", "msg_format", "mode"}
             cls_binder.execute("communication_module.set_" & l_method & "_value", "", Nothing)
         Next
+        ' The client listens before the module is restarted: a listener stopped before its thread
+        ' has opened it stays open and keeps the port.
+        Assert.True(test_env.wait_for(Function() test_env.listening(port(1))))
     End Sub
 
     ''' <summary>
