@@ -76,7 +76,7 @@ Public Class cls_socket
                         ''remove first msg from cur_buffer
                         Dim new_buffer_length As Integer = cur_buffer.Length - (iend + end_marker.Length)
                         If new_buffer_length > 0 Then
-                            Dim tmp_buffer(new_buffer_length) As Byte
+                            Dim tmp_buffer(new_buffer_length - 1) As Byte
                             Array.Copy(cur_buffer, iend + end_marker.Length, tmp_buffer, 0, new_buffer_length)
                             cur_buffer = tmp_buffer
                         Else

@@ -126,6 +126,37 @@ Public Class core_tests
     End Sub
 
     <Fact>
+    Public Sub a_message_whose_end_comes_in_a_later_read_than_the_one_before_is_received()
+        Dim l_port As Integer = test_env.web_port + 3
+        Dim l_server As New DrariNor.cls_tcp_communicator(True, test_env.web_port + 1, l_port)
+        Dim l_received As New List(Of String)
+        AddHandler l_server.evt_msg_received, Sub(e_msg) l_received.Add(CStr(e_msg.param2))
+        DrariNor.cls_tcp_communicator.msg_format = DrariNor.enum_msg_format.binary
+        Dim l_frames As New IO.MemoryStream
+        For Each l_text As String In New String() {"un", "deux"}
+            l_frames.Write(DrariNor.globals.start_marker, 0, DrariNor.globals.start_marker.Length)
+            Dim l_msg As New DrariNor.cls_tcp_message With {.param1 = "navigator.show_screen", .param2 = l_text}
+            Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(l_frames, l_msg)
+            l_frames.Write(DrariNor.globals.end_marker, 0, DrariNor.globals.end_marker.Length)
+        Next
+        Dim l_bytes As Byte() = l_frames.ToArray
+        Dim l_cut As Integer = l_bytes.Length - 10
+        Try
+            l_server.connect()
+            Assert.True(test_env.wait_for(Function() test_env.listening(l_port)))
+            Using l_client As New Net.Sockets.TcpClient("127.0.0.1", l_port)
+                l_client.GetStream.Write(l_bytes, 0, l_cut)
+                Assert.True(test_env.wait_for(Function() l_received.Count = 1))
+                l_client.GetStream.Write(l_bytes, l_cut, l_bytes.Length - l_cut)
+                Assert.True(test_env.wait_for(Function() l_received.Count = 2))
+            End Using
+        Finally
+            l_server.Dispose()
+        End Try
+        Assert.Equal("un,deux", String.Join(",", l_received))
+    End Sub
+
+    <Fact>
     Public Sub disk_explorer_lists_the_folder_it_was_given()
         Dim l_dir As String = test_env.new_temp_dir
         Directory.CreateDirectory(Path.Combine(l_dir, "albums"))
