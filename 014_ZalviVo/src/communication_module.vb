@@ -330,9 +330,9 @@ Public Class communication_module
         msg.msg_type = enum_tcp_msg_type.bind_to_property
         msg.param1 = e_property_name
         msg.param2 = e_target.get_bind_parameters
-        obj_communication.send_msg(msg)
-
+        ' Bound before sending, as the server's first value may come back before send_msg returns.
         bindings_client.add(e_property_name, e_target)
+        obj_communication.send_msg(msg)
     End Sub
 
     Private Shared _instance As communication_module
