@@ -46,6 +46,9 @@ Public Class communication_tests
         For Each l_method As String In New String() {"server_ip", "server_port", "client_port", "network_name", "msg_format", "mode"}
             cls_binder.execute("communication_module.set_" & l_method & "_value", "", Nothing)
         Next
+        ' The client listens before the module is restarted: a listener stopped before its thread
+        ' has opened it stays open and keeps the port.
+        Assert.True(test_env.wait_for(Function() test_env.listening(port(1))))
     End Sub
 
     ''' <summary>
@@ -59,7 +62,8 @@ Public Class communication_tests
     End Sub
 
     ''' <summary>
-    ''' Starts the server endpoint once, then links the program's module to it as a client.
+    ''' Starts the server endpoint once, then links the program's module to it as a client (the
+    ''' module's restart says goodbye, then hello).
     ''' </summary>
     Private Sub link(ByVal e_format As Integer)
         If IsNothing(server) Then
@@ -70,10 +74,13 @@ Public Class communication_tests
             l_pref.set_param("client_port", port(1).ToString)
             l_pref.save()
             server = New communication_module("", l_dir)
-            Threading.Thread.Sleep(500)
+            Assert.True(test_env.wait_for(Function() test_env.listening(port(0))))
         End If
         configure(e_format, port(0))
         restart()
+        ' The server has dropped the bindings of the module's goodbye, and the module listens for the
+        ' values the server sends, before it binds.
+        Assert.True(test_env.wait_for(Function() dialog.has_call("alert:Déconnexion de salon") AndAlso dialog.has_call("alert:salon connecté") AndAlso test_env.listening(port(1))))
         linked = True
     End Sub
 
