@@ -140,6 +140,7 @@ Public Class main_program_tests
         Dim l_priority As Boolean = l_param.is_launch_high_priority.value
         cls_binder.execute("parameter.toggle_high_priority", "", Nothing)
         cls_binder.execute("parameter.select_remote", "keyboard", Nothing)
+        Dim l_bounds As Drawing.Rectangle = CType(cls_navigator.main_form.Invoke(Function() cls_navigator.main_form.Bounds), Drawing.Rectangle)
         cls_navigator.main_form.Invoke(Sub()
                                            cls_navigator.main_form.Bounds = New Drawing.Rectangle(10, 20, 800, 600)
                                            l_param.store_form_position(cls_navigator.main_form)
@@ -162,6 +163,8 @@ Public Class main_program_tests
                                                                                      l_form.Dispose()
                                                                                      Return l_size
                                                                                  End Function))
+        ' The window is given back its place, which the last test keeps for the next start.
+        cls_navigator.main_form.Invoke(Sub() cls_navigator.main_form.Bounds = l_bounds)
     End Sub
 
     <Fact>
