@@ -614,11 +614,11 @@ Public Class cls_control_program_grid : Inherits cls_control
                             Dim tmp_ts2 As DateTime = CType(tmp_prog.t_info("list_item_stop"), DateTime)
 
                             ' A program is kept if it starts inside the window (up to hour_count +
-                            ' 1 hours), ends inside it (up to hour_count hours), or starts before
-                            ' and ends after it. All comparisons are strict.
+                            ' 1 hours), ends inside it (up to hour_count hours), or starts at or
+                            ' before its start and ends after it.
                             If (tmp_ts1 > hour_start And tmp_ts1 < hour_start.AddHours(hour_count + 1)) _
                                  Or (tmp_ts2 > hour_start And tmp_ts2 < hour_start.AddHours(hour_count)) _
-                                 Or (tmp_ts1 < hour_start And tmp_ts2 > hour_start.AddHours(hour_count)) Then
+                                 Or (tmp_ts1 <= hour_start And tmp_ts2 > hour_start.AddHours(hour_count)) Then
                                 displayed_programs_list.add(tmp_prog)
                             End If
 
