@@ -24,6 +24,7 @@ static int (*x_move_resize)(void *, XID, int, int, unsigned int, unsigned int);
 static int (*x_sync)(void *, int);
 static void *(*x_error_handler)(void *);
 static unsigned long (*x_intern_atom)(void *, const char *, int);
+static int (*x_send_event)(void *, XID, int, long, void *);
 static int (*x_get_property)(void *, XID, unsigned long, long, long, int, unsigned long, unsigned long *, int *,
                              unsigned long *, unsigned long *, unsigned char **);
 
@@ -41,6 +42,7 @@ static int x_open(void)
     x_reparent = dlsym(x11, "XReparentWindow"); x_move_resize = dlsym(x11, "XMoveResizeWindow");
     x_sync = dlsym(x11, "XSync"); x_error_handler = dlsym(x11, "XSetErrorHandler");
     x_intern_atom = dlsym(x11, "XInternAtom"); x_get_property = dlsym(x11, "XGetWindowProperty");
+    x_send_event = dlsym(x11, "XSendEvent");
     open_display = dlsym(x11, "XOpenDisplay");
     dpy = open_display(0);
     return dpy != 0;
@@ -174,17 +176,13 @@ int MoveWindow(void *hwnd, int x, int y, int w, int h, int repaint)
 long SendMessageA(void *hwnd, int msg, long wparam, long lparam)
 {
     struct { int type; unsigned long serial; int send_event; void *display; XID window, message_type; int format; long data[5]; char pad[96]; } event = {0};
-    XID (*intern)(void *, const char *, int);
-    int (*send)(void *, XID, int, long, void *);
     if (msg != 0x10 || !hwnd || !x_open()) return 0;
-    intern = dlsym(dlopen("libX11.so.6", RTLD_LAZY), "XInternAtom");
-    send = dlsym(dlopen("libX11.so.6", RTLD_LAZY), "XSendEvent");
     event.type = 33; /* ClientMessage */
     event.window = (XID)hwnd;
-    event.message_type = intern(dpy, "WM_PROTOCOLS", 0);
+    event.message_type = x_intern_atom(dpy, "WM_PROTOCOLS", 0);
     event.format = 32;
-    event.data[0] = intern(dpy, "WM_DELETE_WINDOW", 0);
-    send(dpy, (XID)hwnd, 0, 0, &event);
+    event.data[0] = x_intern_atom(dpy, "WM_DELETE_WINDOW", 0);
+    x_send_event(dpy, (XID)hwnd, 0, 0, &event);
     x_flush();
     return 0;
 }

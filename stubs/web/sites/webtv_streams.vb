@@ -19,7 +19,8 @@ Public Class webtv_streams
         l_catalogue.Load(Path.Combine(data_path("webtv_streams"), "domotix_webtv.xml"))
         Dim l_known As Boolean = False
         For Each l_url As XmlNode In l_catalogue.SelectNodes("/ds_webtv/tbl_webtv/wtv_url")
-            If New Uri(l_url.InnerText).Host = e_request.url.Host AndAlso New Uri(l_url.InnerText).AbsolutePath.Trim("/"c) = l_name Then l_known = True
+            Dim l_uri As New Uri(l_url.InnerText)
+            If l_uri.Host = e_request.url.Host AndAlso l_uri.AbsolutePath.Trim("/"c) = l_name Then l_known = True
         Next
         If l_name = "" Or Not l_known Then Return not_found(e_request)
         Dim l_luma As Byte = CByte(40 + Math.Abs(l_name.GetHashCode) Mod 180)
