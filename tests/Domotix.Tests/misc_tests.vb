@@ -341,6 +341,16 @@ Public Class photo_tests
         Assert.True(File.Exists(Path.Combine(Application.StartupPath, "pref/photo/picture_thumb.mdb")))
     End Sub
 
+    <Fact>
+    Public Sub photo_list_draws_each_picture_beside_its_thumbnail()
+        cls_binder.execute("navigator.show_screen", "photo", Nothing)
+        Dim l_list As AlriLor.cls_control_listview = AlriLor.cls_navigator.get_screen_by_name("photo").controls.get_control_by_name("list")
+        AlriLor.cls_navigator.main_form.Invoke(Sub() l_list.goto("month\2021-03-01", Nothing))
+        Dim l_thumb As AlriLor.cls_control_image = l_list.layouts.get_current_layout.controls_normal.controls.get_control_by_name("i")
+        Assert.True(test_env.wait_for(Function() Not IsNothing(l_thumb.image) AndAlso l_thumb.image.Size = New Drawing.Size(110, 80)))
+        cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
+    End Sub
+
     ''' <summary>
     ''' The height of the picture shown, 0 while none is (the module disposes the last one first).
     ''' </summary>
