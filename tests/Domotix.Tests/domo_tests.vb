@@ -252,7 +252,7 @@ Public Class domo_tests
     End Sub
 
     <Fact>
-    Public Sub level_buttons_act_on_the_component_chosen_in_the_list_command_after_command()
+    Public Sub level_buttons_act_on_the_component_chosen_in_the_list_command_after_command_and_it_stays_drawn_as_chosen()
         test_env.start_program()
         dialog.install()
         Dim l_room As String = add_room("Garage")
@@ -268,6 +268,7 @@ Public Class domo_tests
                                                 End Sub)
         Assert.Equal(50, unit("G2"))
         Assert.Equal(50, state("Néon"))
+        Assert.False(CType(l_controls.get_control_by_name("components"), AlriLor.cls_control_listview).hide_selection)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
