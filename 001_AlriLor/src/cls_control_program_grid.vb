@@ -615,10 +615,10 @@ Public Class cls_control_program_grid : Inherits cls_control
 
                             ' A program is kept if it starts inside the window (up to hour_count +
                             ' 1 hours), ends inside it (up to hour_count hours), or starts at or
-                            ' before its start and ends after it.
+                            ' before its start and ends at or after its end.
                             If (tmp_ts1 > hour_start And tmp_ts1 < hour_start.AddHours(hour_count + 1)) _
                                  Or (tmp_ts2 > hour_start And tmp_ts2 < hour_start.AddHours(hour_count)) _
-                                 Or (tmp_ts1 <= hour_start And tmp_ts2 > hour_start.AddHours(hour_count)) Then
+                                 Or (tmp_ts1 <= hour_start And tmp_ts2 >= hour_start.AddHours(hour_count)) Then
                                 displayed_programs_list.add(tmp_prog)
                             End If
 

@@ -195,6 +195,23 @@ Public Class tv_tests
     End Sub
 
     <Fact>
+    Public Sub guide_grid_draws_a_programme_on_air_from_before_its_first_hour_until_exactly_its_last()
+        run("update_guide", Nothing)
+        select_source("NeufTV")
+        cls_binder.execute("navigator.show_screen", "tv_guide", Nothing)
+        run("fill_guide", Nothing)
+        Dim l_grid As AlriLor.cls_control = AlriLor.cls_navigator.get_screen_by_name("tv_guide").controls.get_control_by_name("grid")
+        Assert.True(test_env.wait_for(Function() CInt(test_env.field(l_grid, "channel_count")) = 3))
+        Dim l_hours As Integer = CInt(test_env.field(l_grid, "hour_count"))
+        Dim l_night As Hashtable = CType(prop("list_programs"), col_listview_data).Cast(Of cls_listview_data).Select(Function(l) l.t_info).First(Function(p) CDate(p("list_item_stop")) >= CDate(p("list_item_start")).AddHours(l_hours))
+
+        ' The grid's hours end exactly when the programme does.
+        AlriLor.cls_navigator.main_form.Invoke(Sub() l_grid.GetType.GetProperty("hour_start", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(l_grid, CDate(l_night("list_item_stop")).AddHours(-l_hours)))
+        Assert.Contains(l_night, CType(test_env.field(l_grid, "displayed_programs_list"), col_listview_data).Cast(Of cls_listview_data).Select(Function(l) l.t_info))
+        cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
+    End Sub
+
+    <Fact>
     Public Sub a_kept_notification_asks_when_its_programme_starts_then_switches_to_its_channel()
         select_source("NeufTV")
         Dim l_code As String = channels(1)("list_item_code").ToString
