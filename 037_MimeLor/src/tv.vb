@@ -501,8 +501,7 @@ Public Class tv
                 ' has to end with one; the default "C:\" does.
                 rec.path = pref.get_param("records_directory") & rec.description.Replace("/", "-").Replace(":", "-") _
                     & " " & rec.time_start.ToShortDateString.Replace("/", "-") & " " & rec.time_start.ToShortTimeString.Replace(":", "h") & ".avi"
-                obj_records.add_record(rec)
-                cls_binder.dialog_manager.show_info(cls_translation.get_translation("tv", "record_successfully_scheduled"))
+                If obj_records.add_record(rec) Then cls_binder.dialog_manager.show_info(cls_translation.get_translation("tv", "record_successfully_scheduled"))
             End If
         Else
             cls_binder.dialog_manager.show_info(cls_translation.get_translation("tv", "no_tv_source_selected_unable_to_schedule_record"))

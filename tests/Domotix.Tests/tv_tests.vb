@@ -192,6 +192,11 @@ Public Class tv_tests
         Assert.Equal("scheduled", l_record("list_item_record_type").ToString)
         Assert.Equal("TV Deux", l_record("list_item_channel_name").ToString)
         Assert.Contains(l_two(1)("list_item_title").ToString, File.ReadAllText(Path.Combine(Application.StartupPath, "pref/tv/records.xml")))
+
+        ' OK on it again: it overlaps the record, and only the refusal is shown.
+        dialog.calls.Clear()
+        run("record_program", l_two(1)("list_item_num"))
+        Assert.Equal({"info:Impossible de programmer l'enregistrement : il en chevauche un autre."}, dialog.calls)
     End Sub
 
     <Fact>
