@@ -235,6 +235,7 @@ Public Class domotix_calendar
         set_current_rdv(l_calendar_row)
         ' The shown count is always the number of rdv for today, not for the date just added.
         current_day_rdv_count.value = obj_calendar.get_date_rdv_count(Date.Now.Date)
+        update_month_list(Nothing, Nothing)
     End Sub
 
     Private Sub update_current_rdv_date(ByVal e_param As Object, ByVal e_param2 As Object)

@@ -47,7 +47,6 @@ Public Class apps_calendar_tests
         cls_binder.execute("domotix_calendar.next_month", Nothing, Nothing)
         Dim l_may As New Date(int_value("current_year"), 5, 1)
         cls_binder.execute("domotix_calendar.add_rdv", l_may.AddDays(2).ToShortDateString, Nothing)
-        cls_binder.execute("domotix_calendar.update_month_list", Nothing, Nothing)
 
         Dim l_days As col_listview_data = CType(apps_env.prop("domotix_calendar", "lst_month"), cls_property_list).value
         Assert.Equal(36, l_days.Count)
