@@ -5,12 +5,13 @@ Imports ZalviVo
 
 ''' <summary>
 ''' Runs the test classes in the order of their names, so that the one that quits the program
-''' (zz_quit_tests) comes last.
+''' (zz_quit_tests) comes last; before them, notes what bin/ holds (test_env.keep_bin).
 ''' </summary>
 Public Class collection_orderer
     Implements ITestCollectionOrderer
 
     Public Function OrderTestCollections(ByVal e_collections As IEnumerable(Of Abstractions.ITestCollection)) As IEnumerable(Of Abstractions.ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
+        test_env.keep_bin()
         Return e_collections.OrderBy(Function(c) c.DisplayName)
     End Function
 End Class
@@ -80,8 +81,11 @@ Public Class test_env
     Public Shared Function start_stub(ByVal e_exe As String, ByVal e_arguments As String) As Process
         Dim l_command As String = "mono '" & Path.Combine(Application.StartupPath, e_exe) & "' " & e_arguments & " > /dev/null & p=$!; " & _
             "while kill -0 " & Process.GetCurrentProcess.Id & " && kill -0 $p; do sleep 1; done 2>/dev/null; kill $p"
-        Return Process.Start(New ProcessStartInfo("bash", "-c """ & l_command & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        stubs.Add(Process.Start(New ProcessStartInfo("bash", "-c """ & l_command & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}))
+        Return stubs.Last
     End Function
+
+    Private Shared stubs As New List(Of Process)
 
     Private Shared program_thread As Threading.Thread
 
@@ -140,11 +144,55 @@ Public Class test_env
         Return e_object.GetType.GetField(e_name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(e_object)
     End Function
 
+    Private Shared temp_dirs As New List(Of String)
+
     Public Shared Function new_temp_dir() As String
         Dim l_dir As String = Path.Combine(Path.GetTempPath, "dmtx_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(l_dir)
+        temp_dirs.Add(l_dir)
         Return l_dir
     End Function
+
+    Private Shared bin_entries As HashSet(Of String)
+    Private Shared bin_copy As String
+    Private Shared kept_at As Date
+
+    ''' <summary>
+    ''' Notes what bin/ holds and keeps a copy of it, as the tests find it, for clean_up.
+    ''' </summary>
+    Public Shared Sub keep_bin()
+        Dim l_bin As String = AppDomain.CurrentDomain.BaseDirectory
+        bin_entries = New HashSet(Of String)(Directory.GetFileSystemEntries(l_bin, "*", SearchOption.AllDirectories))
+        bin_copy = new_temp_dir()
+        Process.Start("cp", "-a """ & Path.Combine(l_bin, ".") & """ """ & bin_copy & """").WaitForExit()
+        kept_at = Date.UtcNow
+    End Sub
+
+    ''' <summary>
+    ''' At the end of the run: stops the tests' print server and stand-ins, gives bin/ back as
+    ''' keep_bin found it (what the tests changed or deleted, bin/pref among them, put back, what they
+    ''' added removed) and deletes the tests' temporary folders.
+    ''' </summary>
+    Public Shared Sub clean_up()
+        Dim l_bin As String = AppDomain.CurrentDomain.BaseDirectory
+        Process.Start("pkill", "-f """ & Path.Combine(l_bin, "cups/cupsd.conf") & """").WaitForExit()
+        Process.Start("pidwait", "-f """ & Path.Combine(l_bin, "cups/cupsd.conf") & """").WaitForExit()
+        For Each l_stub As Process In stubs
+            Process.Start("pkill", "-P " & l_stub.Id).WaitForExit()
+            l_stub.WaitForExit()
+        Next
+        For Each l_file As String In Directory.GetFiles(l_bin, "*", SearchOption.AllDirectories).Where(Function(f) File.GetLastWriteTimeUtc(f) > kept_at)
+            File.Delete(l_file)
+        Next
+        Process.Start("cp", "-a -n """ & Path.Combine(bin_copy, ".") & """ """ & l_bin & """").WaitForExit()
+        For Each l_entry As String In Directory.GetFileSystemEntries(l_bin, "*", SearchOption.AllDirectories).Except(bin_entries).Concat(temp_dirs)
+            If Directory.Exists(l_entry) Then
+                Directory.Delete(l_entry, True)
+            ElseIf File.Exists(l_entry) Then
+                File.Delete(l_entry)
+            End If
+        Next
+    End Sub
 End Class
 
 ''' <summary>
