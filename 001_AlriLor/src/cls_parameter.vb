@@ -106,10 +106,10 @@ Public Class cls_parameter
     ''' </summary>
     Public Sub set_main_form_position(ByVal e_form As frm_main)
         Dim l_bounds As String() = pref.get_param("window_bounds").Split(";"c)
+        ' The window opens at its designed size, or at the bounds kept (those of the window as
+        ' shown): the form's font scaling (Mono's differs from 5,13) is not applied when it loads.
+        e_form.AutoScale = False
         If l_bounds.Length = 4 Then
-            ' The bounds kept are those of the window as shown: the form's font scaling (Mono's
-            ' differs from 5,13) is not applied to them again when it loads.
-            e_form.AutoScale = False
             e_form.Bounds = New Rectangle(CInt(l_bounds(0)), CInt(l_bounds(1)), CInt(l_bounds(2)), CInt(l_bounds(3)))
         End If
         If CBool(pref.get_param("is_fullscreen")) Then set_fullscreen_window(e_form)

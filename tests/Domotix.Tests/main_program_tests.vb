@@ -168,6 +168,29 @@ Public Class main_program_tests
     End Sub
 
     <Fact>
+    Public Sub first_start_window_opens_at_its_designed_size()
+        Dim l_param As cls_parameter = CType(cls_binder.h_modules.get_item_by_name("parameter").objet, cls_parameter)
+        Dim l_pref As DomotixTools.cls_pref = CType(test_env.field(l_param, "pref"), DomotixTools.cls_pref)
+        Dim l_bounds As String = l_pref.get_param("window_bounds")
+        ' No bounds kept yet, as on the first start; main places the window before it loads.
+        l_pref.set_param("window_bounds", "")
+        Try
+            Assert.Equal(New Drawing.Size(1092, 786), cls_navigator.main_form.Invoke(Function()
+                                                                                          Dim l_form As New frm_main
+                                                                                          RemoveHandler cls_navigator.evt_current_screen_has_changed, AddressOf l_form.handler_current_screen_has_changed
+                                                                                          l_param.set_main_form_position(l_form)
+                                                                                          l_form.Show()
+                                                                                          l_form.stop_draw()
+                                                                                          Dim l_size As Drawing.Size = l_form.ClientSize
+                                                                                          l_form.Dispose()
+                                                                                          Return l_size
+                                                                                      End Function))
+        Finally
+            l_pref.set_param("window_bounds", l_bounds)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub mce_remote_is_chosen_hooked_and_started_again_as_the_next_start_does()
         Try
             cls_binder.execute("parameter.select_remote", "mce", Nothing)
