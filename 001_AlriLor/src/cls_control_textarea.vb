@@ -28,10 +28,10 @@ Public Class cls_control_textarea
         Dim l_format As New StringFormat()
         l_format.FormatFlags = StringFormatFlags.LineLimit
 
-        ' This is the area height divided by the height of one line, rounded by CInt. For example,
-        ' 200 / 18 = 11.1 gives 11. displayed_item_count must already exist from
-        ' declare_properties.
-        displayed_item_count.value = CInt((e_area.Height / e_g.MeasureString("A", font).Height))
+        ' This is the area height divided by the height of one line, rounded down (the whole lines
+        ' that fit). For example, 200 / 18 = 11.1 gives 11, and 37.9 gives 37. displayed_item_count
+        ' must already exist from declare_properties.
+        displayed_item_count.value = CInt(Math.Floor(e_area.Height / e_g.MeasureString("A", font).Height))
         ' Assigning g goes through the property setter, which wraps the text again with this
         ' Graphics. create_t_ligne exits while g is Nothing, so no wrapping happens before the
         ' first draw.
@@ -210,10 +210,10 @@ Public Class cls_control_textarea
             If always_show_end AndAlso Not is_scrolled Then
                 ' Until the user scrolls from there (a new text goes back to the end).
                 ' Starts far enough down to show the last lines. With 30 lines and 11 visible, it
-                ' starts at 30 - 11 - 2 = 17. The backing field is written directly, so
+                ' starts at 30 - 11 = 19. The backing field is written directly, so
                 ' current_line is not updated and the setter does not run again.
                 ' displayed_item_count comes from the draw under way.
-                _first_displayed_line_index = t_ligne.Count - displayed_item_count.value - 2
+                _first_displayed_line_index = t_ligne.Count - displayed_item_count.value
                 If _first_displayed_line_index < 0 Then _first_displayed_line_index = 0
             End If
 

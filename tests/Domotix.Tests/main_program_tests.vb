@@ -223,18 +223,21 @@ Public Class main_program_tests
     Public Sub system_log_shows_its_last_lines_and_scrolls()
         cls_binder.execute("navigator.show_screen", "system", Nothing)
         Dim l_log As cls_control_textarea = CType(cls_navigator.current_screen.controls.get_control_by_name("log"), cls_control_textarea)
-        cls_log.log(cls_log.enum_log_criticity.info, "system log end")
-        Dim l_shown As Func(Of String) = Function() CStr(test_env.field(l_log, "displayed_text"))
-        ' From the lines that fill the area to the last one.
-        Assert.True(test_env.wait_for(Function() l_shown().Contains("info : system log end" & vbCrLf)))
-        Dim l_end As String = l_shown()
-        Assert.InRange(l_end.Split(New Char() {vbLf(0)}).Length, 2, l_log.displayed_item_count.value + 3)
+        cls_navigator.main_form.Invoke(Sub() cls_log.log(cls_log.enum_log_criticity.info, "system log end"))
+        ' The lines the area shows: as many as fit, from the first one displayed.
+        Dim l_shown As Func(Of String()) = Function() CStr(test_env.field(l_log, "displayed_text")).Split(New String() {vbCrLf}, StringSplitOptions.None).Take(l_log.displayed_item_count.value).Select(Function(e_line) e_line.Trim).ToArray
+        ' The log's newest line is shown.
+        Assert.True(test_env.wait_for(Function() l_shown().Contains(l_log.text.TrimEnd.Split(vbLf(0)).Last.Trim)))
 
-        cls_navigator.main_form.Invoke(Sub() cls_navigator.execute_screen_function("screen.system.log.scroll_up", "", ""))
-        ' One line more at the top, shown once drawn again.
-        Assert.True(test_env.wait_for(Function() l_shown().EndsWith(l_end) AndAlso l_shown() <> l_end))
-        cls_navigator.main_form.Invoke(Sub() cls_navigator.execute_screen_function("screen.system.log.scroll_down", "", ""))
-        Assert.True(test_env.wait_for(Function() l_shown() = l_end))
+        ' Haut brings the line above the top one into view, Bas takes it out again (tried again when a
+        ' new log line has taken the view back to the end meanwhile).
+        Dim l_scrolls As Func(Of String, Integer, Integer, Boolean) = Function(e_function, e_from, e_to)
+                                                                           Dim l_line As String = l_shown().ElementAtOrDefault(e_from)
+                                                                           cls_navigator.main_form.Invoke(Sub() cls_navigator.execute_screen_function("screen.system.log." & e_function, "", ""))
+                                                                           Return test_env.wait_for(Function() l_line <> "" AndAlso l_shown().ElementAtOrDefault(e_to) = l_line, 5)
+                                                                       End Function
+        Assert.True(Enumerable.Range(0, 5).Any(Function(e_try) l_scrolls("scroll_up", 0, 1)))
+        Assert.True(Enumerable.Range(0, 5).Any(Function(e_try) l_scrolls("scroll_down", 1, 0)))
         cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
     End Sub
 
