@@ -184,12 +184,15 @@ Public Class core_tests
             l_remote.init()
             Assert.True(l_remote.IsHooked(13))
             Assert.False(l_remote.IsHooked(65))
+            ' The Menu key's shortcut, Ctrl then M, as Mono delivers them.
+            l_remote.IsHooked(Keys.ControlKey)
+            Assert.True(l_remote.IsHooked(Keys.M))
             l_remote.finish()
         Finally
             ZalviVo.cls_control.remove_action_received_handler("test")
         End Try
 
-        Assert.Equal(New String() {"remote_btn_ok"}, l_actions.ToArray)
+        Assert.Equal(New String() {"remote_btn_ok", "remote_btn_menu"}, l_actions.ToArray)
     End Sub
 
     <Fact>
