@@ -120,9 +120,11 @@ Public Class main_program_tests
 
     <Fact>
     Public Sub main_window_full_screen_reload_and_osd()
-        cls_binder.execute("window.toggle_fullscreen", "", Nothing)
+        ' On the program's thread, as the skin's button runs it: resized and painted from the test's
+        ' thread, the window sometimes stopped painting for the rest of the run.
+        cls_navigator.main_form.Invoke(Sub() cls_binder.execute("window.toggle_fullscreen", "", Nothing))
         Assert.True(cls_navigator.main_form.is_fullscreen)
-        cls_binder.execute("window.toggle_fullscreen", "", Nothing)
+        cls_navigator.main_form.Invoke(Sub() cls_binder.execute("window.toggle_fullscreen", "", Nothing))
         Assert.False(cls_navigator.main_form.is_fullscreen)
 
         Dim l_control As AlriLor.cls_control = cls_navigator.current_screen.controls.active_control
