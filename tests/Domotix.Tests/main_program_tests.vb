@@ -155,19 +155,26 @@ Public Class main_program_tests
         cls_binder.execute("parameter.toggle_high_priority", "", Nothing)
 
         ' The next start's window, placed as main does before it loads, keeps the size kept.
-        Assert.Equal(New Drawing.Size(800, 600), cls_navigator.main_form.Invoke(Function()
-                                                                                     Dim l_form As New frm_main
-                                                                                     RemoveHandler cls_navigator.evt_current_screen_has_changed, AddressOf l_form.handler_current_screen_has_changed
-                                                                                     l_param.set_main_form_position(l_form)
-                                                                                     l_form.Show()
-                                                                                     l_form.stop_draw()
-                                                                                     Dim l_size As Drawing.Size = l_form.Size
-                                                                                     l_form.Dispose()
-                                                                                     Return l_size
-                                                                                 End Function))
+        Assert.Equal(New Drawing.Size(800, 600), next_start_window(l_param)(0))
         ' The window is given back its place, which the last test keeps for the next start.
         cls_navigator.main_form.Invoke(Sub() cls_navigator.main_form.Bounds = l_bounds)
     End Sub
+
+    ''' <summary>
+    ''' The next start's window, placed as main does before it loads: its size, then its client size.
+    ''' </summary>
+    Private Shared Function next_start_window(ByVal e_param As cls_parameter) As Drawing.Size()
+        Return CType(cls_navigator.main_form.Invoke(Function()
+                                                        Dim l_form As New frm_main
+                                                        RemoveHandler cls_navigator.evt_current_screen_has_changed, AddressOf l_form.handler_current_screen_has_changed
+                                                        e_param.set_main_form_position(l_form)
+                                                        l_form.Show()
+                                                        l_form.stop_draw()
+                                                        Dim l_sizes As Drawing.Size() = {l_form.Size, l_form.ClientSize}
+                                                        l_form.Dispose()
+                                                        Return l_sizes
+                                                    End Function), Drawing.Size())
+    End Function
 
     <Fact>
     Public Sub first_start_window_opens_at_its_designed_size()
@@ -177,16 +184,7 @@ Public Class main_program_tests
         ' No bounds kept yet, as on the first start; main places the window before it loads.
         l_pref.set_param("window_bounds", "")
         Try
-            Assert.Equal(New Drawing.Size(1092, 786), cls_navigator.main_form.Invoke(Function()
-                                                                                          Dim l_form As New frm_main
-                                                                                          RemoveHandler cls_navigator.evt_current_screen_has_changed, AddressOf l_form.handler_current_screen_has_changed
-                                                                                          l_param.set_main_form_position(l_form)
-                                                                                          l_form.Show()
-                                                                                          l_form.stop_draw()
-                                                                                          Dim l_size As Drawing.Size = l_form.ClientSize
-                                                                                          l_form.Dispose()
-                                                                                          Return l_size
-                                                                                      End Function))
+            Assert.Equal(New Drawing.Size(1092, 786), next_start_window(l_param)(1))
         Finally
             l_pref.set_param("window_bounds", l_bounds)
         End Try
