@@ -23,7 +23,7 @@ namespace Dvb
 
 			channelDat = _channelDat;
 
-			using( var filestream = new FileStream( channelDat, FileMode.Open ) )
+			using( var filestream = new FileStream( channelDat, FileMode.Open, FileAccess.Read, FileShare.ReadWrite ) )
 			{
 				Encoding dec = null;
 
@@ -96,7 +96,7 @@ namespace Dvb
 							for(;;)
 							{
 								data = reader.ReadBytes(1 * w);
-								if(dec.GetString(data) == "\0") 
+								if(data.Length < w || dec.GetString(data) == "\0") 
 								{
 									break;
 								}
