@@ -641,6 +641,9 @@ namespace ValreRia
             System.DateTime dm_DateTemps;
 
             //permet d'avancer le temps de lecture de 30 sec dans le film
+            if(Microsoft.VisualBasic.Information.IsNothing(this.dvdCtrl))
+                return;
+
             dm_DateTemps=new System.DateTime(1,1,1,(int) this.currnTime.bHours,(int) this.currnTime.bMinutes,(int) this.currnTime.bSeconds);
 
             dm_DateTemps=dm_DateTemps.AddSeconds(30);
@@ -657,12 +660,16 @@ namespace ValreRia
         public void next_chapter()
         {
             //permet d'avancer au chapitre suivant du dvd
+            if(Microsoft.VisualBasic.Information.IsNothing(this.dvdCtrl))
+                return;
             this.dvdCtrl.PlayNextChapter(DShowNET.Dvd.DvdCmdFlags.SendEvt, this.cmdOption);
         }
 
         public void previous_chapter()
         {
             //permet de retourner au chapitre précédent du dvd
+            if(Microsoft.VisualBasic.Information.IsNothing(this.dvdCtrl))
+                return;
             this.dvdCtrl.PlayPrevChapter(DShowNET.Dvd.DvdCmdFlags.SendEvt, this.cmdOption);
         }
 
@@ -681,7 +688,7 @@ namespace ValreRia
                 this.dvdInfo.GetNumberOfChapters(T, out L);
 
                 if(L==0)
-                    return checked((short) T);
+                    return checked((short) (T - 1));
 
                 checked{T+=1;}
             }
