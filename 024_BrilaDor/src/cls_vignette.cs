@@ -52,6 +52,7 @@ namespace BrilaDor
 			}
 			// Every preview is forced to 110 x 80 pixels. The source's aspect ratio is not kept.
 			Image thumb = img.GetThumbnailImage(110, 80, null, IntPtr.Zero);
+			img.Dispose();
 			fs.Close();
 			
 			// Deleting any existing row first keeps at most one preview per path, so get_thumb
@@ -71,6 +72,7 @@ namespace BrilaDor
 
 			cmd.Parameters.Clear();
 			cmd.Parameters.AddWithValue("pict_path", e_img_path);
+			thumb.Dispose();
 			// The parameter size is the exact JPEG byte count, so the whole image goes into the
 			// binary column.
 			cmd.Parameters.Add(new OleDbParameter("pict_thumb", OleDbType.VarBinary, img_bytes.Length, System.Data.ParameterDirection.Input, false, 0, 0, null, System.Data.DataRowVersion.Current, img_bytes));
