@@ -185,10 +185,11 @@ namespace DomotixAutoShutdown
 			bool result = cls_binder.dialog_manager.show_yes_no("Souhaitez vous activer la planification ?");
 
 			// Enabling with no countdown asks for one first. If that dialog is cancelled, the plan
-			// is still enabled with zero minutes and fires on the next tick.
+			// stays disabled.
 			if (result && this.remaining_minutes.value == 0)
 			{
 				set_remaining_minutes(null, null);
+				result = this.remaining_minutes.value > 0;
 			}
 
 			this.is_enabled.value = result;

@@ -112,6 +112,12 @@ Public Class autoshutdown_tests
         Assert.True(tick(Function() power_requests() <> ""))
         Assert.Equal("SetSuspendState hibernate=0" & vbLf, power_requests)
         Assert.False(misc_env.prop("autoshutdown", "is_enabled"))
+
+        ' Enabled with no countdown and the minutes dialog cancelled, the plan stays off.
+        dialog.answers.Enqueue(True)
+        dialog.answers.Enqueue(-1)
+        cls_binder.execute("autoshutdown.toggle_enable", "", Nothing)
+        Assert.False(misc_env.prop("autoshutdown", "is_enabled"))
     End Sub
 
     <Fact>
