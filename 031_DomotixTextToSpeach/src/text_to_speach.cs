@@ -99,9 +99,9 @@ namespace DomotixTextToSpeach
             {
                 try
                 {
-                    // Pause halts output and dropping the reference forces t_speak to rebuild the
-                    // voice with current preferences on the next call.
-                    oVoice.Pause();
+                    // Purging halts output and releases any blocked speak call, and dropping the
+                    // reference forces t_speak to rebuild the voice with current preferences on the next call.
+                    oVoice.Speak("", SpeechLib.SpeechVoiceSpeakFlags.SVSFPurgeBeforeSpeak | SpeechLib.SpeechVoiceSpeakFlags.SVSFlagsAsync);
                     oVoice = null;
                 }
                 catch (Exception exception1)
@@ -237,28 +237,30 @@ namespace DomotixTextToSpeach
         {
             // The voice object is built once and reused; voice, volume and speed prefs are read
             // only here, so changes to them take effect once stop or a new choice clears oVoice.
-            if (oVoice is null)
+            SpeechLib.SpVoice currentVoice = oVoice;
+            if (currentVoice is null)
             {
-                oVoice = new SpeechLib.SpVoiceClass();
+                currentVoice = new SpeechLib.SpVoiceClass();
 
                 // A saved index beyond the installed voices, for example 3 when only two exist,
                 // falls back to the first voice instead of failing on Item.
-                if (Conversions.ToInteger(pref.get_param("voice_index")) < oVoice.GetVoices("", "").Count)
+                if (Conversions.ToInteger(pref.get_param("voice_index")) < currentVoice.GetVoices("", "").Count)
                 {
-                    oVoice.Voice = oVoice.GetVoices("", "").Item(Conversions.ToInteger(pref.get_param("voice_index")));
+                    currentVoice.Voice = currentVoice.GetVoices("", "").Item(Conversions.ToInteger(pref.get_param("voice_index")));
                 }
                 else
                 {
-                    oVoice.Voice = oVoice.GetVoices("", "").Item(0);
+                    currentVoice.Voice = currentVoice.GetVoices("", "").Item(0);
                 }
 
-                oVoice.Volume = Conversions.ToInteger(pref.get_param("volume"));
-                oVoice.Priority = SpeechLib.SpeechVoicePriority.SVPAlert;
-                oVoice.Rate = Conversions.ToInteger(pref.get_param("speed"));
+                currentVoice.Volume = Conversions.ToInteger(pref.get_param("volume"));
+                currentVoice.Priority = SpeechLib.SpeechVoicePriority.SVPAlert;
+                currentVoice.Rate = Conversions.ToInteger(pref.get_param("speed"));
+                oVoice = currentVoice;
             }
             // SVSFPurgeBeforeSpeak discards any queued or current utterance first, so a new speak
             // call replaces what is being read rather than queuing behind it.
-            oVoice.Speak(text, SpeechLib.SpeechVoiceSpeakFlags.SVSFPurgeBeforeSpeak);
+            currentVoice.Speak(text, SpeechLib.SpeechVoiceSpeakFlags.SVSFPurgeBeforeSpeak);
         }
 
         // Méthode pour charger les paramètres

@@ -1,7 +1,7 @@
 ' Stand-in for the Windows speech COM library (SAPI 5 through its SpeechLib interop): the members
 ' text_to_speach calls. The voices are espeak-ng's, and espeak-ng makes the speech. There is no
 ' sound card here, so the sound "played" is written, at the pace it would be heard, into
-' speech_output.wav beside this library; a paused voice stops there.
+' speech_output.wav beside this library; a purged voice stops there.
 Public Enum SpeechVoicePriority
     SVPNormal = 0
     SVPAlert = 1
@@ -9,6 +9,7 @@ End Enum
 
 Public Enum SpeechVoiceSpeakFlags
     SVSFDefault = 0
+    SVSFlagsAsync = 1
     SVSFPurgeBeforeSpeak = 2
 End Enum
 
@@ -42,8 +43,6 @@ Public Class SpVoice
 
     Private Shared output_lock As New Object
     Private Shared last_utterance As Integer
-    Private paused As Boolean
-    Private synthesis As Process
 
     ''' <summary>
     ''' espeak-ng's voices, the one of the current language first as Windows lists its default voice.
@@ -65,18 +64,19 @@ Public Class SpVoice
     End Function
 
     ''' <summary>
-    ''' Speaks and returns once heard, or paused. Any speech under way is dropped first, as with
-    ''' SVSFPurgeBeforeSpeak. Rate -10..10 is a third to three times espeak-ng's 175 words a minute.
+    ''' Speaks and returns once heard, or dropped. Any speech under way is dropped first, as with
+    ''' SVSFPurgeBeforeSpeak; empty text only drops it. Rate -10..10 is a third to three times
+    ''' espeak-ng's 175 words a minute.
     ''' </summary>
     Public Function Speak(ByVal Text As String, Optional ByVal Flags As SpeechVoiceSpeakFlags = SpeechVoiceSpeakFlags.SVSFDefault) As Integer
         Dim l_utterance As Integer = Threading.Interlocked.Increment(last_utterance)
+        If Text = "" Then Return 0
         Dim l_text As String = Path.GetTempFileName
         Dim l_wave As String = l_text & ".wav"
-        paused = False
         File.WriteAllText(l_text, Text)
         Dim l_voice As String = If(IsNothing(Voice), "", "-v " & Voice.id & " ")
-        synthesis = run_espeak(l_voice & "-s " & CInt(175 * Math.Pow(3, Rate / 10)) & " -a " & Volume & " -w """ & l_wave & """ -f """ & l_text & """")
-        synthesis.WaitForExit()
+        Dim l_synthesis As Process = run_espeak(l_voice & "-s " & CInt(175 * Math.Pow(3, Rate / 10)) & " -a " & Volume & " -w """ & l_wave & """ -f """ & l_text & """")
+        l_synthesis.WaitForExit()
         File.Delete(l_text)
         If Not File.Exists(l_wave) Then Return 1
         Dim l_sound() As Byte = File.ReadAllBytes(l_wave)
@@ -86,7 +86,7 @@ Public Class SpVoice
                 Dim l_per_tenth As Integer = BitConverter.ToInt32(l_sound, 28) \ 10
                 Dim l_position As Integer = 44
                 l_out.Write(l_sound, 0, 44)
-                While l_position < l_sound.Length AndAlso Not paused AndAlso l_utterance = last_utterance
+                While l_position < l_sound.Length AndAlso l_utterance = last_utterance
                     Dim l_count As Integer = Math.Min(l_per_tenth, l_sound.Length - l_position)
                     l_out.Write(l_sound, l_position, l_count)
                     l_position += l_count
@@ -100,14 +100,6 @@ Public Class SpVoice
         End SyncLock
         Return 0
     End Function
-
-    Public Sub Pause()
-        paused = True
-        Try
-            If Not synthesis.HasExited Then synthesis.Kill()
-        Catch ex As Exception
-        End Try
-    End Sub
 
     Private Shared Function run_espeak(ByVal e_arguments As String) As Process
         Return Process.Start(New ProcessStartInfo("espeak-ng", e_arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .CreateNoWindow = True})
