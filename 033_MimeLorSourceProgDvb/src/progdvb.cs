@@ -139,6 +139,8 @@ namespace MimeLorSourceProgDvb
         {
             if (!progdvb_is_open)
                 start_ProgDVB();
+            if (!progdvb_is_open)
+                return;
 
             // The /CH switch is passed to a second launch of the viewer executable; the call waits
             // for that launch to end, with no timeout.
