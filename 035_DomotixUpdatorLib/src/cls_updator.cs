@@ -281,7 +281,7 @@ namespace DomotixUpdatorLib
                     }
 
                     string l_url = this.update_url + l_update_file.path;
-                    l_url = l_url.Replace("\\", "/").Replace("//", "/");
+                    l_url = this.update_url + l_update_file.path.Replace("\\", "/").Replace("//", "/");
                     
                     ds_update.tbl_updateRow l_row = (ds_update.tbl_updateRow)ds_files_to_update.tbl_update.NewRow();
                     l_row.path = l_path;
@@ -417,11 +417,15 @@ namespace DomotixUpdatorLib
             int l_downloaded = 0;
             foreach(ds_update.tbl_updateRow l_row in l_files_to_update.tbl_update.Rows)
             {
+                string l_old = l_row.path + ".old";
+                bool l_saved = false;
 
                 try
                 {
                     if (System.IO.File.Exists(l_row.path))
                     {
+                        System.IO.File.Copy(l_row.path, l_old, true);
+                        l_saved = true;
                         System.IO.File.Delete(l_row.path);
                         if (evt_logEvent != null)
                         {
@@ -464,6 +468,20 @@ namespace DomotixUpdatorLib
                     if (evt_logEvent != null)
                     {
                         evt_logEvent("Impossible de télécharger le fichier" + l_row.url + "\r\nvers\r\n" + l_row.path);
+                    }
+                    if (l_saved)
+                    {
+                        try
+                        {
+                            System.IO.File.Copy(l_old, l_row.path, true);
+                        }
+                        catch (Exception e)
+                        {
+                            if (evt_logEvent != null)
+                            {
+                                evt_logEvent("Impossible de restaurer " + l_row.path + ": " + e.Message);
+                            }
+                        }
                     }
                 }
                 else
