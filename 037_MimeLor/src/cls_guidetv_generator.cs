@@ -84,6 +84,8 @@ namespace MimeLor
             insert_command.Connection = conn;
 
             conn.Open();
+            try
+            {
 
             Hashtable ids_list = new Hashtable();
 
@@ -104,8 +106,6 @@ namespace MimeLor
             }
             catch (Exception)
             {
-                // The connection is closed only on this path and at the end. An exception anywhere
-                // else leaves it open.
                 conn.Close();
                 return false;
             }
@@ -119,10 +119,10 @@ namespace MimeLor
                     string chan_name = node_tv.ChildNodes[0].InnerText;
                     string chan_id = node_tv.Attributes["id"].InnerText;
                     System.Diagnostics.Debug.WriteLine(chan_name);
-                    // This assumes the channel's second child has at least one attribute that
-                    // holds the logo address. If the second child is missing, the indexing throws
-                    // and stops the whole load.
-                    Image img = cls_http.get_picture(node_tv.ChildNodes[1].Attributes[0].Value);
+                    // The logo address is taken from the first attribute of the channel's icon
+                    // child, when there is one.
+                    XmlNode node_icon = node_tv["icon"];
+                    Image img = (node_icon != null && node_icon.Attributes.Count > 0) ? cls_http.get_picture(node_icon.Attributes[0].Value) : null;
                     if (img != null)
                     {
                         MemoryStream mem_stream = new MemoryStream();
@@ -307,6 +307,11 @@ namespace MimeLor
             }
             conn.Close();
             return true;
+            }
+            finally
+            {
+                conn.Close();
+            }
         }
 
         private DateTime date_from_string(string e_txt)
