@@ -181,6 +181,7 @@ Public Class cls_tcp_message : Implements Runtime.Serialization.ISerializable, S
                             ' stretched to 100x100.
                             my_bitmap = my_bitmap.GetThumbnailImage(100, 100, Nothing, i)
                             my_bitmap.Save(memory_stream, Drawing.Imaging.ImageFormat.Jpeg)
+                            my_bitmap.Dispose()
                             bytes = memory_stream.ToArray
                         Catch ex As Exception
 

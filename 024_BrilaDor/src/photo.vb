@@ -243,6 +243,7 @@ Public Class photo
         Dim d_high As Double = b_empised.Height / b_empised.Width
         ' The previews rotate clones of one small thumbnail instead of the full image.
         Dim b_normal As Image = b_empised.GetThumbnailImage(250, 250 * d_high, Nothing, New IntPtr)
+        b_empised.Dispose()
         Dim b_90 As Image, b_180 As Image, b_270 As Image
         Dim data As New cls_listview_data()
         data.add_info("list_item_text", "Normal")

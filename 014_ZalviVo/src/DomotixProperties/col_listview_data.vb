@@ -263,6 +263,7 @@ Public Class col_listview_data
                                     ' Bitmaps are written as 100x100 JPEG thumbnails in base64.
                                     obj_bitmap = CType(obj_bitmap.GetThumbnailImage(100, 100, Nothing, IntPtr.Zero), Bitmap)
                                     obj_bitmap.Save(obj_stream, ImageFormat.Jpeg)
+                                    obj_bitmap.Dispose()
                                     image_bytes = obj_stream.ToArray()
                                 Catch ex_image As Exception
                                 End Try
