@@ -280,8 +280,7 @@ namespace DomotixUpdatorLib
                         continue;
                     }
 
-                    string l_url = this.update_url + l_update_file.path;
-                    l_url = this.update_url + l_update_file.path.Replace("\\", "/").Replace("//", "/");
+                    string l_url = this.update_url + l_update_file.path.Replace("\\", "/").Replace("//", "/");
                     
                     ds_update.tbl_updateRow l_row = (ds_update.tbl_updateRow)ds_files_to_update.tbl_update.NewRow();
                     l_row.path = l_path;

@@ -106,7 +106,6 @@ namespace MimeLor
             }
             catch (Exception)
             {
-                conn.Close();
                 return false;
             }
 
@@ -305,7 +304,6 @@ namespace MimeLor
                     System.Threading.Thread.Sleep(100);
                 }
             }
-            conn.Close();
             return true;
             }
             finally
