@@ -279,7 +279,7 @@ Public Class cls_disk_explorer
                     ' Left(path, 2) passes "X:" without the backslash. For a remote name such as
                     ' "\\nas\music", splitting on "\" gives "", "", "nas", "music", so the label
                     ' becomes "music sur nas". Any failure falls back to the drive letter.
-                    cls_api.WNetGetConnection(Left(path, 2), text, 512)
+                    cls_api.WNetGetConnection(Left(path, 2), text, Len(text))
                     t_part = CType(text, String).Split("\"c)
                     lecteur.text = Trim(t_part(t_part.Length - 1).Replace(vbNullChar, "")) + " sur " + t_part(2)
                 Catch ex As Exception
