@@ -62,6 +62,7 @@ Public Class cls_socket
                                     x_s.Close()
                                 Case Else
                                     Dim b As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                                    b.Binder = New cls_msg_binder
                                     Dim b_s As New IO.MemoryStream(full_msg)
                                     cur_msg = b.Deserialize(b_s)
                                     b_s.Close()

@@ -180,7 +180,7 @@ Public Class communication_module
             Select Case e_msg.msg_type
                 Case enum_tcp_msg_type.execute_function
                     If IsNothing(e_msg.param2) Then e_msg.param2 = ""
-                    If Not IsNothing(e_msg.param1) Then
+                    If Not IsNothing(e_msg.param1) AndAlso mode.value = "server" Then
                         cls_binder.execute(e_msg.param1.ToString, e_msg.param2.ToString, Nothing)
                     End If
                 Case enum_tcp_msg_type.bind_to_property

@@ -113,9 +113,26 @@ Public Class communication_tests
     <Theory, InlineData(0), InlineData(1)>
     Public Sub server_execute_runs_a_method_on_the_server(ByVal e_format As Integer)
         link(e_format)
+        If e_format = 0 Then
+            ' A binary message holding a type that messages are not made of is dropped; the next runs.
+            Dim l_animations As Boolean = AlriLor.cls_parameter.enable_animations.value
+            communication_module.instance.obj_communication.send_msg(New DrariNor.cls_tcp_message With {.to = "127.0.0.1", .msg_type = DrariNor.enum_tcp_msg_type.execute_function, .param1 = "navigator.show_screen", .param2 = New Text.StringBuilder("system")})
+            cls_binder.execute("communication_module.server_execute", "parameter.toggle_animations", Nothing)
+            Assert.True(test_env.wait_for(Function() AlriLor.cls_parameter.enable_animations.value <> l_animations))
+            Assert.NotEqual("system", AlriLor.cls_navigator.current_screen.name)
+            cls_binder.execute("parameter.toggle_animations", "", Nothing)
+        End If
         cls_binder.execute("communication_module.server_execute", "navigator.show_screen|system", Nothing)
         Assert.True(test_env.wait_for(Function() AlriLor.cls_navigator.current_screen.name = "system"))
         cls_binder.execute("navigator.show_previous_screen", "", Nothing)
+
+        ' Only a server runs what it is sent: the client runs nothing of the server's, then shows its goodbye.
+        Dim l_enabled As Boolean = AlriLor.cls_parameter.enable_animations.value
+        For Each l_type As DrariNor.enum_tcp_msg_type In {DrariNor.enum_tcp_msg_type.execute_function, DrariNor.enum_tcp_msg_type.goodbye}
+            server.obj_communication.send_msg(New DrariNor.cls_tcp_message With {.from = "serveur", .to = "127.0.0.1", .msg_type = l_type, .param1 = "parameter.toggle_animations"})
+        Next
+        Assert.True(test_env.wait_for(Function() dialog.has_call("alert:Déconnexion du serveur serveur")))
+        Assert.Equal(l_enabled, AlriLor.cls_parameter.enable_animations.value)
     End Sub
 
     <Theory, InlineData(0), InlineData(1)>
