@@ -163,6 +163,7 @@ Namespace LansaVan
             cls_keyboard_remote.hook_external_application(mpc_handle)
 
             obj_mpc = New MpcInfoWrapper
+            mpc_is_open = True
 
             Return True
         End Function
@@ -205,6 +206,7 @@ Namespace LansaVan
 
             Try
                 obj_mpc = Nothing
+                mpc_is_open = False
               
                 cls_api.SendMessage(mpc_handle, &H10, 0, 0)
               
