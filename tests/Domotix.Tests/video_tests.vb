@@ -109,7 +109,7 @@ Public Class video_tests
             Assert.Contains(l_long, listed("progress\progress_partial\"))
 
             run("resume_movie", l_long)
-            Assert.True(media_env.wait_for(Function() CInt(prop("progress")) >= 40))
+            Assert.True(media_env.wait_for(Function() CBool(prop("is_playing")) And CInt(prop("progress")) >= 40))
             l_events.Clear()
             run("play_file", l_short)
             Assert.True(media_env.wait_for(Function() l_events.Contains("video_end")))
