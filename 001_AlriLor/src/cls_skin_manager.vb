@@ -125,12 +125,13 @@ Public Class cls_skin_manager
         For Each l_internet_skin As ws_skin.cls_skin In l_list
             Dim l_existing_skin = skins.get_item_by_name(l_internet_skin.name)
             ' For a known skin, only an older local version is marked for update. The shared flag
-            ' is raised only for the skin in use.
+            ' is raised only for the skin in use; before the start has chosen one, set_current_skin
+            ' raises it from the mark.
             If IsNothing(l_existing_skin) = False Then
                 If l_existing_skin.version < l_internet_skin.version Then
                     l_existing_skin.newer_version_available = True
                     l_existing_skin.zip_url = l_internet_skin.zip_url
-                    If l_existing_skin.name = current_skin.name Then
+                    If Not IsNothing(current_skin) AndAlso l_existing_skin.name = current_skin.name Then
                         new_skin_version_available.value = True
                     End If
                 End If

@@ -26,6 +26,20 @@ Public Class main_web_tests
         Dim l_skins As cls_skin_manager = CType(cls_binder.h_modules.get_item_by_name("skins").objet, cls_skin_manager)
         Assert.True(test_env.wait_for(Function() Not IsNothing(l_skins.skins.get_item_by_name("dark"))))
         Dim l_dark As cls_skin = l_skins.skins.get_item_by_name("dark")
+        ' A local skin older than the catalogue's, met before the start has chosen the skin, is
+        ' marked for update.
+        Dim l_current As cls_skin = cls_skin_manager.current_skin
+        Dim l_version As String = l_dark.version
+        l_dark.version = "0.9"
+        l_dark.newer_version_available = False
+        cls_skin_manager.current_skin = Nothing
+        Try
+            l_skins.load_skins_from_internet()
+        Finally
+            cls_skin_manager.current_skin = l_current
+            l_dark.version = l_version
+        End Try
+        Assert.True(l_dark.newer_version_available)
         Dim l_folder As String = Path.Combine(Application.StartupPath, "skin/dark")
         If Directory.Exists(l_folder) Then Directory.Delete(l_folder, True)
 
