@@ -84,9 +84,10 @@ Public Class cls_transition
 
     Public Sub next_step()
         ' Elapsed share of duration. For example, 250 ms into a 1000 ms transition gives 25. It is
-        ' clamped to 100 so the last frame lands on the end values.
+        ' clamped to 100 so the last frame lands on the end values. A zero duration stepped in the
+        ' tick it started in gives NaN (0 / 0), which is taken as 100 too.
         Dim l_purcent = (Environment.TickCount - time_start) / duration * 100
-        If l_purcent > 100 Then
+        If l_purcent > 100 Or Double.IsNaN(l_purcent) Then
             l_purcent = 100
         End If
         If IsNothing(control) = False Then

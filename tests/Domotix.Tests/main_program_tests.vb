@@ -258,6 +258,16 @@ Public Class main_program_tests
         Assert.Equal(350, DomotixTools.cls_calc.compute("(mywidth - 100) / 2", 600, 800))
         Assert.Equal(585, DomotixTools.cls_calc.compute("myheight-(10+5)", 600, 800))
         Assert.Throws(Of FormatException)(Function() DomotixTools.cls_calc.compute("mywidth+", 600, 800))
+
+        ' A transition of no duration, stepped in the tick it starts in, lands on its end at once.
+        Dim l_transition As New cls_transition(cls_navigator.get_screen_by_name("home_menu")) With {.control_name = "parameters", .duration = 0}
+        cls_navigator.main_form.Invoke(Sub()
+                                           For l_try As Integer = 1 To 5
+                                               l_transition.start()
+                                               l_transition.next_step()
+                                           Next
+                                       End Sub)
+        Assert.False(l_transition.enabled)
     End Sub
 
 End Class
