@@ -66,8 +66,9 @@ Public Class cls_control_image
             If use_transition Then
                 Dim image_1 As Bitmap
                 Dim image_2 As Bitmap
-                ' Both frames are scaled to the size actually drawn. Normal mode gives the full
-                ' area, and zoom mode gives the fitted size.
+                ' Both frames are scaled to the size actually drawn. Normal and stretch modes give
+                ' the full area, and zoom mode gives the fitted size. Scaled_zoom mode keeps the
+                ' picture's own size, so that draw crops each frame as it crops the picture.
                 Dim region As Point = Me.get_drawn_image_size(New Rectangle(0, 0, Me.size.Width, Me.size.Height))
 
 
@@ -165,9 +166,9 @@ Public Class cls_control_image
 
         Select Case image_size
             Case cls_enumeration.enum_img_size.scaled_zoom
-
+                re = New Point(image.Width, image.Height)
             Case cls_enumeration.enum_img_size.stretch
-
+                re = New Point(e_area.Width, e_area.Height)
 
             Case cls_enumeration.enum_img_size.normal
                 re.X = e_area.Width

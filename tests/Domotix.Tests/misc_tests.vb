@@ -385,6 +385,26 @@ Public Class photo_tests
         End Using
         Assert.True(test_env.wait_for(Function() picture_height() = 40))
         Assert.Equal("close_wait", misc_env.dialog.calls.Last)
+
+        ' Shown through a transition in mode stretch or scaled_zoom, the next picture takes the
+        ' place of the one on screen.
+        cls_binder.execute("navigator.show_screen", "photo_view", Nothing)
+        Dim l_screen As AlriLor.cls_screen = AlriLor.cls_navigator.get_screen_by_name("photo_view")
+        Dim l_picture As AlriLor.cls_control_image = l_screen.controls.get_control_by_name("picture")
+        Try
+            For Each l_mode As String In New String() {"stretch", "scaled_zoom"}
+                Dim l_node As New Xml.XmlDocument
+                l_node.LoadXml("<image mode='" & l_mode & "' transition='fade'/>")
+                AlriLor.cls_navigator.main_form.Invoke(Sub()
+                                                           l_picture.init_from_node(l_node.DocumentElement, "")
+                                                           l_picture.image = New Drawing.Bitmap(40, 20)
+                                                           l_picture.image = New Drawing.Bitmap(20, 40)
+                                                       End Sub)
+            Next
+        Finally
+            cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
+            AlriLor.cls_navigator.main_form.Invoke(Sub() l_screen.recreate_from_xml())
+        End Try
     End Sub
 
     <Fact>
