@@ -43,6 +43,7 @@ Public Class cls_screen
 
     Private tim As System.Threading.Timer
     Private timerDelegate As System.Threading.TimerCallback = AddressOf tim_Tick
+    Private tick_lock As New Object
 
 
     Private event_timer As cls_screen_event
@@ -294,10 +295,12 @@ Public Class cls_screen
     ''' Runs off the UI thread; Invoke marshals each event to the main form and blocks until it
     ''' returns. on_idle_time needs a function to have run at least once (last_function_time &gt;
     ''' 0). More than param tenths must also have passed both since that function and since the last
-    ''' idle event. For example, param "50" means more than 5000 ms.
+    ''' idle event. For example, param "50" means more than 5000 ms. A poll that comes while an
+    ''' earlier one still waits for the UI thread returns at once, so a slow handler is not queued
+    ''' again.
     ''' </summary>
     Private Sub tim_Tick(ByVal [state] As Object)
-
+        If Not System.Threading.Monitor.TryEnter(tick_lock) Then Exit Sub
         Try
             If Not IsNothing(event_idle_time) AndAlso CLng(cls_navigator.last_function_time.value) > 0 AndAlso ((Environment.TickCount - CLng(cls_navigator.last_function_time.value)) / 100) > CInt(event_idle_time.param) AndAlso ((Environment.TickCount - last_time_for_idle_time) / 100) > CInt(event_idle_time.param) Then
                 handler_execute_screen_event = New dlg_execute_screen_event(AddressOf cls_navigator.execute_screen_event)
@@ -326,6 +329,8 @@ Public Class cls_screen
         Catch ex As Exception
             ' A non-numeric param or a failed Invoke is logged, and the next tick tries again.
             ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.error, "Erreur dans le timer pour la gestion de l'idle time sur les écrans " & ex.Message)
+        Finally
+            System.Threading.Monitor.Exit(tick_lock)
         End Try
     End Sub
 

@@ -67,6 +67,31 @@ Public Class main_program_tests
         cls_navigator.last_function_time.value = "0"
         cls_binder.h_modules.get_item_by_name("binder_module").objet.raise_event("dmtx_start", "")
         Assert.NotEqual("0", cls_navigator.last_function_time.value)
+
+        ' A screen's timer event (each second) whose handler outlasts the 100 ms poll runs again a
+        ' second after it ends, not at once for each poll that waited for it.
+        If Not cls_binder.h_modules.does_module_exist("test_module") Then cls_binder.discover_modules(Application.StartupPath & "\test_plugins")
+        Dim l_doc As New Xml.XmlDocument
+        l_doc.LoadXml("<function value='test_module.add' param='1'/>")
+        Dim l_timer As New cls_screen_event With {.name = "timer", .param = "10"}
+        l_timer.functions.add(cls_function.create_from_node(l_doc.DocumentElement, ""))
+        Dim l_runs As New List(Of Integer)
+        Dim l_slow As cls_binder.evt_event_raisedEventHandler = Sub(e_event, e_param)
+                                                                   If e_event.[module] <> "test_module" Then Exit Sub
+                                                                   l_runs.Add(Environment.TickCount)
+                                                                   Threading.Thread.Sleep(500)
+                                                               End Sub
+        cls_navigator.get_screen_by_name("parameters").events.add(l_timer)
+        AddHandler cls_binder.evt_event_raised, l_slow
+        Try
+            cls_binder.execute("navigator.show_screen", "parameters", Nothing)
+            Assert.True(test_env.wait_for(Function() l_runs.Count >= 2))
+        Finally
+            cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
+            RemoveHandler cls_binder.evt_event_raised, l_slow
+            CType(cls_navigator.get_screen_by_name("parameters").events, IList).Remove(l_timer)
+        End Try
+        Assert.True(l_runs(1) - l_runs(0) >= 1000, "timer runs " & (l_runs(1) - l_runs(0)) & " ms apart")
     End Sub
 
     <Fact>
