@@ -193,7 +193,7 @@ Public Class cls_dialog_keyboard
 
                 ' Removes the character the previous tap of this key produced, so repeated taps
                 ' replace one letter instead of appending. This assumes the text still ends with
-                ' that character.
+                ' that character, which is why delete ends the cycle.
                 value.value = value.value.Substring(0, value.value.Length - 1)
                 value.value &= t_keys.Item(e_param).ToString(last_button_pos)
             Else
@@ -231,6 +231,7 @@ Public Class cls_dialog_keyboard
         Else
             value.value = ""
         End If
+        last_button = ""
     End Sub
 
 

@@ -101,6 +101,9 @@ Public Class main_program_tests
         Assert.Equal(2, answer(Function() l_dialog.show_choice("?", New ArrayList({"a", "b", "c"})), "dialog_choice", calls("dialog_choice.validate|2")))
         Assert.Equal(57, answer(Function() l_dialog.show_numeric("?", 0, 100, 5, "%", 1), "dialog_numeric", calls("dialog_numeric.add_number|7", "dialog_numeric.add_number|8", "navigator.execute_param|navigator.select_control_by_name@delete|navigator.current_control_validate", "dialog_numeric.validate|")))
         Assert.Equal("ab", answer(Function() l_dialog.show_keyboard("?", "a"), "dialog_keyboard", calls("dialog_keyboard.add_char|b", "dialog_keyboard.validate|")))
+        ' A key pressed again at once after its letter was deleted starts a new letter.
+        Assert.Equal("a", answer(Function() l_dialog.show_keyboard("?", ""), "dialog_keyboard", calls("dialog_keyboard.do_number|2", "dialog_keyboard.delete|", "dialog_keyboard.do_number|2", "dialog_keyboard.validate|")))
+        Assert.Equal("xd", answer(Function() l_dialog.show_keyboard("?", "x"), "dialog_keyboard", calls("dialog_keyboard.do_number|3", "dialog_keyboard.delete|", "dialog_keyboard.do_number|3", "dialog_keyboard.validate|")))
         Assert.Equal(Now.Date.AddDays(1), answer(Function() l_dialog.show_date("?", Now), "dialog_date", calls("dialog_date.validate|101")))
         Assert.Equal(New Date(1, 1, 1, 7, 5, 0), answer(Function() l_dialog.show_hour("?", Now), "dialog_hour", calls("navigator.execute_param|screen.dialog_hour.hour.select_index@7|screen.dialog_hour.minute.select_index@5|dialog_hour.validate")))
         Assert.Equal(New Object() {"a"}, answer(Function() l_dialog.show_selector("?", New ArrayList({"a", "b"})), "dialog_selector", calls("dialog_selector.toggle_selected_item|", "dialog_selector.validate|")).ToArray)
