@@ -49,9 +49,10 @@ Public Class cls_control_button
         If stretch_image Then
             tmp_rect = New Rectangle(e_area.X, e_area.Y, e_area.Width, e_area.Height)
         Else
-            ' Without stretching, both states are drawn at img_selected's size, so img_hover must
-            ' be set.
-            tmp_rect = New Rectangle(e_area.X, e_area.Y, Me.img_selected.Width, img_selected.Height)
+            ' Without stretching, both states are drawn at img_selected's size, or at img's when the
+            ' skin sets no img_hover.
+            Dim l_img As Image = If(Me.img_selected, Me.img)
+            If Not IsNothing(l_img) Then tmp_rect = New Rectangle(e_area.X, e_area.Y, l_img.Width, l_img.Height)
         End If
 
         If has_focus Then

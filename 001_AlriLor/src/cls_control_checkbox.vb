@@ -69,7 +69,8 @@ Public Class cls_control_checkbox
         If stretch_image Then
             tmp_rect = New Rectangle(e_area.X, e_area.Y, e_area.Width, e_area.Height)
         Else
-            tmp_rect = New Rectangle(e_area.X, e_area.Y, Me.img_selected.Width, img_selected.Height)
+            Dim l_img As System.Drawing.Image = If(Me.img_selected, Me.img)
+            If Not IsNothing(l_img) Then tmp_rect = New Rectangle(e_area.X, e_area.Y, l_img.Width, l_img.Height)
         End If
 
         If has_focus Then

@@ -296,6 +296,24 @@ Public Class main_program_tests
                                            Next
                                        End Sub)
         Assert.False(l_transition.enabled)
+        ' Skin controls read from their nodes and drawn.
+        Dim l_red As New Drawing.Bitmap(20, 10)
+        Drawing.Graphics.FromImage(l_red).Clear(Drawing.Color.Red)
+        Dim l_bitmap As New Drawing.Bitmap(200, 100)
+        Dim l_g As Drawing.Graphics = Drawing.Graphics.FromImage(l_bitmap)
+        ' With neither img_hover nor stretching, the image is drawn at its own size.
+        l_doc.LoadXml("<c text='x' stretch_image='0' ch_top='0' ch_left='0' ch_width='5' ch_height='5'/>")
+        For Each l_button As cls_control_button In New cls_control_button() {New cls_control_button("s", "b", Nothing), New cls_control_checkbox("s", "c", Nothing)}
+            l_button.init_from_node(l_doc.DocumentElement, "/skin")
+            l_button.font = New Drawing.Font("arial", 10)
+            l_button.img = l_red
+            If TypeOf l_button Is cls_control_checkbox Then CType(l_button, cls_control_checkbox).img_unchecked = l_red
+            l_button.on_resize()
+            l_g.Clear(Drawing.Color.White)
+            l_button.draw(l_g, New Drawing.Rectangle(0, 0, 100, 40))
+            Assert.Equal(Drawing.Color.Red.ToArgb, l_bitmap.GetPixel(19, 9).ToArgb)
+            Assert.Equal(Drawing.Color.White.ToArgb, l_bitmap.GetPixel(25, 15).ToArgb)
+        Next
     End Sub
 
 End Class
