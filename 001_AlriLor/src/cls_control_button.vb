@@ -101,8 +101,8 @@ Public Class cls_control_button
         ' On overflow, trailing characters are dropped one at a time until the rest plus "..."
         ' fits. The first pass compares the full text without "...". Text that cannot fit at all
         ' ends as "..." alone.
-        If size.Width + x_txt > e_area.X - icon_width + e_area.Width Then
-            While (size.Width > e_area.Width - icon_width - (x_txt - e_area.X)) And val_txt.Length > 0
+        If size.Width + x_txt > e_area.X + e_area.Width Then
+            While (size.Width > e_area.Width - (x_txt - e_area.X)) And val_txt.Length > 0
                 val_txt = val_txt.Substring(0, val_txt.Length - 1)
                 size = e_g.MeasureString(val_txt & "...", Me.font)
             End While

@@ -314,6 +314,22 @@ Public Class main_program_tests
             Assert.Equal(Drawing.Color.Red.ToArgb, l_bitmap.GetPixel(19, 9).ToArgb)
             Assert.Equal(Drawing.Color.White.ToArgb, l_bitmap.GetPixel(25, 15).ToArgb)
         Next
+
+        ' A left-aligned text that fits beside the logo is drawn whole after it.
+        Dim l_logo_button As New cls_control_button("s", "l", Nothing)
+        l_doc.LoadXml("<c text='Domotix' text_align='left'/>")
+        l_logo_button.init_from_node(l_doc.DocumentElement, "/skin")
+        l_logo_button.font = New Drawing.Font("arial", 10)
+        l_logo_button.img_logo = l_red
+        Dim l_size As Drawing.SizeF = l_g.MeasureString("Domotix", l_logo_button.font)
+        l_g.Clear(Drawing.Color.White)
+        l_logo_button.draw(l_g, New Drawing.Rectangle(0, 0, CInt(l_size.Width) + 45, 40))
+        Dim l_expected As New Drawing.Bitmap(200, 100)
+        Dim l_expected_g As Drawing.Graphics = Drawing.Graphics.FromImage(l_expected)
+        l_expected_g.Clear(Drawing.Color.White)
+        l_expected_g.DrawImage(l_red, New Drawing.Rectangle(5, 5, 30, 30))
+        l_expected_g.DrawString("Domotix", l_logo_button.font, New Drawing.SolidBrush(Drawing.Color.Black), 35, CInt((40 - l_size.Height) / 2))
+        Assert.True(Enumerable.Range(0, 200 * 100).All(Function(e_i) l_bitmap.GetPixel(e_i Mod 200, e_i \ 200) = l_expected.GetPixel(e_i Mod 200, e_i \ 200)))
     End Sub
 
 End Class
