@@ -161,7 +161,7 @@ Public Class cls_control_scrollbar : Inherits cls_control
 
         '---------- Dessin du back
 
-        e_g.DrawImage(Me.img_back, e_area)
+        If Not IsNothing(Me.img_back) Then e_g.DrawImage(Me.img_back, e_area)
 
         '---------- Calcul de la position du curseur
 

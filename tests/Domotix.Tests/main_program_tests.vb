@@ -330,6 +330,16 @@ Public Class main_program_tests
         l_expected_g.DrawImage(l_red, New Drawing.Rectangle(5, 5, 30, 30))
         l_expected_g.DrawString("Domotix", l_logo_button.font, New Drawing.SolidBrush(Drawing.Color.Black), 35, CInt((40 - l_size.Height) / 2))
         Assert.True(Enumerable.Range(0, 200 * 100).All(Function(e_i) l_bitmap.GetPixel(e_i Mod 200, e_i \ 200) = l_expected.GetPixel(e_i Mod 200, e_i \ 200)))
+
+        ' A scrollbar without back_img still places its cursor.
+        l_doc.LoadXml("<c><position_source value='{p}'/><count_source value='{c}'/><displayed_item_count_source value='{d}'/></c>")
+        Dim l_scrollbar As New cls_control_scrollbar("s", "sb", Nothing)
+        l_scrollbar.init_from_node(l_doc.DocumentElement, "/skin")
+        l_scrollbar.h_sources.item("p").value = 0
+        l_scrollbar.h_sources.item("c").value = 10
+        l_scrollbar.h_sources.item("d").value = 3
+        l_scrollbar.draw(l_g, New Drawing.Rectangle(0, 0, 10, 100))
+        Assert.Equal(30, CInt(test_env.field(l_scrollbar, "curseur_height")))
     End Sub
 
 End Class
