@@ -371,10 +371,11 @@ Public Class cls_control_text : Inherits cls_control
             tmp = tmp.Replace(vbNewLine, " ").Replace(vbCr, " ").Replace(vbLf, " ")
         End If
 
-        ' Any resulting change restarts scrolling from offset 0 through the text setter.
-        Me.text = tmp
+        ' Translated first, so only a change of the shown text restarts scrolling from offset 0
+        ' through the text setter.
+        tmp = translate(tmp)
 
-        Me.text = translate(Me.text)
+        Me.text = tmp
     End Sub
 
     Public Overrides Sub on_deplacement() : End Sub

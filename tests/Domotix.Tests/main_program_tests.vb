@@ -340,6 +340,16 @@ Public Class main_program_tests
         l_scrollbar.h_sources.item("d").value = 3
         l_scrollbar.draw(l_g, New Drawing.Rectangle(0, 0, 10, 100))
         Assert.Equal(30, CInt(test_env.field(l_scrollbar, "curseur_height")))
+
+        ' A bound text that translation changes keeps its scroll offset while its source stays the same.
+        l_doc.LoadXml("<c><domotix_source value='{v}'/></c>")
+        Dim l_text As New cls_control_text("s", "t", Nothing)
+        l_text.init_from_node(l_doc.DocumentElement, "/skin")
+        l_text.update_my_information("v", "#Domotix#")
+        Dim l_offset As Reflection.FieldInfo = GetType(cls_control_text).GetField("offset", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        l_offset.SetValue(l_text, 40)
+        l_text.update_my_information("v", "#Domotix#")
+        Assert.Equal(40, CInt(l_offset.GetValue(l_text)))
     End Sub
 
 End Class
