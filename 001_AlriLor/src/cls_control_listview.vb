@@ -246,10 +246,10 @@ Public Class cls_control_listview
             ' positions. activated_index then follows the selection, so the activated item travels
             ' with the cursor.
             If allow_item_deplacement = True Then
-                If data.activated_index > -1 Then
+                If displayed_data.activated_index > -1 Then
 
                     Dim temp As cls_listview_data
-                    temp = data.item(data.selected_index)
+                    temp = displayed_data.item(displayed_data.selected_index)
                     displayed_data.item(displayed_data.selected_index) = displayed_data.item(displayed_data.activated_index)
                     displayed_data.item(displayed_data.activated_index) = temp
                     displayed_data.item(displayed_data.selected_index).index = displayed_data.selected_index

@@ -108,6 +108,16 @@ Public Class main_program_tests
         Assert.Equal(New Date(1, 1, 1, 7, 5, 0), answer(Function() l_dialog.show_hour("?", Now), "dialog_hour", calls("navigator.execute_param|screen.dialog_hour.hour.select_index@7|screen.dialog_hour.minute.select_index@5|dialog_hour.validate")))
         Assert.Equal(New Object() {"a"}, answer(Function() l_dialog.show_selector("?", New ArrayList({"a", "b"})), "dialog_selector", calls("dialog_selector.toggle_selected_item|", "dialog_selector.validate|")).ToArray)
         Assert.Equal(New Object() {"x", "y"}, answer(Function() l_dialog.show_sorter("?", New ArrayList({"x", "y"})), "dialog_sorter", calls("dialog_sorter.validate|")).ToArray)
+        ' x activated, the list shown again from a copy of its items, then the selection moved down:
+        ' x and y change places in the list shown.
+        Dim l_sorted As String = Nothing
+        answer(Function() l_dialog.show_sorter("?", New ArrayList({"x", "y", "z"})), "dialog_sorter",
+               Sub()
+                   calls("dialog_sorter.activate|0", "navigator.execute_param|screen.dialog_sorter.list.clear_filter|screen.dialog_sorter.list.select_next").Invoke()
+                   l_sorted = String.Join(",", CType(test_env.field(cls_navigator.current_dialog.controls.get_control_by_name("list"), "displayed_data"), ZalviVo.DomotixProperties.col_listview_data).Cast(Of ZalviVo.DomotixProperties.cls_listview_data).Select(Function(d) d.t_info("list_item_text")))
+                   calls("dialog_sorter.validate|").Invoke()
+               End Sub)
+        Assert.Equal("y,x,z", l_sorted)
         Assert.Equal("/tmp", answer(Function() l_dialog.show_directory_selector("?"), "dialog_directory_selector", calls("dialog_directory_selector.validate|/tmp")))
         Assert.Equal("", answer(Function() l_dialog.show_file_selector("?"), "dialog_file_selector", calls("dialog_file_selector.cancel|")))
         Assert.Equal("/tmp/a.png", answer(Function() l_dialog.show_image_selector("?"), "dialog_image_selector", calls("dialog_image_selector.validate|/tmp/a.png")))
