@@ -268,7 +268,7 @@ Public Class cls_control_program_grid : Inherits cls_control
                 End If
 
                 ' if prog_start < hour_start
-                If tmp_prog_start < hour_start Then
+                If tmp_prog_start < hour_start AndAlso tmp_prog_stop <= hour_start.AddHours(hour_count) Then
                     tmp_minutes_start = DateDiff(DateInterval.Minute, tmp_prog_start, hour_start)
                     tmp_prog_width = tmp_prog_width - CInt((tmp_minutes_start * hour_width) / 60)
                 End If

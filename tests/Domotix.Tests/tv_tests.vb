@@ -213,6 +213,16 @@ Public Class tv_tests
         ' The grid's hours end exactly when the programme does.
         AlriLor.cls_navigator.main_form.Invoke(Sub() l_grid.GetType.GetProperty("hour_start", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(l_grid, CDate(l_night("list_item_stop")).AddHours(-l_hours)))
         Assert.Contains(l_night, CType(test_env.field(l_grid, "displayed_programs_list"), col_listview_data).Cast(Of cls_listview_data).Select(Function(l) l.t_info))
+        ' From an hour after it starts, a longer one runs past the grid's last hour: its block fills the grid's width.
+        Dim l_long As Hashtable = CType(prop("list_programs"), col_listview_data).Cast(Of cls_listview_data).Select(Function(l) l.t_info).First(Function(p) CDate(p("list_item_stop")) > CDate(p("list_item_start")).AddHours(l_hours + 1))
+        Dim l_width As Integer = CInt(AlriLor.cls_navigator.main_form.Invoke(Function()
+                                                                                l_grid.GetType.GetProperty("hour_start", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(l_grid, CDate(l_long("list_item_start")).AddHours(1))
+                                                                                Using l_bitmap As New Drawing.Bitmap(l_grid.size.Width, l_grid.size.Height), l_g As Drawing.Graphics = Drawing.Graphics.FromImage(l_bitmap)
+                                                                                    l_grid.draw(l_g, New Drawing.Rectangle(Drawing.Point.Empty, l_grid.size))
+                                                                                End Using
+                                                                                Return CType(test_env.field(l_grid, "t_areas"), Hashtable).Cast(Of DictionaryEntry).Single(Function(a) CType(a.Key, cls_listview_data).t_info Is l_long).Value.Width
+                                                                            End Function))
+        Assert.Equal(l_grid.size.Width - CInt(test_env.field(l_grid, "channel_width")) - 10, l_width)
         cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
     End Sub
 
