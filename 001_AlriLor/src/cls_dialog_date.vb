@@ -75,7 +75,7 @@ Public Class cls_dialog_date
             If value.value >= Now.AddDays(-k_nb_date) And value.value < Now.AddDays(k_nb_date) Then
                 ' The inverse of validate: a value 3 days ahead gives index 103. Values outside
                 ' the window leave the selection unchanged.
-                list_date.value.selected_index = CInt(k_nb_date + DateDiff(DateInterval.Day, Now, value.value))
+                list_date.value.selected_index = CInt(k_nb_date + DateDiff(DateInterval.Day, Now.Date, value.value.Date))
             End If
         End If
     End Sub

@@ -105,6 +105,11 @@ Public Class main_program_tests
         Assert.Equal("a", answer(Function() l_dialog.show_keyboard("?", ""), "dialog_keyboard", calls("dialog_keyboard.do_number|2", "dialog_keyboard.delete|", "dialog_keyboard.do_number|2", "dialog_keyboard.validate|")))
         Assert.Equal("xd", answer(Function() l_dialog.show_keyboard("?", "x"), "dialog_keyboard", calls("dialog_keyboard.do_number|3", "dialog_keyboard.delete|", "dialog_keyboard.do_number|3", "dialog_keyboard.validate|")))
         Assert.Equal(Now.Date.AddDays(1), answer(Function() l_dialog.show_date("?", Now), "dialog_date", calls("dialog_date.validate|101")))
+        ' A default date three days ahead, at midnight, is the list's entry 103, as validate reads it.
+        Dim l_date As cls_dialog_date = CType(cls_binder.h_modules.get_item_by_name("dialog_date").objet, cls_dialog_date)
+        l_date.value.value = Now.Date.AddDays(3)
+        l_date.update_selected_index_from_value()
+        Assert.Equal(103, l_date.list_date.value.selected_index)
         Assert.Equal(New Date(1, 1, 1, 7, 5, 0), answer(Function() l_dialog.show_hour("?", Now), "dialog_hour", calls("navigator.execute_param|screen.dialog_hour.hour.select_index@7|screen.dialog_hour.minute.select_index@5|dialog_hour.validate")))
         Assert.Equal(New Object() {"a"}, answer(Function() l_dialog.show_selector("?", New ArrayList({"a", "b"})), "dialog_selector", calls("dialog_selector.toggle_selected_item|", "dialog_selector.validate|")).ToArray)
         Assert.Equal(New Object() {"x", "y"}, answer(Function() l_dialog.show_sorter("?", New ArrayList({"x", "y"})), "dialog_sorter", calls("dialog_sorter.validate|")).ToArray)
