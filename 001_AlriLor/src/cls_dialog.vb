@@ -308,7 +308,7 @@ Implements i_dialog, IDisposable
             Application.DoEvents()
         Loop
         cls_navigator.close_dialog(Nothing, Nothing)
-        ' Only Hour and Minute are meaningful. The date part is 1 January of year 1.
+        ' Only Hour and Minute are meaningful. The date part is today, or Date.MinValue after cancel.
         Return hour.value.value
     End Function
 

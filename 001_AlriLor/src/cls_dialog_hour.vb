@@ -41,15 +41,14 @@ Public Class cls_dialog_hour
 
     Public Sub validate(ByVal e_param As Object, ByVal e_param2 As Object)
         'Memorisation de la valeur de retour
-        value.value = New Date(1, 1, 1, list_hour.value.selected_index(), list_minute.value.selected_index(), 0)
-        ' For example, hour index 7 and minute index 5 give 07:05 on 1 January of year 1. Only the
-        ' time part carries meaning.
+        value.value = Today.AddHours(list_hour.value.selected_index()).AddMinutes(list_minute.value.selected_index())
+        ' For example, hour index 7 and minute index 5 give 07:05 today. Only the time part carries
+        ' meaning; the date keeps 00:00 apart from a cancel.
         has_finish = True
     End Sub
 
     Public Sub cancel(ByVal e_param As Object, ByVal e_param2 As Object)
-        ' Nothing is the default Date, midnight on 1 January of year 1, so its Hour and Minute
-        ' match a 00:00 choice.
+        ' Nothing is the default Date (Date.MinValue), which callers take as a cancel.
         value.value = Nothing
         has_finish = True
     End Sub

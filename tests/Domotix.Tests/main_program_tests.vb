@@ -110,7 +110,10 @@ Public Class main_program_tests
         l_date.value.value = Now.Date.AddDays(3)
         l_date.update_selected_index_from_value()
         Assert.Equal(103, l_date.list_date.value.selected_index)
-        Assert.Equal(New Date(1, 1, 1, 7, 5, 0), answer(Function() l_dialog.show_hour("?", Now), "dialog_hour", calls("navigator.execute_param|screen.dialog_hour.hour.select_index@7|screen.dialog_hour.minute.select_index@5|dialog_hour.validate")))
+        Assert.Equal(Now.Date.AddHours(7).AddMinutes(5), answer(Function() l_dialog.show_hour("?", Now), "dialog_hour", calls("navigator.execute_param|screen.dialog_hour.hour.select_index@7|screen.dialog_hour.minute.select_index@5|dialog_hour.validate")))
+        ' 00:00 chosen is told apart from a cancel, which gives Date.MinValue.
+        Assert.Equal(Now.Date, answer(Function() l_dialog.show_hour("?", Now), "dialog_hour", calls("navigator.execute_param|screen.dialog_hour.hour.select_index@0|screen.dialog_hour.minute.select_index@0|dialog_hour.validate")))
+        Assert.Equal(Date.MinValue, answer(Function() l_dialog.show_hour("?", Now), "dialog_hour", calls("dialog_hour.cancel|")))
         Assert.Equal(New Object() {"a"}, answer(Function() l_dialog.show_selector("?", New ArrayList({"a", "b"})), "dialog_selector", calls("dialog_selector.toggle_selected_item|", "dialog_selector.validate|")).ToArray)
         Assert.Equal(New Object() {"x", "y"}, answer(Function() l_dialog.show_sorter("?", New ArrayList({"x", "y"})), "dialog_sorter", calls("dialog_sorter.validate|")).ToArray)
         ' x activated, the list shown again from a copy of its items, then the selection moved down:
