@@ -371,11 +371,9 @@ Public Class cls_control_text : Inherits cls_control
             tmp = tmp.Replace(vbNewLine, " ").Replace(vbCr, " ").Replace(vbLf, " ")
         End If
 
-        ' Translated first, so only a change of the shown text restarts scrolling from offset 0
-        ' through the text setter.
-        tmp = translate(tmp)
-
-        Me.text = tmp
+        ' Translated before it is set, so only a change of the shown text restarts scrolling from
+        ' offset 0 through the text setter.
+        Me.text = translate(tmp)
     End Sub
 
     Public Overrides Sub on_deplacement() : End Sub
