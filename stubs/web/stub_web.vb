@@ -136,7 +136,7 @@ Public Class cls_response
 
     Public Sub write(ByVal e_stream As Stream)
         Dim l_head As String = "HTTP/1.1 " & status & " " & If(status = 200, "OK", "Error") & vbCrLf & _
-            "Content-Type: " & content_type & vbCrLf & "Content-Length: " & body.Length & vbCrLf & "Connection: close" & vbCrLf
+            "Content-Type: " & content_type & vbCrLf & "Content-Length: " & body.Length & vbCrLf & "Connection: close" & vbCrLf & "Proxy-Connection: close" & vbCrLf
         For Each l_header As KeyValuePair(Of String, String) In headers
             l_head &= l_header.Key & ": " & l_header.Value & vbCrLf
         Next
