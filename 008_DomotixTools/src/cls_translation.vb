@@ -2,7 +2,7 @@ Imports System.Xml
 Imports System.IO
 
 ''' <summary>
-''' Looks up strings in XML files registered under a key. Results are cached by "filekey.code".
+''' Looks up strings in XML files registered under a key. Results are cached by "filekey.code.language".
 ''' </summary>
 Public Class cls_translation
     Enum enum_languages
@@ -39,7 +39,7 @@ Public Class cls_translation
         Dim node As XmlNode
         Dim i As Integer
 
-        key_code = e_file_key & "." & e_code
+        key_code = e_file_key & "." & e_code & "." & language.ToString
 
         If cache.ContainsKey(key_code) = True Then
             s = cache.Item(key_code).ToString

@@ -91,11 +91,17 @@ Public Class core_tests
     <Fact>
     Public Sub translation_is_read_from_its_file_with_parameters()
         Dim l_file As String = Path.Combine(test_env.new_temp_dir, "translation_t.xml")
-        File.WriteAllText(l_file, "<translations><translation code='loading'><language lang='francais' value='Chargement de {0}'/></translation></translations>")
+        File.WriteAllText(l_file, "<translations><translation code='loading'><language lang='francais' value='Chargement de {0}'/><language lang='english' value='Loading {0}'/></translation></translations>")
         cls_translation.register_file("test_tr", l_file)
 
         Assert.Equal("Chargement de meteo", cls_translation.get_translation("test_tr", "loading", "meteo"))
         Assert.Equal("missing_code", cls_translation.get_translation("test_tr", "missing_code"))
+        cls_translation.set_language("english")
+        Try
+            Assert.Equal("Loading meteo", cls_translation.get_translation("test_tr", "loading", "meteo"))
+        Finally
+            cls_translation.set_language("francais")
+        End Try
     End Sub
 
     <Fact>
