@@ -23,30 +23,35 @@ Public Class frm_update
 
         Dim proc As System.Diagnostics.Process
         Dim list As System.Diagnostics.Process()
+        Dim l_kill_failed As Boolean = False
 
         list = System.Diagnostics.Process.GetProcessesByName("AlriLor")
 
-        ' Queries again after each pass and only leaves once no Domotix process remains.
-        Do Until list.Length <= 0
+        ' Queries again after each pass and only leaves once no Domotix process remains, or after a
+        ' pass where one could not be ended.
+        Do Until list.Length <= 0 Or l_kill_failed
             For Each proc In list
                 Try
                     proc.CloseMainWindow()
                     ' Kill follows without waiting, so the process ends even if it ignores the
                     ' close request.
                     proc.Kill()
+                    proc.WaitForExit()
                 Catch ex As Exception
                     tw.WriteLine(Date.Now & " - Impossible de killer le process domotix : " & ex.Message)
+                    l_kill_failed = True
                 End Try
             Next
             list = System.Diagnostics.Process.GetProcessesByName("AlriLor")
         Loop
 
-        tw.WriteLine(Date.Now & " - Domotix a bien été tué :)")
+        If Not l_kill_failed Then tw.WriteLine(Date.Now & " - Domotix a bien été tué :)")
         Application.DoEvents()
 
         tw.WriteLine(Date.Now & " - début de la copie")
 
-        ' Copying starts only after the loop above, so no Domotix process holds the files open.
+        ' Copying starts only after the loop above, so no Domotix process it could end holds the files
+        ' open.
         CopyDirectory(dir_source, dir_target)
         tw.WriteLine(Date.Now & " - fin de la copie")
 
