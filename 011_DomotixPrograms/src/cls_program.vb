@@ -67,7 +67,7 @@ Public Class cls_program
             Exit Sub
         End If
 
-        cls_binder.execute("navigator.hide_domotix", Nothing, Nothing)
+        If hide_domotix Then cls_binder.execute("navigator.hide_domotix", Nothing, Nothing)
 
         Dim path_dir As String = System.IO.Path.GetDirectoryName(path)
 
@@ -269,6 +269,7 @@ error_no_shortcut:
 
         node_info = doc_xml_rom.CreateElement("hide_domotix")
         node_info.InnerText = "1"
+        hide_domotix = True
         doc_xml_rom.DocumentElement.AppendChild(node_info)
 
         node_info = doc_xml_rom.CreateElement("window_name")
