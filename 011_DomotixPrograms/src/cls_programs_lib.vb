@@ -161,6 +161,9 @@ Public Class cls_programs_lib
     End Property
 
     Public Function create_program(ByVal e_name As String) As cls_program
+        ' The file is named after the program: an existing file is kept, and the program of this
+        ' name, if any, is returned.
+        If System.IO.File.Exists(programs_directory & e_name & ".xml") Then Return t_programs(e_name)
         Dim r_new As New cls_program
         r_new.name = e_name
         r_new.category = cls_translation.get_translation("programs", "Miscellaneous")
@@ -173,7 +176,6 @@ Public Class cls_programs_lib
 
         r_new.fill_shortcut_list()
 
-        ' A program of the same name is replaced, as its file was.
         t_programs(r_new.name) = r_new
 
         Return r_new

@@ -74,6 +74,8 @@ Public Class apps_programs_tests
         dialog.answers.Enqueue("Horloge")
         cls_binder.execute("programs.create_new_program", Nothing, Nothing)
         Assert.Equal(New String() {"Horloge"}, catalogue("Tous les programmes").ToArray)
+        l_xml.Load(Application.StartupPath & "/pref/programs/programs/Horloge.xml")
+        Assert.Equal("apps_clock", l_xml.SelectSingleNode("/program/window_name").InnerText)
         dialog.answers.Enqueue(True)
         cls_binder.execute("programs.delete_program", "Horloge", Nothing)
         Assert.Empty(catalogue("Tous les programmes"))
