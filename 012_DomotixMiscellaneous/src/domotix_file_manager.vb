@@ -62,6 +62,7 @@ Public Class domotix_file_manager
                 dialog_manager.show_wait(DomotixTools.cls_translation.get_translation("domotix_file_manager", "copy_in_progress"))
                 IO.File.Copy(copy_src.value, IO.Path.Combine(e_param.ToString, IO.Path.GetFileName(copy_src.value)))
             Catch ex As Exception
+                copy_cut = False
                 dialog_manager.show_info(DomotixTools.cls_translation.get_translation("domotix_file_manager", "unable_to_copy_file"))
             End Try
             dialog_manager.close_wait()
@@ -71,6 +72,7 @@ Public Class domotix_file_manager
             Try
                 DomotixTools.cls_files.CopyDirectory(copy_src.value, IO.Path.Combine(e_param.ToString(), IO.Path.GetFileName(copy_src.value.TrimEnd("\"c, "/"c))))
             Catch ex As Exception
+                copy_cut = False
                 dialog_manager.show_info(DomotixTools.cls_translation.get_translation("domotix_file_manager", "unable_to_copy_folder"))
             End Try
             dialog_manager.close_wait()

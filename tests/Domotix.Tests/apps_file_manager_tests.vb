@@ -68,6 +68,13 @@ Public Class apps_file_manager_tests
         cls_binder.execute("domotix_file_manager.delete", root & "dest/c.txt", Nothing)
         Assert.False(File.Exists(root & "dest/c.txt"))
         Assert.DoesNotContain(dialog.infos, Function(l_msg) l_msg.StartsWith("Impossible"))
+
+        cls_binder.execute("domotix_file_manager.copy", root & "src/a.txt", Nothing)
+        cls_binder.execute("domotix_file_manager.paste", root & "dest/", Nothing)
+        dialog.yes_no.Enqueue(True)
+        cls_binder.execute("domotix_file_manager.cut", root & "src/a.txt", Nothing)
+        cls_binder.execute("domotix_file_manager.paste", root & "dest/", Nothing)
+        Assert.True(File.Exists(root & "src/a.txt"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
