@@ -13,17 +13,19 @@ Public Class cls_calendar_data
     Public xml_path As String
     Public Sub New(ByVal e_xml_path As String)
         Me.xml_path = e_xml_path
+        Dim l_read As Boolean = True
         'si le fichier xml contien les données de config... on les charge
         If File.Exists(e_xml_path) Then
             Try
                 Me.ReadXml(xml_path)
             Catch ex As Exception
+                l_read = False
                 cls_log.log(cls_log.enum_log_criticity.error, "Impossible de lire le fichier données de claendrier: " & ex.Message)
             End Try
         End If
-        ' This runs whether or not the file existed or could be read, so a missing file is created
-        ' here and the file on disk always matches what is in memory after construction.
-        save()
+        ' A missing file is created here; a file that could not be read is left as it is, so its
+        ' appointments are not overwritten by what little was read.
+        If l_read Then save()
         'remplit le tableau des catégories
         fill_category_list()
     End Sub

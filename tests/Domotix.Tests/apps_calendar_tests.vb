@@ -110,6 +110,16 @@ Public Class apps_calendar_tests
         Assert.Equal(0, rdv_count(l_day))
         Assert.Equal(0, CInt(day_row(l_day)("list_item_rdv_count")))
         Assert.Equal(l_day.ToShortDateString, l_month.current_item.value("list_item_date"))
+
+        cls_binder.execute("domotix_calendar.add_rdv", l_day.ToShortDateString, Nothing)
+        Dim l_file As String = Path.Combine(Application.StartupPath, "pref/domotix_calendar/rdv.xml")
+        Dim l_text As String = File.ReadAllText(l_file)
+        File.WriteAllText(l_file, l_text.Substring(0, l_text.Length - 20))
+        test_env.restart("domotix_calendar")
+        cls_binder.execute("domotix_calendar.update_rdv_list", l_day.ToShortDateString, Nothing)
+        Assert.Equal(l_text.Substring(0, l_text.Length - 20), File.ReadAllText(l_file))
+        File.WriteAllText(l_file, l_text)
+        test_env.restart("domotix_calendar")
     End Sub
 
     Private Function rdv_count(ByVal e_day As Date) As Integer
