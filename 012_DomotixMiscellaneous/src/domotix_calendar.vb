@@ -103,8 +103,8 @@ Public Class domotix_calendar
         End If
 
         ' The loop below is inclusive, so the grid runs from the starting Monday through the day
-        ' 35 days later, giving 36 rows.
-        Dim l_last_date As Date = l_day.AddDays(35)
+        ' 41 days later, giving 42 rows: six whole weeks, enough for a 31-day month from a Sunday.
+        Dim l_last_date As Date = l_day.AddDays(41)
 
         lst_month.value.Clear()
 

@@ -49,12 +49,12 @@ Public Class apps_calendar_tests
         cls_binder.execute("domotix_calendar.add_rdv", l_may.AddDays(2).ToShortDateString, Nothing)
 
         Dim l_days As col_listview_data = CType(apps_env.prop("domotix_calendar", "lst_month"), cls_property_list).value
-        Assert.Equal(36, l_days.Count)
+        Assert.Equal(42, l_days.Count)
         Assert.Equal(DayOfWeek.Monday, CDate(l_days(0).t_info("list_item_date")).DayOfWeek)
         Assert.Equal("1", day_row(l_may)("list_item_is_current_month"))
         Assert.Equal("1", day_row(l_may)("list_item_is_holiday"))
         Assert.Equal("0", day_row(l_may.AddDays(1))("list_item_is_holiday"))
-        Assert.Equal("0", l_days(35).t_info("list_item_is_current_month"))
+        Assert.Equal("0", l_days(41).t_info("list_item_is_current_month"))
         Assert.True(CInt(day_row(l_may.AddDays(2))("list_item_rdv_count")) >= 1)
 
         cls_binder.execute("domotix_calendar.previous_year", Nothing, Nothing)
@@ -65,6 +65,10 @@ Public Class apps_calendar_tests
             cls_binder.execute("domotix_calendar.previous_month", Nothing, Nothing)
         End While
         Assert.Equal("1", day_row(Date.Today)("list_item_is_today"))
+        While New Date(int_value("current_year"), int_value("current_month"), 1).DayOfWeek <> DayOfWeek.Sunday OrElse Date.DaysInMonth(int_value("current_year"), int_value("current_month")) <> 31
+            cls_binder.execute("domotix_calendar.next_month", Nothing, Nothing)
+        End While
+        Assert.Equal("1", day_row(New Date(int_value("current_year"), int_value("current_month"), 31))("list_item_is_current_month"))
     End Sub
 
     <Fact>
