@@ -181,7 +181,8 @@ Public Class cls_audio_player
             Case "asx"
                 'This file is server to a remote server
                 'We need to read the link
-                Dim l_asx_content As String = cls_http.instance.get_url(e_file_path).ToLower
+                Dim l_asx_text As String = cls_http.instance.get_url(e_file_path)
+                Dim l_asx_content As String = l_asx_text.ToLower
                 If l_asx_content = "" Then 'false
                     Return False
                 End If
@@ -199,6 +200,9 @@ Public Class cls_audio_player
                     ' Takes the first entry's ref href; any missing element throws and is handled
                     ' by the Catch.
                     l_real_address = (l_xml.GetElementsByTagName("entry").Item(0)).Item("ref").Attributes("href").Value
+                    ' The tags are found in lower case, but the address keeps its own case, as the
+                    ' server reads it: it is taken back from the same place in the text received.
+                    l_real_address = l_asx_text.Substring(l_asx_text.ToLower.IndexOf(l_real_address), l_real_address.Length)
                 Catch ex As Exception
                     Beep()
                     RaiseEvent evt_playing_state_change(Me.get_play_state)
@@ -210,7 +214,8 @@ Public Class cls_audio_player
                 Me.is_radio = True
 
             Case "pls"
-                Dim l_content As String = cls_http.instance.get_url(e_file_path).ToLower
+                Dim l_text As String = cls_http.instance.get_url(e_file_path)
+                Dim l_content As String = l_text.ToLower
                 If l_content = "" Then
                     Return False
                 Else
@@ -223,7 +228,7 @@ Public Class cls_audio_player
                     ' Requires "title1=" after "file1="; a missing or reordered pair returns
                     ' False.
                     If l_url_start < l_url_to Then
-                        Dim l_url As String = l_content.Substring(l_url_start, l_url_to - l_url_start - 1)
+                        Dim l_url As String = l_text.Substring(l_url_start, l_url_to - l_url_start - 1)
                         e_stream = BassWma.BASS_WMA_StreamCreateFile(l_url, 0, 0, 0)
                     Else
                         Return False

@@ -45,6 +45,10 @@ Public Class webradio_tests
 
         cls_binder.execute("webradio.play_url", "http://streams.webradio-service.example/rock_legends.pls", Nothing)
         Assert.Equal("Highway", music_test_env.text("webradio", "current_title"))
+        cls_binder.execute("webradio.play_url", "http://streams.webradio-service.example/Alto_FM.pls", Nothing)
+        Assert.Equal("Open Window", music_test_env.text("webradio", "current_title"))
+        cls_binder.execute("webradio.play_url", "http://streams.webradio-service.example/Alto_FM.asx", Nothing)
+        Assert.Equal("Nina Vale", music_test_env.text("webradio", "current_author"))
         cls_binder.execute("webradio.stop", Nothing, Nothing)
         Assert.Equal("", music_test_env.text("webradio", "current_title"))
         Assert.True(music_test_env.flag("webradio", "is_stop"))

@@ -2,8 +2,9 @@
 ''' The web radios, built from data\webradio\stations.xml:
 ''' - the web radio service (www.webradio-service.example): the SOAP call get_logo_directory gives
 '''   the folder of the station list, webradio.xml, and of the stations' logos, radio_logo\N.jpg;
-''' - the stations' streams (streams.webradio-service.example/&lt;id&gt;, or &lt;id&gt;.pls for a
-'''   playlist): an ICY stream whose metadata names the song playing;
+''' - the stations' streams (streams.webradio-service.example/&lt;id&gt;, the path in the id's own
+'''   case as a server reads it, or &lt;id&gt;.pls or &lt;id&gt;.asx for a playlist): an ICY stream
+'''   whose metadata names the song playing;
 ''' - the station directory (www.shoutcast.com): a search page in the form the search reads, and the
 '''   playlist of each station.
 ''' </summary>
@@ -50,9 +51,13 @@ Public Class webradio
                 If l_path.EndsWith(".pls") Then
                     Dim l_station As XmlElement = find("id", Path.GetFileNameWithoutExtension(l_path))
                     If Not IsNothing(l_station) Then Return playlist(l_station)
+                ElseIf l_path.EndsWith(".asx") Then
+                    Dim l_station As XmlElement = find("id", Path.GetFileNameWithoutExtension(l_path))
+                    If Not IsNothing(l_station) Then Return New cls_response(200, "video/x-ms-asf", "<ASX version=""3.0"">" & vbLf & "<Entry><Title>" & _
+                        Security.SecurityElement.Escape(l_station.GetAttribute("name")) & "</Title><Ref href=""" & streams & l_station.GetAttribute("id") & """ /></Entry>" & vbLf & "</ASX>" & vbLf)
                 Else
                     Dim l_station As XmlElement = find("id", l_path.Trim("/"c))
-                    If Not IsNothing(l_station) Then Return stream(l_station)
+                    If Not IsNothing(l_station) AndAlso l_station.GetAttribute("id") = l_path.Trim("/"c) Then Return stream(l_station)
                 End If
             Case "www.shoutcast.com"
                 If l_path = "/directory/" Then Return directory(e_request.query("s"))
