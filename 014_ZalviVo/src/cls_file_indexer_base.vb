@@ -93,7 +93,8 @@ Public MustInherit Class cls_file_indexer_base
         nb_file_detected = 0
 
         'Début de l'analyse de tous les répertoires audio'
-        For Each root In root_folders
+        ' A copy is walked: a folder added or removed meanwhile counts from the next analyse.
+        For Each root In root_folders.ToArray
             If Directory.Exists(root) = True Then
 
                 'Recherche de la date du dernier scan pour le répertoire'

@@ -181,6 +181,30 @@ Public Class core_tests
     End Sub
 
     <Fact>
+    Public Sub file_indexer_takes_a_folder_added_during_a_scan_at_the_next_scan()
+        Dim l_first As String = test_env.new_temp_dir
+        Dim l_second As String = test_env.new_temp_dir
+        File.WriteAllText(Path.Combine(l_first, "a.mp3"), "x")
+        File.WriteAllText(Path.Combine(l_second, "b.mp3"), "x")
+        Dim l_indexer As New test_file_indexer(test_env.new_temp_dir & "/")
+        Dim l_ended As New Threading.AutoResetEvent(False)
+        AddHandler l_indexer.evt_indexation_ended_and_new_items_found, Sub() l_ended.Set()
+
+        Using l_dialog As New test_dialog
+            l_dialog.install()
+            l_indexer.add_root_folder(l_first)
+            ' The second folder is added while the first one is being scanned.
+            l_indexer.on_file_found = Sub() l_indexer.add_root_folder(l_second)
+            l_indexer.analyse()
+            Assert.True(l_ended.WaitOne(60000))
+            l_indexer.analyse()
+            Assert.True(l_ended.WaitOne(60000))
+        End Using
+
+        Assert.Equal({"a.mp3", "b.mp3"}, l_indexer.found.ToArray)
+    End Sub
+
+    <Fact>
     Public Sub remote_action_reaches_the_handler_registered_through_cls_control()
         Dim l_actions As New List(Of String)
         ZalviVo.cls_control.add_action_received_handler("test", Sub(e_action) l_actions.Add(e_action))
@@ -234,4 +258,24 @@ Public Class core_tests
         Assert.Equal("<skin/>", File.ReadAllText(Path.Combine(l_dst, "skin_info.xml")))
     End Sub
 
+End Class
+
+''' <summary>
+''' A file indexer as the music, video and photo ones are: it keeps the name of each new file it is
+''' given, then runs on_file_found.
+''' </summary>
+Public Class test_file_indexer
+    Inherits cls_file_indexer_base
+
+    Public found As New List(Of String)
+    Public on_file_found As Action
+
+    Public Sub New(ByVal e_pref_directory As String)
+        MyBase.New(";mp3;", e_pref_directory, "test")
+    End Sub
+
+    Public Overrides Sub new_file_detected(ByVal e_file_path As String)
+        found.Add(Path.GetFileName(e_file_path))
+        If Not IsNothing(on_file_found) Then on_file_found.Invoke()
+    End Sub
 End Class
