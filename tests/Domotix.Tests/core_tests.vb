@@ -178,6 +178,20 @@ Public Class core_tests
         Assert.Equal(1, l_files.Count)
         Assert.EndsWith("song.mp3", l_files(0).path)
         Assert.Equal(1, l_folders.Count)
+
+        ' Shown in a list explorer, the root is entered and a file of the folder, long enough to be
+        ' kept in the cache, is validated: its path is the list's chosen file.
+        For l_track As Integer = 1 To 50
+            File.WriteAllText(Path.Combine(l_dir, "track" & l_track & ".mp3"), "x")
+        Next
+        Dim l_list As New DomotixProperties.cls_property_list_explorer("list_explorer", "test", l_explorer)
+        l_list.value.selected_index = 0
+        l_list.validate(Nothing, Nothing)
+        l_list.value.selected_index = l_list.value.Count - 1
+        l_list.validate(Nothing, Nothing)
+        Assert.Equal(53, l_list.value.Count)
+        Assert.EndsWith(".mp3", l_list.value.selected_file_path)
+        Assert.Equal(l_list.current_item.value("list_item_path"), l_list.value.selected_file_path)
     End Sub
 
     <Fact>

@@ -62,7 +62,9 @@ Public Class cls_property_list_explorer
         ' leave the cached copy untouched.
         If Not (current_real_path = "") AndAlso Me.h_cache.Contains(current_real_path) Then
             Dim l_selected_index As Integer = value.selected_index
+            Dim l_selected_file_path As String = value.selected_file_path
             Me._value = CType(DirectCast(h_cache.Item(current_real_path), col_listview_data).Clone, col_listview_data)
+            Me._value.selected_file_path = l_selected_file_path
             If Not item_to_select = "" Then select_default_item() Else value.selected_index = l_selected_index
         Else
             Dim l_is_load_long As Boolean = Me.obj_explorer.does_list_loading_gonna_be_long(Me.current_real_path)
