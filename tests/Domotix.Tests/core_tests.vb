@@ -195,6 +195,26 @@ Public Class core_tests
     End Sub
 
     <Fact>
+    Public Sub list_selects_at_random_only_an_item_with_the_wanted_value()
+        Dim l_list As New DomotixProperties.cls_property_list("list", "test")
+        l_list.select_randomly_with_condition("list_item_type", "file")
+        Assert.Equal(0, l_list.value.selected_index)
+
+        For Each l_type As String In {"", "folder", "file"}
+            Dim l_data As New DomotixProperties.cls_listview_data
+            If l_type <> "" Then l_data.add_info("list_item_type", l_type)
+            l_list.add_item(l_data, False)
+        Next
+        l_list.select_randomly_with_condition("list_item_type", "file")
+        Assert.Equal(2, l_list.value.selected_index)
+        Assert.Equal("file", l_list.current_item.value("list_item_type"))
+
+        ' No item is a "back" row: the selection stays.
+        Assert.True(Threading.Tasks.Task.Run(Sub() l_list.select_randomly_with_condition("list_item_type", "back")).Wait(10000))
+        Assert.Equal(2, l_list.value.selected_index)
+    End Sub
+
+    <Fact>
     Public Sub file_indexer_takes_a_folder_added_during_a_scan_at_the_next_scan()
         Dim l_first As String = test_env.new_temp_dir
         Dim l_second As String = test_env.new_temp_dir

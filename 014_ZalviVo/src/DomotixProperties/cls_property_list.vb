@@ -125,9 +125,16 @@ Public Class cls_property_list
 
         Dim index_to_select As Integer
 
+        ' Nothing is selected when no item has the wanted value, an empty list included.
+        Dim l_found As Boolean = False
+        For Each obj_data As cls_listview_data In Me._value
+            If Convert.ToString(obj_data.get_info(e_param)) = e_value Then l_found = True
+        Next
+        If Not l_found Then Return
+
         Do
             index_to_select = Me.obj_random.Next(0, Me._value.Count)
-        Loop While Me._value(index_to_select).t_info(e_param).ToString() <> e_value
+        Loop While Convert.ToString(Me._value(index_to_select).get_info(e_param)) <> e_value
 
         Me._value.selected_index = index_to_select
 
