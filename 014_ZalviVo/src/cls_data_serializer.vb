@@ -88,7 +88,7 @@ Public Class cls_data_serializer
                             Dim mbyte() As Byte = Convert.FromBase64String(data)
                             Dim mstream As New MemoryStream(mbyte)
                             Dim img As Image = Image.FromStream(mstream)
-                            mstream.Close()
+                            ' The stream stays open: the image reads from it for as long as it lives.
                             _return = img
 
                         Case "zalvivo.domotixproperties.col_listview_data"
