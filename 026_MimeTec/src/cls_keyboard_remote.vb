@@ -95,7 +95,7 @@ Public Class cls_keyboard_remote
             End If
         End If
         'Call the next hook                  
-        Return cls_api.CallNextHookEx(KeyboardHandle, Code, wParam, 0)
+        Return cls_api.CallNextHookEx(KeyboardHandle, Code, wParam, lParam)
     End Function
 
     Private Sub HookKeyboard()
@@ -203,7 +203,7 @@ Public Class cls_keyboard_remote
                     End If
                 End If
             End If
-            Return DomotixTools.cls_api.CallNextHookEx(ExternalApplicationKeyboardHandle, Code, wParam, 0)
+            Return DomotixTools.cls_api.CallNextHookEx(ExternalApplicationKeyboardHandle, Code, wParam, lParam)
         Catch ex As Exception
 
         End Try
