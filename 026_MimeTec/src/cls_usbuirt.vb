@@ -116,7 +116,7 @@ fin_boucle:
 
 
     Public Sub send_code(ByVal ir_code As String)
-        mc.Transmit(ir_code, UsbUirt.CodeFormat.Uuirt, 1, TimeSpan.Zero)
+        mc.Transmit(ir_code, code_format, 1, TimeSpan.Zero)
     End Sub
 #End Region
 
