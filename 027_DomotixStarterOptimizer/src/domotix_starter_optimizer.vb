@@ -93,8 +93,8 @@ Public Class domotix_starter_optimizer : Inherits cls_module
     Private Sub remove_native_image(ByVal e_file_path As String)
         Dim module_name As String
         module_name = e_file_path.Substring(e_file_path.LastIndexOf("\") + 1)
-        ' The module name ends at the first dot, so "C:\app\plugin.dll" gives "plugin".
-        If module_name.IndexOf(".") > -1 Then module_name = module_name.Substring(0, module_name.IndexOf("."))
+        ' The module name ends at the last dot, so "C:\app\Bass.Net.dll" gives "Bass.Net".
+        If module_name.IndexOf(".") > -1 Then module_name = module_name.Substring(0, module_name.LastIndexOf("."))
 
         Dim build_info As StringBuilder = New StringBuilder(1024)
         Dim api_directory_result As Integer

@@ -218,6 +218,7 @@ Public Class starter_optimizer_tests
 
             Dim l_ngen As String = "debug : /usr/lib/mono/4.5/ngen.exe "
             Assert.Equal(l_files, Text.RegularExpressions.Regex.Matches(l_applied, l_ngen & " /delete """).Count)
+            Assert.Contains(l_ngen & " /delete """ & Path.Combine(Application.StartupPath, "Bass.Net") & """", l_applied)
             Assert.Equal(l_files, Text.RegularExpressions.Regex.Matches(l_applied, l_ngen & """" & Application.StartupPath).Count)
             Assert.Equal(l_files, Text.RegularExpressions.Regex.Matches(l_log.ToString, l_ngen & " /delete """).Count)
             Assert.Equal(0, Text.RegularExpressions.Regex.Matches(l_log.ToString, l_ngen & """").Count)
