@@ -79,11 +79,12 @@ Public Class cls_horoscope_grabber
             Next
         End If
 
-        ' Bodies are assigned by position to the headings found above, so the page must yield at
-        ' least as many headings as bodies, in the same order.
+        ' Bodies are assigned by position to the headings found above, in the same order; a body
+        ' past the last heading gets a section of its own with no heading.
         reg_data = New Text.RegularExpressions.Regex("<td><span class=""horo4""><font color=""#000000"">([^<]+)</font></span>", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         If reg_data.IsMatch(s_html_code) Then
             For Each str In reg_data.Matches(s_html_code)
+                If int_pos = get_horoscope_for_signe.description.Count Then get_horoscope_for_signe.description.Add(New cls_rubrique("", ""))
                 CType(get_horoscope_for_signe.description.Item(int_pos), cls_rubrique).description = DomotixTools.cls_http.replace_html_entities(str.Groups(1).Value)
                 int_pos += 1
             Next

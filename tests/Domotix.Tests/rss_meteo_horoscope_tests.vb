@@ -257,5 +257,7 @@ Public Class horoscope_tests
         Assert.Equal("Amour" & vbCrLf & "Vous brillez en société ce soir." & vbCrLf & vbCrLf, l_lion.Substring(0, l_lion.IndexOf("Travail")))
         Assert.Contains("Santé" & vbCrLf & "Attention au surmenage.", l_lion)
         Assert.Contains("Une rencontre inattendue ravive votre curiosité.", l_belier)
+        Dim l_verseau As String = l_signs.Find(Function(s) s("list_item_text").ToString = "Verseau")("list_item_description").ToString
+        Assert.EndsWith("Aérez-vous l'esprit." & vbCrLf & vbCrLf & vbCrLf & "Un conseil du jour, sans rubrique." & vbCrLf & vbCrLf, l_verseau)
     End Sub
 End Class
