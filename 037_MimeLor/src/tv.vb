@@ -694,6 +694,13 @@ Public Class tv
                 ' list_item_code is written back first so that the next tick can find the channel
                 ' again, even when it has no programme now.
                 current_program.value.Add("list_item_code", _current_channel.code)
+                ' When the guide has no programme on air for the channel, only a title holding the
+                ' "no information" text is set, as set_selected_channel_program does.
+                If IsNothing(_current_program) Then
+                    current_program.value.Add("title", cls_translation.get_translation("tv", "no_information"))
+                    current_program.update_your_target()
+                    Exit Sub
+                End If
                 current_program.value.Add("actors", _current_program.actors)
                 current_program.value.Add("age_limit", _current_program.age_limit)
                 current_program.value.Add("category", _current_program.category)

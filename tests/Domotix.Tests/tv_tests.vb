@@ -269,6 +269,11 @@ Public Class tv_tests
         run("show_channel", channels(1)("list_item_code"))
         Assert.True(test_env.wait_for(Function() DomotixTools.cls_api.FindWindow(Nothing, e_title) <> IntPtr.Zero))
         If e_shows_channel Then Assert.True(test_env.wait_for(Function() screen_has_text(CType(prop("tv_ctrl"), Control))))
+        ' The guide has no programme for ProgDVB's radio channel: the programme shown says so.
+        If e_source = "ProgDVB" Then
+            run("show_channel", channels(2)("list_item_code"))
+            Assert.Equal("Pas d'information", CType(prop("current_program"), Hashtable)("title"))
+        End If
         run("stop", Nothing)
         Assert.True(test_env.wait_for(Function() DomotixTools.cls_api.FindWindow(Nothing, e_title) = IntPtr.Zero))
         cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
