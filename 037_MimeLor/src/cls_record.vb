@@ -132,6 +132,9 @@ Public Class cls_record_manager
         rows = ds.tbl_records.Select("rec_num = " & e_param.ToString)
         If rows.Length > 0 Then
             rows(0).Delete()
+            ' Delete only marks a committed row, which would stay in the table for the list
+            ' refill below to read; AcceptChanges removes it.
+            ds.AcceptChanges()
         End If
         save()
         Me.fill_records_list()
