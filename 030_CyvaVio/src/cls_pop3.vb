@@ -192,6 +192,8 @@ Public Class cls_pop3
                 line = RdStrm.ReadLine()
                 ' Read each line until we get to the '.' terminator, then quit
                 While line <> "."
+                    ' the server doubles a line's leading "." (dot-stuffing): the added one is dropped
+                    If Left(line, 1) = "." Then line = Mid(line, 2)
                     message += line & ControlChars.CrLf
 
                     ' our terminator is the "." on a line by itself.

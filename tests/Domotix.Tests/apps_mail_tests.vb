@@ -68,7 +68,7 @@ Public Class apps_mail_tests
             Assert.Contains("mail.new_mail", l_events)
             Assert.Contains("alert:Nouveau message de Alice <alice@mail.example>", dialog.calls)
 
-            File.WriteAllText(Path.Combine(mailbox, "2.eml"), "Message-ID: <2@mail.example>" & vbLf & "From: bob@mail.example" & vbLf & "Subject: Dîner" & vbLf & vbLf & "A ce soir." & vbLf)
+            File.WriteAllText(Path.Combine(mailbox, "2.eml"), "Message-ID: <2@mail.example>" & vbLf & "From: bob@mail.example" & vbLf & "Subject: Dîner" & vbLf & vbLf & "A ce soir." & vbLf & ".net tout neuf." & vbLf)
             CType(apps_env.prop("mail", "state"), cls_property_string).value = ""
             cls_binder.execute("mail.connect", Nothing, Nothing)
             Assert.True(test_env.wait_for(Function() state() = "Mise à jour terminée"))
@@ -78,6 +78,8 @@ Public Class apps_mail_tests
         Assert.Equal(2, messages.Count)
         Assert.Equal("Dîner", messages(1).t_info("list_item_subject"))
         Assert.Contains("A ce soir.", CStr(messages(1).t_info("list_item_body")))
+        ' A line that begins with "." comes back as it was written, though the server doubles the dot.
+        Assert.Contains(vbLf & ".net tout neuf.", CStr(messages(1).t_info("list_item_body")))
 
         Dim l_pref As New DomotixTools.cls_pref(Path.Combine(Application.StartupPath, "pref/mail/pref_mail.xml"))
         Assert.Equal("127.0.0.1", l_pref.get_param("pop"))
