@@ -35,7 +35,7 @@ Public Shared Function CreateFromText(ByVal strMessage As String) As cls_msg
         ' InStr is 1-based. For "A: b" & CRLF & CRLF & "body", intX is 5, headers is "A: b" and
         ' body is CRLF & "body", so Body keeps the second CRLF of the separator.
         headers = strMessage.Substring(0, intX - 1)
-        body = strMessage.Substring(intX + 1, strMessage.Length - headers.Length - 3)
+        body = strMessage.Substring(intX + 1, strMessage.Length - headers.Length - 2)
         m.Body = body
     Else
         'Message invalide, on sort

@@ -78,8 +78,9 @@ Public Class apps_mail_tests
         Assert.Equal(2, messages.Count)
         Assert.Equal("Dîner", messages(1).t_info("list_item_subject"))
         Assert.Contains("A ce soir.", CStr(messages(1).t_info("list_item_body")))
-        ' A line that begins with "." comes back as it was written, though the server doubles the dot.
-        Assert.Contains(vbLf & ".net tout neuf.", CStr(messages(1).t_info("list_item_body")))
+        ' A line that begins with "." comes back as it was written, though the server doubles the dot,
+        ' and the body keeps its last character.
+        Assert.EndsWith(vbLf & ".net tout neuf." & vbCrLf, CStr(messages(1).t_info("list_item_body")))
 
         Dim l_pref As New DomotixTools.cls_pref(Path.Combine(Application.StartupPath, "pref/mail/pref_mail.xml"))
         Assert.Equal("127.0.0.1", l_pref.get_param("pop"))
