@@ -190,8 +190,8 @@ Public Class cls_pop3
             If line.Substring(0, 4) <> "-ERR" Then
                 ' the "+OK" status line is not part of the message
                 line = RdStrm.ReadLine()
-                ' Read each line until we get to the '.' terminator, then quit
-                While line <> "."
+                ' Read each line until we get to the '.' terminator or the server closes, then quit
+                While line IsNot Nothing AndAlso line <> "."
                     ' the server doubles a line's leading "." (dot-stuffing): the added one is dropped
                     If Left(line, 1) = "." Then line = Mid(line, 2)
                     message += line & ControlChars.CrLf

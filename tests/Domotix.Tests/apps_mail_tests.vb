@@ -44,8 +44,8 @@ Public Class apps_mail_tests
     ''' Sets the account as the user does and waits for the fetch that the last setting starts
     ''' (the password is cleared first, so that no earlier setting starts one).
     ''' </summary>
-    Private Sub configure(ByVal e_password As String)
-        For Each l_answer As Object In New Object() {"127.0.0.1", pop3_port, "domotix", e_password}
+    Private Sub configure(ByVal e_password As String, Optional ByVal e_port As Integer = 0)
+        For Each l_answer As Object In New Object() {"127.0.0.1", If(e_port = 0, pop3_port, e_port), "domotix", e_password}
             dialog.answers.Enqueue(l_answer)
         Next
         CType(apps_env.prop("mail", "password"), cls_property_string).value = ""
@@ -86,6 +86,38 @@ Public Class apps_mail_tests
         Assert.Equal("127.0.0.1", l_pref.get_param("pop"))
         Assert.Equal(pop3_port.ToString, l_pref.get_param("port"))
         Assert.Equal("secret", l_pref.get_param("password"))
+    End Sub
+
+    <Fact>
+    Public Sub a_server_that_closes_in_the_middle_of_a_message_ends_the_fetch()
+        ' A server that answers +OK to all, and closes its side after the start of the message asked for.
+        Dim l_listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, pop3_port + 1)
+        l_listener.Start()
+        Dim l_server As New Threading.Thread(
+            Sub()
+                Using l_client As Net.Sockets.TcpClient = l_listener.AcceptTcpClient
+                    Dim l_reader As New StreamReader(l_client.GetStream)
+                    Dim l_writer As New StreamWriter(l_client.GetStream) With {.AutoFlush = True, .NewLine = vbCrLf}
+                    l_writer.WriteLine("+OK")
+                    Do
+                        Dim l_command As String = l_reader.ReadLine
+                        l_writer.WriteLine("+OK 1 100")
+                        If l_command.StartsWith("RETR") Then
+                            l_writer.Write("Subject: Coupé" & vbCrLf & vbCrLf & "Début")
+                            l_client.Client.Shutdown(Net.Sockets.SocketShutdown.Send)
+                            l_reader.ReadLine()
+                            Exit Do
+                        End If
+                    Loop
+                End Using
+                l_listener.Stop()
+            End Sub)
+        l_server.IsBackground = True
+        l_server.Start()
+
+        configure("secret", pop3_port + 1)
+
+        Assert.Equal("Mise à jour terminée", state)
     End Sub
 
     <Fact>
