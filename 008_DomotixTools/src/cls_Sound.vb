@@ -71,6 +71,7 @@ Public Class cls_Sound
 
         ' set the volume to the new level
         SetVolumeControl(mxHandle, lSupportedVolumeControl, volumeLevel)
+        mixerClose(mxHandle)
 
         RaiseEvent evt_volume_has_changed(Level)
     End Sub
@@ -103,6 +104,7 @@ Public Class cls_Sound
 
         ' set the volume to the new level
         SetVolumeControl(mxHandle, lSupportedVolumeControl, volumeLevel)
+        mixerClose(mxHandle)
 
 
     End Sub
@@ -403,6 +405,10 @@ Public Class cls_Sound
                                     <MarshalAs(UnmanagedType.U4)> ByVal uMxId As Integer, _
                                     ByVal dwCallback As Integer, ByVal dwInstance As Integer, _
                                     ByVal fdwOpen As Integer) As Integer
+    End Function
+
+    <System.Runtime.InteropServices.DllImport("winmm.dll", EntryPoint:="mixerClose", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
+    Private Shared Function mixerClose(<MarshalAs(UnmanagedType.I4)> ByVal hmx As Integer) As Integer
     End Function
 
     ''' <summary>
