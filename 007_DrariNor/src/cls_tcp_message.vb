@@ -108,7 +108,7 @@ Public Class cls_tcp_message : Implements Runtime.Serialization.ISerializable, S
                     bytes = System.Convert.FromBase64String(uncoded_string)
                     memory_stream = New System.IO.MemoryStream(bytes)
                     param2 = System.Drawing.Image.FromStream(memory_stream)
-                    memory_stream.Close()
+                    ' The stream stays open: the image reads from it for as long as it lives.
 
                 ' param2 holds nested XML. Each child of its first node must carry key and value
                 ' attributes, otherwise the exception ends the whole read.
