@@ -64,7 +64,7 @@ Public Class frm_update
 
         tw.Close()
 
-        Me.Close()
+        Me.Invoke(New MethodInvoker(AddressOf Me.Close))
 
     End Sub
 
