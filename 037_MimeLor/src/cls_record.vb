@@ -97,8 +97,8 @@ Public Class cls_record_manager
     End Sub
 
     Function add_record(ByVal e_record As cls_record) As Boolean
-        ' Refused if an existing record starts or stops inside the new one's start to stop range.
-        Dim criteria As String = "(rec_time_start >= '" & e_record.time_start.ToString + "' and rec_time_start < '" & e_record.time_stop.ToString + "') or (rec_time_stop >= '" & e_record.time_start.ToString + "' and rec_time_stop < '" & e_record.time_stop.ToString + "')"
+        ' Refused if an existing record starts or stops inside the new one's start to stop range, or spans it whole.
+        Dim criteria As String = "(rec_time_start >= '" & e_record.time_start.ToString + "' and rec_time_start < '" & e_record.time_stop.ToString + "') or (rec_time_stop >= '" & e_record.time_start.ToString + "' and rec_time_stop < '" & e_record.time_stop.ToString + "') or (rec_time_start <= '" & e_record.time_start.ToString + "' and rec_time_stop >= '" & e_record.time_stop.ToString + "')"
         If ds.tbl_records.Select(criteria).Length > 0 Then
             cls_binder.dialog_manager.show_info(DomotixTools.cls_translation.get_translation("tv", "impossible_to_schedule_record_it_overlap_another"))
             Return False

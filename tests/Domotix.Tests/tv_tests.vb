@@ -197,6 +197,16 @@ Public Class tv_tests
         dialog.calls.Clear()
         run("record_program", l_two(1)("list_item_num"))
         Assert.Equal({"info:Impossible de programmer l'enregistrement : il en chevauche un autre."}, dialog.calls)
+
+        ' The record made six hours longer holds the programme after it, which it refuses too.
+        Dim l_file As String = Path.Combine(Application.StartupPath, "pref/tv/records.xml")
+        Dim l_stop As String = "<rec_time_stop>" & CDate(l_two(1)("list_item_stop")).ToString("s")
+        test_env.restart("tv")
+        File.WriteAllText(l_file, File.ReadAllText(l_file).Replace(l_stop, "<rec_time_stop>" & CDate(l_two(1)("list_item_stop")).AddHours(6).ToString("s")))
+        AlriLor.cls_navigator.main_form.Invoke(Sub() cls_binder.h_modules.get_item_by_name("tv").objet.ToString())
+        dialog.calls.Clear()
+        run("record_program", l_two(2)("list_item_num"))
+        Assert.Equal({"info:Impossible de programmer l'enregistrement : il en chevauche un autre."}, dialog.calls)
     End Sub
 
     <Fact>
