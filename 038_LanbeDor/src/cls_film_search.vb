@@ -130,7 +130,7 @@ Public Class cls_film_search
         If h_film_cache.ContainsKey(e_week) Then
             Return h_film_cache(e_week)
         Else
-            'get date of last wednesday
+            'get date of the week's wednesday
             date_to_search = Now
             Select Case e_week
                 Case enum_cinema_week.current
@@ -142,7 +142,7 @@ Public Class cls_film_search
                     Loop While date_to_search.DayOfWeek <> DayOfWeek.Wednesday
                 Case enum_cinema_week.[next]
                     Do
-                        date_to_search = date_to_search.AddDays(-1)
+                        date_to_search = date_to_search.AddDays(1)
                     Loop While date_to_search.DayOfWeek <> DayOfWeek.Wednesday
             End Select
 
