@@ -233,8 +233,8 @@ Public Class cls_control_program_grid : Inherits cls_control
                 Dim tmp_minutes_start As Integer
 
                 ' get channel ndx
-                For tmp_ndx As Integer = channel_start To channel_start + channel_count
-                    If (CType(channel_list(tmp_ndx), cls_chan).name = tmp_li.t_info("list_item_channel").ToString) Then
+                For tmp_ndx As Integer = channel_start To channel_start + channel_count - 1
+                    If (CType(channel_list(tmp_ndx), cls_chan).name.Replace(" ", "") = tmp_li.t_info("list_item_channel").ToString.Replace(" ", "")) Then
                         tmp_prog_channel_index = tmp_ndx
                         Exit For
                     End If
@@ -321,7 +321,7 @@ Public Class cls_control_program_grid : Inherits cls_control
                 If IsNothing(current_program) OrElse tmp.t_info("list_item_num").ToString <> current_program.t_info("list_item_num").ToString Then
                     current_program = CType(tmp_dic.Key, cls_listview_data)
                     For tmp_i As Integer = 0 To channel_list.Count - 1
-                        If CType(channel_list(tmp_i), cls_chan).name = current_program.t_info("list_item_channel").ToString Then
+                        If CType(channel_list(tmp_i), cls_chan).name.Replace(" ", "") = current_program.t_info("list_item_channel").ToString.Replace(" ", "") Then
                             current_channel = tmp_i
                             Exit For
                         End If

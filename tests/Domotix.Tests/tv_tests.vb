@@ -233,6 +233,22 @@ Public Class tv_tests
                                                                                 Return CType(test_env.field(l_grid, "t_areas"), Hashtable).Cast(Of DictionaryEntry).Single(Function(a) CType(a.Key, cls_listview_data).t_info Is l_long).Value.Width
                                                                             End Function))
         Assert.Equal(l_grid.size.Width - CInt(test_env.field(l_grid, "channel_width")) - 10, l_width)
+        ' A programme of the last row whose channel is named without its spaces keeps its block on that row, and the pointer on it makes that row current.
+        Dim l_blocks As Object() = CType(AlriLor.cls_navigator.main_form.Invoke(Function()
+                                                                                  Dim l_draw As Func(Of Hashtable) = Function()
+                                                                                                                         Using l_bitmap As New Drawing.Bitmap(l_grid.size.Width, l_grid.size.Height), l_g As Drawing.Graphics = Drawing.Graphics.FromImage(l_bitmap)
+                                                                                                                             l_grid.draw(l_g, New Drawing.Rectangle(Drawing.Point.Empty, l_grid.size))
+                                                                                                                         End Using
+                                                                                                                         Return CType(test_env.field(l_grid, "t_areas"), Hashtable)
+                                                                                                                     End Function
+                                                                                  Dim l_three As DictionaryEntry = l_draw().Cast(Of DictionaryEntry).First(Function(a) "TV Trois".Equals(CType(a.Key, cls_listview_data).t_info("list_item_channel")))
+                                                                                  CType(l_three.Key, cls_listview_data).t_info("list_item_channel") = "TVTrois"
+                                                                                  Dim l_block As Drawing.Rectangle = CType(l_draw()(l_three.Key), Drawing.Rectangle)
+                                                                                  l_grid.mouse_move(l_block.Location + New Drawing.Size(1, 1))
+                                                                                  Return New Object() {l_three.Value, l_block}
+                                                                              End Function), Object())
+        Assert.Equal(l_blocks(0), l_blocks(1))
+        Assert.Equal(2, CInt(test_env.field(l_grid, "_current_channel")))
         cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
     End Sub
 
