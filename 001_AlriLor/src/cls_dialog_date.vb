@@ -16,14 +16,20 @@ Public Class cls_dialog_date
     ''' just under 100 days after.
     ''' </summary>
     Dim k_nb_date As Integer = 100
+    ''' <summary>
+    ''' The moment the date list was built; validate and update_selected_index_from_value count
+    ''' from its day, as the list's labels do.
+    ''' </summary>
+    Dim list_built As Date
 
 #Region "Déclaration"
 
     Public Sub New()
         MyBase.New("dialog_date")
-        ' Built once, so the list is anchored on the day the dialog was constructed, while
-        ' validate and update_selected_index_from_value count from the current day.
-        Dim temp_value As Date = Now.AddDays(-k_nb_date)
+        ' Built once, so the list is anchored on the day the dialog was constructed, and
+        ' validate and update_selected_index_from_value count from that day too.
+        list_built = Now
+        Dim temp_value As Date = list_built.AddDays(-k_nb_date)
         While temp_value < Now.AddDays(k_nb_date)
             Dim ListViewItem As cls_listview_data
             ListViewItem = New cls_listview_data
@@ -43,9 +49,9 @@ Public Class cls_dialog_date
     'Cette méthode créé le retour de la boite de dialogue
     Private Sub validate(ByVal e_param As Object, ByVal e_param2 As Object)
         'Mémorisation de la valeur de retour
-        value.value = Now.Date().AddDays(-k_nb_date).AddDays(CInt(e_param))
-        ' Index i maps to today minus 100 days plus i, at midnight. Index 100 is today, and index
-        ' 103 is three days later.
+        value.value = list_built.Date().AddDays(-k_nb_date).AddDays(CInt(e_param))
+        ' Index i maps to the list's day minus 100 days plus i, at midnight. Index 100 is the
+        ' list's day, and index 103 is three days later.
         has_finish = True
     End Sub
 
@@ -72,10 +78,10 @@ Public Class cls_dialog_date
 
     Sub update_selected_index_from_value()
         If Not IsNothing(list_date) Then
-            If value.value >= Now.AddDays(-k_nb_date) And value.value < Now.AddDays(k_nb_date) Then
-                ' The inverse of validate: a value 3 days ahead gives index 103. Values outside
-                ' the window leave the selection unchanged.
-                list_date.value.selected_index = CInt(k_nb_date + DateDiff(DateInterval.Day, Now.Date, value.value.Date))
+            If value.value >= list_built.AddDays(-k_nb_date) And value.value < list_built.AddDays(k_nb_date) Then
+                ' The inverse of validate: a value 3 days after the list's day gives index 103.
+                ' Values outside the window leave the selection unchanged.
+                list_date.value.selected_index = CInt(k_nb_date + DateDiff(DateInterval.Day, list_built.Date, value.value.Date))
             End If
         End If
     End Sub
