@@ -183,9 +183,9 @@ Partial Public Class video
             Else
                 Dim tmp As String = cls_binder.dialog_manager.show_directory_selector(cls_translation.get_translation("video", "select_directory_to_add"))
                 If tmp = "" Then
-                    ' Cancelling the directory selector leaves the method at once, unlike the Exit
-                    ' While above, so the refresh below does not run for this call.
-                    Exit Sub
+                    ' Cancelling the directory selector ends the loop, as the Exit While above
+                    ' does, so the slots saved in earlier passes are refreshed below.
+                    Exit While
 
                 End If
                 pref.set_param("video_dir" & i + 1, tmp)

@@ -130,7 +130,7 @@ Public Class photo
                 pref.save()
             Else
                 Dim s_directory As String = dialog_manager.show_directory_selector(cls_translation.get_translation("photo", "select_directory_to_add"))
-                If s_directory = "" Then Exit Sub
+                If s_directory = "" Then Exit While
                 pref.set_param("picture_dir" & (i_choice + 1), s_directory)
                 pref.save()
             End If

@@ -315,6 +315,9 @@ Public Class photo_tests
         Next
         misc_env.dialog.answers.Enqueue(0)
         misc_env.dialog.answers.Enqueue(folder)
+        ' a second slot whose folder choice is cancelled: the first slot is still applied
+        misc_env.dialog.answers.Enqueue(1)
+        misc_env.dialog.answers.Enqueue("")
         cls_binder.execute("photo.set_directories", "", Nothing)
         Assert.True(test_env.wait_for(Function() misc_env.dialog.has_call("alert:4 nouveau(x) fichier(s) photo indexé(s)")))
     End Sub

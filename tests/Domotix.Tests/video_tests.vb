@@ -47,6 +47,9 @@ Public Class video_tests
         Dim l_film As String = media_env.make_film(l_dir, "Alien.avi", 1, 25)
         dialog.choices.Enqueue(New Func(Of ArrayList, Object)(Function(l) l.IndexOf("(libre)")))
         dialog.directories.Enqueue(l_dir)
+        ' a second slot whose folder choice is cancelled: the first slot is still applied
+        dialog.choices.Enqueue(New Func(Of ArrayList, Object)(Function(l) l.IndexOf("(libre)")))
+        dialog.directories.Enqueue("")
 
         run("set_directories")
 
