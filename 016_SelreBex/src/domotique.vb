@@ -94,6 +94,7 @@ Public Class domotique
         Dim l_scenario_num As Integer
 
         ' Reads the number saved by configure_door. door_scenario holds only the display name.
+        If Not IsNumeric(pref.get_param("door_scenario_num")) Then Exit Sub
         l_scenario_num = pref.get_param("door_scenario_num")
 
         obj_component_manager.play_scenario(l_scenario_num)
