@@ -189,6 +189,9 @@ Public Class cls_current_playing
             elapsed_time.value = e_source.elapsed_time.value
             remaining_time.value = e_source.remaining_time.value
             total_time.value = e_source.total_time.value
+            is_playing.value = e_source.is_playing.value
+            is_paused.value = e_source.is_pause.value
+            is_stopped.value = e_source.is_stop.value
             enable_sleep.value = e_source.enable_sleep()
         End If
     End Sub

@@ -175,8 +175,10 @@ Public Class cdaudio_tests
     Public Sub a_track_plays_pauses_resumes_seeks_goes_to_next_and_previous_and_stops()
         insert_disc()
         CType(music_test_env.prop("cdaudio", "list_tracks"), cls_property_list).value.selected_index = 0
+        cls_binder.execute("webradio.play_url", "http://streams.webradio-service.example/jazz_lounge", Nothing)
         cls_binder.execute("cdaudio.play", Nothing, Nothing)
         Assert.Equal("Opening in A", music_test_env.text("current_playing", "title"))
+        Assert.True(music_test_env.flag("current_playing", "is_playing"))
         Assert.True(test_env.wait_for(Function() music_test_env.text("cdaudio", "total_time") = "00:08"))
 
         cls_binder.execute("cdaudio.pause", Nothing, Nothing)
