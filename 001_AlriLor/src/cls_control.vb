@@ -138,9 +138,15 @@ Public MustInherit Class cls_control
         End Get
         Set(ByVal Value As String)
             _domotix_source = Value
-            ' This removes every key, including keys registered from conditions. A condition whose
-            ' source is no longer listed is skipped during evaluation and counts as satisfied.
+            ' The old source's keys are removed; the conditions' keys are registered again, since a
+            ' condition whose source is not listed is skipped during evaluation and counts as
+            ' satisfied.
             h_sources.Clear()
+            For Each l_condition As cls_condition In conditions
+                For Each l_condition_match As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(l_condition.expression, "{([^}]*)}")
+                    If Not h_sources.Contains(l_condition_match.Groups(1).Value) Then h_sources.add(l_condition_match.Groups(1).Value, "")
+                Next
+            Next
             ' "{a} and {a}{b}" registers a and b once each. Values start as "", which evaluation
             ' treats as null.
             Dim l_regex As New System.Text.RegularExpressions.Regex("{([^}]*)}", System.Text.RegularExpressions.RegexOptions.IgnoreCase)

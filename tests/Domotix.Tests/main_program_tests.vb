@@ -368,6 +368,13 @@ Public Class main_program_tests
         l_offset.SetValue(l_text, 40)
         l_text.update_my_information("v", "#Domotix#")
         Assert.Equal(40, CInt(l_offset.GetValue(l_text)))
+
+        ' A condition read before the control's source still hides the control while it is unmet.
+        l_doc.LoadXml("<c><conditions><condition expression='{parameter.current_remote}' equal='mce'/></conditions><domotix_source value='{v}'/></c>")
+        Dim l_hidden As New cls_control_text("s", "h", Nothing)
+        l_hidden.init_from_node(l_doc.DocumentElement, "/skin")
+        cls_binder.bind_control_to_src(l_hidden)
+        Assert.False(l_hidden.conditions.condition_is_satisfied)
     End Sub
 
 End Class
