@@ -96,14 +96,14 @@ Public Class cls_control_checkbox
         Dim x_txt, y_txt As Integer
         Select Case text_align_h
             Case cls_enumeration.enum_h_text_align.center
-                ' Text is shifted by e_area.Height, keeping a square the height of the control for
-                ' the box whatever ch_left or ch_width say. Example: 30 px high, left-aligned text
-                ' starts at x+30.
+                ' Centred and left-aligned text is shifted by e_area.Height, keeping a square the
+                ' height of the control for the box whatever ch_left or ch_width say. Example: 30 px
+                ' high, left-aligned text starts at x+30. Right-aligned text ends at the right edge.
                 x_txt = CInt(e_area.X + e_area.Height + (e_area.Width - size.Width) / 2)
             Case cls_enumeration.enum_h_text_align.left
                 x_txt = CInt(e_area.X + e_area.Height)
             Case cls_enumeration.enum_h_text_align.right
-                x_txt = CInt(e_area.X + e_area.Height + e_area.Width - size.Width)
+                x_txt = CInt(e_area.X + e_area.Width - size.Width)
         End Select
         Select Case text_align_v
             Case cls_enumeration.enum_v_text_align.top

@@ -348,6 +348,17 @@ Public Class main_program_tests
         l_expected_g.DrawImage(l_red, New Drawing.Rectangle(5, 5, 30, 30))
         l_expected_g.DrawString("Domotix", l_logo_button.font, New Drawing.SolidBrush(Drawing.Color.Black), 35, CInt((40 - l_size.Height) / 2))
         Assert.True(Enumerable.Range(0, 200 * 100).All(Function(e_i) l_bitmap.GetPixel(e_i Mod 200, e_i \ 200) = l_expected.GetPixel(e_i Mod 200, e_i \ 200)))
+        ' A right-aligned checkbox text that fits is drawn whole, ending at the right edge.
+        Dim l_checkbox As New cls_control_checkbox("s", "r", Nothing)
+        l_doc.LoadXml("<c text='Domotix' text_align='right'/>")
+        l_checkbox.init_from_node(l_doc.DocumentElement, "/skin")
+        l_checkbox.font = l_logo_button.font
+        l_checkbox.img_unchecked = l_red
+        l_g.Clear(Drawing.Color.White)
+        l_checkbox.draw(l_g, New Drawing.Rectangle(0, 0, 150, 40))
+        l_expected_g.Clear(Drawing.Color.White)
+        l_expected_g.DrawString("Domotix", l_checkbox.font, New Drawing.SolidBrush(Drawing.Color.Black), CInt(150 - l_size.Width), CInt((40 - l_size.Height) / 2))
+        Assert.True(Enumerable.Range(0, 200 * 100).All(Function(e_i) l_bitmap.GetPixel(e_i Mod 200, e_i \ 200) = l_expected.GetPixel(e_i Mod 200, e_i \ 200)))
 
         ' A scrollbar without back_img still places its cursor.
         l_doc.LoadXml("<c><position_source value='{p}'/><count_source value='{c}'/><displayed_item_count_source value='{d}'/></c>")
