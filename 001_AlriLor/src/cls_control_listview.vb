@@ -845,9 +845,9 @@ Public Class cls_control_listview
         If e_param.ToString = "0" Then e_param = ""
         If e_param.ToString = "back" Then
             previous_path = current_path.value
-            ' "back" needs an earlier goto. Stack.Pop on an empty path_stack throws
-            ' InvalidOperationException.
-            e_param = path_stack.Pop.ToString
+            ' Before any goto the stack is empty, and "back" goes to the lock root path (the top
+            ' level when none is set).
+            e_param = If(path_stack.Count > 0, path_stack.Pop, explorer_lock_root_path).ToString
         Else
             If IsNothing(current_path.value) Then
                 ' Each forward move pushes the path being left, with Nothing stored as "", so

@@ -386,6 +386,13 @@ Public Class main_program_tests
         l_hidden.init_from_node(l_doc.DocumentElement, "/skin")
         cls_binder.bind_control_to_src(l_hidden)
         Assert.False(l_hidden.conditions.condition_is_satisfied)
+
+        ' "back" at the initial path, before any goto, goes to the top level.
+        l_doc.LoadXml("<c enable_explorer='1' initial_path='/tmp'><domotix_source value='{v}'/></c>")
+        Dim l_list As New cls_control_listview("s", "l", Nothing)
+        l_list.init_from_node(l_doc.DocumentElement, "/skin")
+        l_list.back(Nothing, Nothing)
+        Assert.Equal("", CType(test_env.field(l_list, "current_path"), ZalviVo.DomotixProperties.cls_property_string).value)
     End Sub
 
 End Class
