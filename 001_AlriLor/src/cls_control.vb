@@ -143,25 +143,29 @@ Public MustInherit Class cls_control
             ' satisfied.
             h_sources.Clear()
             For Each l_condition As cls_condition In conditions
-                For Each l_condition_match As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(l_condition.expression, "{([^}]*)}")
-                    If Not h_sources.Contains(l_condition_match.Groups(1).Value) Then h_sources.add(l_condition_match.Groups(1).Value, "")
-                Next
+                register_source_keys(l_condition.expression)
             Next
-            ' "{a} and {a}{b}" registers a and b once each. Values start as "", which evaluation
-            ' treats as null.
-            Dim l_regex As New System.Text.RegularExpressions.Regex("{([^}]*)}", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-            If l_regex.IsMatch(domotix_source) Then
-                Dim l_match As System.Text.RegularExpressions.Match
-                Dim l_key As String
-                For Each l_match In l_regex.Matches(domotix_source)
-                    l_key = l_match.Groups(1).Value
-                    If Not h_sources.Contains(l_key) Then
-                        h_sources.add(l_key, "")
-                    End If
-                Next
-            End If
+            register_source_keys(domotix_source)
         End Set
     End Property
+
+    ''' <summary>
+    ''' Registers each {key} of e_text as a source: "{a} and {a}{b}" registers a and b once each.
+    ''' Values start as "", which evaluation treats as null.
+    ''' </summary>
+    Private Sub register_source_keys(ByVal e_text As String)
+        Dim l_regex As New System.Text.RegularExpressions.Regex("{([^}]*)}", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        If l_regex.IsMatch(e_text) Then
+            Dim l_match As System.Text.RegularExpressions.Match
+            Dim l_key As String
+            For Each l_match In l_regex.Matches(e_text)
+                l_key = l_match.Groups(1).Value
+                If Not h_sources.Contains(l_key) Then
+                    h_sources.add(l_key, "")
+                End If
+            Next
+        End If
+    End Sub
 
     Public Property size() As Size
         Get
@@ -274,15 +278,7 @@ Public MustInherit Class cls_control
                             conditions.add(l_condition)
                             ' Source keys from the expression are registered so
                             ' update_my_information can store their values.
-                            Dim l_regex As New System.Text.RegularExpressions.Regex("{([^}]*)}", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-                            If l_regex.IsMatch(l_child_child.Attributes("expression").Value) Then
-                                For Each l_match As System.Text.RegularExpressions.Match In l_regex.Matches(l_child_child.Attributes("expression").Value)
-                                    Dim l_key As String = l_match.Groups(1).Value
-                                    If Not h_sources.Contains(l_key) Then
-                                        h_sources.add(l_key, "")
-                                    End If
-                                Next
-                            End If
+                            register_source_keys(l_condition.expression)
                         End If
                     Next
                 Case "ctrl_border"
