@@ -165,6 +165,10 @@ Public Class video_tests
         Assert.True(CBool(prop("is_playing")))
         run("stop")
         Assert.True(media_env.wait_for(Function() DomotixTools.cls_api.FindWindow(Nothing, "mpc.avi - Media Player Classic") = IntPtr.Zero))
+        ' another player chosen: the MPC player's control is released
+        Dim l_player As Control = CType(prop("video_ctrl"), Control)
+        choose_player(0)
+        Assert.True(l_player.IsDisposed)
     End Sub
 
     <Fact>

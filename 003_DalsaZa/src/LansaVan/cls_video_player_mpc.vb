@@ -321,7 +321,7 @@ Namespace LansaVan
             ' Closes the MPC window when the control is disposed, so the external player does not
             ' outlive it.
             close_mpc()
-
+            MyBase.Dispose(disposing)
         End Sub
 
     End Class
