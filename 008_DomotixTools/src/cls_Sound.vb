@@ -58,7 +58,10 @@ Public Class cls_Sound
         End If
 
         ' Attempt to find a volume control 
-        GetVolumeControl(mxHandle, controlMode, MIXERCONTROL_CONTROLTYPE_VOLUME, lSupportedVolumeControl)
+        If Not GetVolumeControl(mxHandle, controlMode, MIXERCONTROL_CONTROLTYPE_VOLUME, lSupportedVolumeControl) Then
+            mixerClose(mxHandle)
+            Exit Sub
+        End If
 
         ' calculate the appropriate volume setting based on the control
         ' range of the soundcard like this we can make allow for trackbars
@@ -93,7 +96,10 @@ Public Class cls_Sound
         End If
 
         ' find a mute control
-        GetVolumeControl(mxHandle, controlMode, MIXERCONTROL_CONTROLTYPE_MUTE, lSupportedVolumeControl)
+        If Not GetVolumeControl(mxHandle, controlMode, MIXERCONTROL_CONTROLTYPE_MUTE, lSupportedVolumeControl) Then
+            mixerClose(mxHandle)
+            Exit Sub
+        End If
 
         ' The mute control takes 1 to mute and 0 to unmute.
         If (boolMute = True) Then
