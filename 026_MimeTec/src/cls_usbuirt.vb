@@ -86,8 +86,8 @@ Public Class cls_usbuirt
 
                 ' The learned code only gives the transmit form, so this waits until
                 ' handler_mc_received sees the button once more and stores the receive form in
-                ' last_received_code.
-                While last_received_code = ""
+                ' last_received_code, or the user cancels on the progress form still shown.
+                While last_received_code = "" And f_progress.canceled = False
                     Application.DoEvents()
 fin_boucle:
                 End While
@@ -169,7 +169,6 @@ fin_boucle:
         args = e
         Beep()
         Beep()
-        f_progress.Close()
 
     End Sub
 #End Region
