@@ -212,6 +212,11 @@ Public Class core_tests
         ' No item is a "back" row: the selection stays.
         Assert.True(Threading.Tasks.Task.Run(Sub() l_list.select_randomly_with_condition("list_item_type", "back")).Wait(10000))
         Assert.Equal(2, l_list.value.selected_index)
+
+        ' Once the first item is removed, a criteria selects the file where it now stands.
+        l_list.remove_item("0", Nothing)
+        l_list.select_from_criteria("list_item_type=file", Nothing)
+        Assert.Equal(1, l_list.value.selected_index)
     End Sub
 
     <Fact>

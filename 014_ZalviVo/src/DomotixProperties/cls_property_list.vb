@@ -143,7 +143,8 @@ Public Class cls_property_list
 
     ''' <summary>
     ''' Expects "key=value". Only the first two parts are used, so "a=b=c" matches "b". The first
-    ''' matching item wins, and it is selected by its stored index rather than its position.
+    ''' matching item wins, and it is selected by its position in the list, which a removal or a sort
+    ''' may have moved away from its stored index.
     ''' </summary>
     Public Sub select_from_criteria(ByVal e_param As Object, ByVal e_param2 As Object)
         If IsNothing(e_param) = False Then
@@ -155,7 +156,7 @@ Public Class cls_property_list
                 For Each obj_data As cls_listview_data In Me.value
                     If obj_data.t_info.ContainsKey(key_to_compare) = True Then
                         If obj_data.t_info.Item(key_to_compare).ToString() = value_to_compare Then
-                            Me.value.selected_index = obj_data.index
+                            Me.value.selected_index = CType(Me.value, IList).IndexOf(obj_data)
                             Return
                         End If
                     End If
