@@ -156,9 +156,9 @@ Public MustInherit Class cls_file_indexer_base
     End Sub
 
     ''' <summary>
-    ''' A file counts when its creation time is strictly later than last_scan_date. Subfolders are
-    ''' entered only when their last-access time is later. PathTooLongException is ignored silently.
-    ''' Other errors are logged and end this folder's scan.
+    ''' A file counts when its creation time is strictly later than last_scan_date. Every subfolder is
+    ''' entered, as a new file deeper down changes no time of the folders above it. PathTooLongException
+    ''' is ignored silently. Other errors are logged and end this folder's scan.
     ''' </summary>
     Private Sub parse_folder(ByVal e_directory As String, ByVal last_scan_date As DateTime)
         Dim fichier, dir, extension As String
@@ -186,9 +186,7 @@ Public MustInherit Class cls_file_indexer_base
             j = Directory.GetDirectories(e_directory).Length
             For Each dir In Directory.GetDirectories(e_directory)
 
-                If DateTime.Compare(IO.Directory.GetLastAccessTime(dir), last_scan_date) > 0 Then
-                    parse_folder(dir, last_scan_date)
-                End If
+                parse_folder(dir, last_scan_date)
 
                 k += 1
 

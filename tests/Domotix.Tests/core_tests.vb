@@ -225,7 +225,9 @@ Public Class core_tests
         Dim l_second As String = test_env.new_temp_dir
         File.WriteAllText(Path.Combine(l_first, "a.mp3"), "x")
         File.WriteAllText(Path.Combine(l_second, "b.mp3"), "x")
-        Dim l_indexer As New test_file_indexer(test_env.new_temp_dir & "/")
+        Directory.CreateDirectory(Path.Combine(l_first, "album", "disc"))
+        Dim l_pref As String = test_env.new_temp_dir & "/"
+        Dim l_indexer As New test_file_indexer(l_pref)
         Dim l_ended As New Threading.AutoResetEvent(False)
         AddHandler l_indexer.evt_indexation_ended_and_new_items_found, Sub() l_ended.Set()
 
@@ -241,6 +243,18 @@ Public Class core_tests
         End Using
 
         Assert.Equal({"a.mp3", "b.mp3"}, l_indexer.found.ToArray)
+
+        ' A file added two folders down is found by the scan of the next start.
+        File.WriteAllText(Path.Combine(l_first, "album", "disc", "c.mp3"), "x")
+        Dim l_next As New test_file_indexer(l_pref)
+        AddHandler l_next.evt_indexation_ended_and_new_items_found, Sub() l_ended.Set()
+        l_next.add_root_folder(l_first)
+        Using l_dialog As New test_dialog
+            l_dialog.install()
+            l_next.analyse()
+            Assert.True(l_ended.WaitOne(60000))
+        End Using
+        Assert.Equal({"c.mp3"}, l_next.found.ToArray)
     End Sub
 
     <Fact>
