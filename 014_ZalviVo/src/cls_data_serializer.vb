@@ -62,7 +62,7 @@ Public Class cls_data_serializer
             If index_pipe > -1 Then
                 Dim type As String = e_data.Substring(0, index_pipe)
                 Dim data As String = ""
-                If e_data.Length > index_pipe + 1 Then
+                If e_data.Length > index_pipe + 1 OrElse type.ToLower = "system.string" Then
                     data = e_data.Substring(index_pipe + 1)
                     Select Case type.ToLower
                         Case "system.boolean"

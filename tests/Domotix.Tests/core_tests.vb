@@ -258,6 +258,13 @@ Public Class core_tests
     End Sub
 
     <Fact>
+    Public Sub data_serializer_gives_back_the_value_it_serialized()
+        For Each l_value As Object In {"", "salon", 12}
+            Assert.Equal(l_value, cls_data_serializer.unserialize(cls_data_serializer.serialize(l_value)))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub remote_action_reaches_the_handler_registered_through_cls_control()
         Dim l_actions As New List(Of String)
         ZalviVo.cls_control.add_action_received_handler("test", Sub(e_action) l_actions.Add(e_action))
