@@ -252,7 +252,7 @@ Public Class communication_module
             obj_communication.is_server = (mode.value = "server")
             Select Case mode.value.ToLower
                 Case "aucun"
-
+                    obj_communication.disconnect()
                 Case "client"
                     obj_communication.reset()
                 Case "server"

@@ -91,6 +91,11 @@ Public Class communication_tests
         For Each l_param As String() In {({"server_ip", "127.0.0.1"}), ({"server_port", port(2).ToString}), ({"client_port", port(1).ToString}), ({"network_name", "salon"}), ({"msg_format", "xml"}), ({"mode", "client"})}
             Assert.Equal(l_param(1), l_pref.get_param(l_param(0)))
         Next
+
+        ' Set to none, the module stops listening.
+        dialog.answers.Enqueue(0)
+        cls_binder.execute("communication_module.set_mode_value", "", Nothing)
+        Assert.True(test_env.wait_for(Function() Not test_env.listening(port(1))))
     End Sub
 
     <Theory, InlineData(0), InlineData(1)>
