@@ -220,15 +220,15 @@ Public Class cls_audio_player
                     Return False
                 Else
                     ' The 6 skips "file1=". For "[playlist]" newline "file1=abc" newline
-                    ' "title1=x", start is 17 and "title1=" is at 21, so the length is 21-17-1=3,
-                    ' giving "abc". The minus one drops the single character before "title1=".
+                    ' "title1=x", start is 17 and "title1=" is at 21, so the length is 21-17=4,
+                    ' giving "abc" once the line end before "title1=" (LF or CR LF) is trimmed.
                     Dim l_url_start As Integer = l_content.IndexOf("file1=") + 6
                     Dim l_url_to As Integer = l_content.IndexOf("title1=")
 
                     ' Requires "title1=" after "file1="; a missing or reordered pair returns
                     ' False.
                     If l_url_start < l_url_to Then
-                        Dim l_url As String = l_text.Substring(l_url_start, l_url_to - l_url_start - 1)
+                        Dim l_url As String = l_text.Substring(l_url_start, l_url_to - l_url_start).TrimEnd(ControlChars.Cr, ControlChars.Lf)
                         e_stream = BassWma.BASS_WMA_StreamCreateFile(l_url, 0, 0, 0)
                     Else
                         Return False

@@ -47,6 +47,13 @@ Public Class webradio_tests
         Assert.Equal("Highway", music_test_env.text("webradio", "current_title"))
         cls_binder.execute("webradio.play_url", "http://streams.webradio-service.example/Alto_FM.pls", Nothing)
         Assert.Equal("Open Window", music_test_env.text("webradio", "current_title"))
+        ' The directory's playlist ends its lines with CR LF: the player opens the address alone.
+        Dim l_stream As Integer
+        Dim l_info As New Un4seen.Bass.BASS_CHANNELINFO
+        Assert.True(New WellaVik.cls_audio_player(3).open("http://www.shoutcast.com/sbin/shoutcast-playlist.pls?rn=rock_legends&file=filename.pls", l_stream))
+        Un4seen.Bass.Bass.BASS_ChannelGetInfo(l_stream, l_info)
+        Un4seen.Bass.Bass.BASS_StreamFree(l_stream)
+        Assert.Equal("http://streams.webradio-service.example/rock_legends", l_info.filename)
         cls_binder.execute("webradio.play_url", "http://streams.webradio-service.example/Alto_FM.asx", Nothing)
         Assert.Equal("Nina Vale", music_test_env.text("webradio", "current_author"))
         cls_binder.execute("webradio.stop", Nothing, Nothing)

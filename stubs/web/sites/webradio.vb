@@ -6,7 +6,7 @@
 '''   case as a server reads it, or &lt;id&gt;.pls or &lt;id&gt;.asx for a playlist): an ICY stream
 '''   whose metadata names the song playing;
 ''' - the station directory (www.shoutcast.com): a search page in the form the search reads, and the
-'''   playlist of each station.
+'''   playlist of each station, written with Windows line ends (CR LF).
 ''' </summary>
 Public Class webradio
     Inherits cls_site
@@ -50,7 +50,7 @@ Public Class webradio
             Case "streams.webradio-service.example"
                 If l_path.EndsWith(".pls") Then
                     Dim l_station As XmlElement = find("id", Path.GetFileNameWithoutExtension(l_path))
-                    If Not IsNothing(l_station) Then Return playlist(l_station)
+                    If Not IsNothing(l_station) Then Return playlist(l_station, vbLf)
                 ElseIf l_path.EndsWith(".asx") Then
                     Dim l_station As XmlElement = find("id", Path.GetFileNameWithoutExtension(l_path))
                     If Not IsNothing(l_station) Then Return New cls_response(200, "video/x-ms-asf", "<ASX version=""3.0"">" & vbLf & "<Entry><Title>" & _
@@ -63,7 +63,7 @@ Public Class webradio
                 If l_path = "/directory/" Then Return directory(e_request.query("s"))
                 If l_path = "/sbin/shoutcast-playlist.pls" Then
                     Dim l_station As XmlElement = find("id", e_request.query("rn"))
-                    If Not IsNothing(l_station) Then Return playlist(l_station)
+                    If Not IsNothing(l_station) Then Return playlist(l_station, vbCrLf)
                 End If
         End Select
         Return not_found(e_request)
@@ -87,9 +87,9 @@ Public Class webradio
         Return "<" & e_name & ">" & Security.SecurityElement.Escape(e_value) & "</" & e_name & ">"
     End Function
 
-    Private Shared Function playlist(ByVal e_station As XmlElement) As cls_response
-        Return New cls_response(200, "audio/x-scpls", "[playlist]" & vbLf & "NumberOfEntries=1" & vbLf & "File1=" & streams & e_station.GetAttribute("id") & vbLf & _
-            "Title1=" & e_station.GetAttribute("name") & vbLf & "Length1=-1" & vbLf & "Version=2" & vbLf)
+    Private Shared Function playlist(ByVal e_station As XmlElement, ByVal e_line_end As String) As cls_response
+        Return New cls_response(200, "audio/x-scpls", ("[playlist]" & vbLf & "NumberOfEntries=1" & vbLf & "File1=" & streams & e_station.GetAttribute("id") & vbLf & _
+            "Title1=" & e_station.GetAttribute("name") & vbLf & "Length1=-1" & vbLf & "Version=2" & vbLf).Replace(vbLf, e_line_end))
     End Function
 
     ''' <summary>
