@@ -147,7 +147,7 @@ Public Class cls_film_search
             End Select
 
             'get list of new films
-            url = "http://www.allocine.fr/film/agenda_gen_date=" & date_to_search.ToShortDateString & ".html"
+            url = "http://www.allocine.fr/film/agenda_gen_date=" & date_to_search.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & ".html"
             date_str = cls_http.get_url(url)
             movies = New cls_movie_list
 

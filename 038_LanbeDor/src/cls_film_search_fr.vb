@@ -128,9 +128,8 @@ Partial Public Class cls_film_search_fr
         Loop Until l_date.DayOfWeek = DayOfWeek.Wednesday
     End Select
 
-    ' ToShortDateString follows the current culture, so the date format in this URL depends on
-    ' the machine's culture settings.
-    Dim l_url As String = "http://www.allocine.fr/film/agenda_gen_date=" & l_date.ToShortDateString & ".html"
+    ' The site's dates are day first (dd/MM/yyyy), whatever the machine's culture.
+    Dim l_url As String = "http://www.allocine.fr/film/agenda_gen_date=" & l_date.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & ".html"
 
     'download movies for this page
     Dim l_html As String = cls_http.instance.get_url(l_url)

@@ -67,7 +67,9 @@ Public Class cinema_tests
 
     <Fact>
     Public Sub the_films_of_this_week_of_next_week_and_of_a_cinema_are_listed()
+        Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("en-US")
         Dim l_films As col_listview_data = films("current_week")
+        Globalization.CultureInfo.DefaultThreadCurrentCulture = Nothing
         Assert.Equal({"Le Grand Voyage", "Cosmos 2050", "Les Vacances de Léon"}, column(l_films, "list_item_title"))
         Assert.Equal("Sorties de la semaine", CType(cls_binder.get_property("cinema", "current_cinema"), cls_property_string).value)
         Dim l_film As cls_listview_data = l_films(0)

@@ -89,12 +89,12 @@ Public Class allocine
     End Function
 
     ''' <summary>
-    ''' Weeks from this week to the Wednesday e_date names, written in whichever short date form
-    ''' the program's culture gives (day or month first); 99 for a date that names no Wednesday.
+    ''' Weeks from this week to the Wednesday e_date names, written as the site writes its dates
+    ''' (dd/MM/yyyy); 99 for a date that names no Wednesday.
     ''' </summary>
     Private Shared Function week_of(ByVal e_date As String) As Integer
         Dim l_this_wednesday As Date = Today.AddDays(-((Today.DayOfWeek - DayOfWeek.Wednesday + 7) Mod 7))
-        For Each l_format As String In New String() {"d/M/yyyy", "M/d/yyyy", "yyyy-M-d", "d.M.yyyy"}
+        For Each l_format As String In New String() {"dd/MM/yyyy"}
             Dim l_date As Date
             If Date.TryParseExact(e_date, l_format, CultureInfo.InvariantCulture, DateTimeStyles.None, l_date) AndAlso l_date.DayOfWeek = DayOfWeek.Wednesday Then
                 Return CInt(Math.Round((l_date - l_this_wednesday).TotalDays / 7))
