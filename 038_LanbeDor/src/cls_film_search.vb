@@ -277,6 +277,7 @@ Public Class cls_film_search
         Dim i As Integer
         Dim m As Match
         Dim x As cls_movie_list
+        Dim page_films As New cls_movie_list
         Dim f1 As cls_movie_tags
         Dim s As String
 
@@ -302,6 +303,7 @@ Public Class cls_film_search
             If r_test.IsMatch(data) Then
                 For Each m In r_test.Matches(data)
                     f1 = set_informations(CInt(m.Groups(1).Value))
+                    page_films.add(f1)
                     If Not IsNothing(f1.title) AndAlso f1.title.Length > 0 Then
                         x.add(f1)
                     End If
@@ -313,9 +315,10 @@ Public Class cls_film_search
             'get only 1st occurence : for the moment
             '--------------------------------------------------------------------
             p1 = 1 : p2 = 1 : i = 0
-            Do While p1 > 0 And i < x.Count
-                ' Showtime blocks are handed out in page order to the films kept in x, one block
-                ' per film. The search stops once every film has one or no further block is found.
+            Do While p1 > 0 And i < page_films.Count
+                ' Showtime blocks are handed out in page order to the films listed on the page, one
+                ' block per film, so a film left out of x for want of a title still takes its block.
+                ' The search stops once every film has one or no further block is found.
                 p1 = data.IndexOf("<tr><td style=""padding: 0 5 5 5"" colspan=""2"" bgcolor=""#F4F4F4"">", p1)
                 If p1 >= 0 Then
                     p2 = data.IndexOf("<td style=""padding: 10 10 10 0;", p1)
@@ -325,14 +328,14 @@ Public Class cls_film_search
                         s = data.Substring(p1, p2 - p1).Replace("|", " - ")
                         s = cls_http.replace_html_entities(s)
                         s = cls_http.remove_html_tags(s)
-                        x(i).cinema_hours = s
-                        x(i).cinema = e_cinema_name
+                        page_films(i).cinema_hours = s
+                        page_films(i).cinema = e_cinema_name
                         i += 1
                     End If
                     ' The next search starts at the end of the block just read, so the same block
                     ' is never matched twice.
                     p1 = p2
-                    If i >= x.Count Then Exit Do
+                    If i >= page_films.Count Then Exit Do
                 End If
             Loop
 

@@ -161,6 +161,7 @@ Partial Public Class cls_film_search_fr
   Public Overrides Function get_cinema_films(ByVal e_cine As cls_cinema) As cls_movie_list
 
     Dim l_list As New cls_movie_list
+    Dim l_page_films As New cls_movie_list
 
     ' Results are cached per cinema code for the life of this object.
     If Me.h_film_cache.ContainsKey(e_cine.code) Then
@@ -185,6 +186,7 @@ Partial Public Class cls_film_search_fr
       For Each l_match As Match In l_reg.Matches(l_html)
 
         Dim l_movie_tags As cls_movie_tags = set_informations(CInt(l_match.Groups(1).Value))
+        l_page_films.add(l_movie_tags)
         If Not IsNothing(l_movie_tags.title) AndAlso l_movie_tags.title.Length > 0 Then
           l_list.add(l_movie_tags)
         End If
@@ -227,11 +229,11 @@ Partial Public Class cls_film_search_fr
 
           'assign information
           If l_day >= Weekday(System.DateTime.Now, FirstDayOfWeek.Sunday) Then
-            ' The film number from the id is used as an index into l_list, so it must follow the
-            ' page's film order. Indexes past the end are skipped.
-            If l_film < l_list.Count Then
-              l_list.item(l_film).cinema = e_cine.name
-              l_list.item(l_film).cinema_hours &= WeekdayName(l_day, True, FirstDayOfWeek.Sunday) & ": " & l_hours & vbCrLf
+            ' The film number from the id is the film's place on the page, so it indexes every
+            ' film listed, those left out for want of a title too. Indexes past the end are skipped.
+            If l_film < l_page_films.Count Then
+              l_page_films.item(l_film).cinema = e_cine.name
+              l_page_films.item(l_film).cinema_hours &= WeekdayName(l_day, True, FirstDayOfWeek.Sunday) & ": " & l_hours & vbCrLf
             End If
           End If
         End If
