@@ -201,7 +201,7 @@ Public Class cls_film_search_es
     Dim l_url As String = "http://es.movies.yahoo.com/salas-cine/" & l_alphabet(l_letter_choice).ToString & "/index.html"
     Dim l_html As String = cls_http.instance.get_url(l_url)
     get_town_list(l_list, l_url)
-    Dim l_reg As New Regex("<a href='/salas-cine/a/index-(\d*).html'>(\d*)</a>", RegexOptions.IgnoreCase)
+    Dim l_reg As New Regex("<a href='/salas-cine/" & l_alphabet(l_letter_choice).ToString & "/index-(\d*).html'>(\d*)</a>", RegexOptions.IgnoreCase)
 
     'loading list of cities for each region
     If l_reg.IsMatch(l_html) Then

@@ -126,7 +126,7 @@ Public Class cinema_tests
             Assert.Equal({"La última marea"}, column(films("next_week"), "list_item_title").Select(Function(t) t.Trim))
 
             dialog.choices.Clear()
-            For Each l_choice As Integer In {5, 12, 0, 1}
+            For Each l_choice As Integer In {5, 12, 1, 1}
                 dialog.choices.Enqueue(l_choice)
             Next
             cls_binder.execute("cinema.set_cinemas", Nothing, Nothing)

@@ -3,8 +3,8 @@ Imports System.Drawing
 ''' <summary>
 ''' The Spanish cinema site (es.movies.yahoo.com, its posters on eur.i1.yimg.com), from the files of
 ''' data\yahoo_es: films.txt (each film's page, its photo page, this week's and next week's
-''' releases), towns.txt (the towns by first letter) and cinemas.txt (a town's cinemas and each
-''' cinema's films).
+''' releases), towns.txt (the towns by first letter, over the letter's numbered index pages) and
+''' cinemas.txt (a town's cinemas and each cinema's films).
 ''' </summary>
 Public Class yahoo_es
     Inherits cls_site
@@ -31,11 +31,16 @@ Public Class yahoo_es
             Next
             l_html.Append("</dl>")
         ElseIf l_parts(0) = "salas-cine" And l_parts.Length = 3 Then
+            Dim l_page As String = If(l_last = "index.html", "1", l_last.Replace("index-", "").Replace(".html", ""))
+            Dim l_towns As List(Of String()) = load("towns.txt").FindAll(Function(t) t(0).StartsWith(l_parts(1).ToLower))
             l_html.Append("<title>Salas de cine - Yahoo! Cine</title></head><body><ul>")
-            For Each l_town As String() In load("towns.txt").FindAll(Function(t) t(0).StartsWith(l_parts(1).ToLower))
+            For Each l_town As String() In l_towns.FindAll(Function(t) If(t.Length > 2, t(2), "1") = l_page)
                 l_html.Append("<li><a href='/cartelera/" & l_town(0)(0) & "/" & l_town(0) & "/all-movies.html'>" & l_town(1) & "</a></li>" & vbLf)
             Next
             l_html.Append("</ul>")
+            For Each l_other As String In l_towns.Where(Function(t) t.Length > 2).Select(Function(t) t(2)).Distinct
+                l_html.Append("<a href='/salas-cine/" & l_parts(1).ToLower & "/index-" & l_other & ".html'>" & l_other & "</a> ")
+            Next
         ElseIf l_parts(0) = "cartelera" And l_last = "all-movies.html" Then
             l_html.Append("<title>Cartelera - Yahoo! Cine</title></head><body>")
             For Each l_cinema As String() In load("cinemas.txt").FindAll(Function(c) c(1) = l_parts(2))
