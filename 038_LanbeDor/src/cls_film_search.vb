@@ -29,7 +29,7 @@ Public Class cls_film_search
         data = cls_http.get_url(url)
         movies = New cls_movie_list
 
-        r_test = New Regex("<a href=""/film/fichefilm_gen_cfilm=(\d*).html"" class=""link1"">(.*)</a>", RegexOptions.Singleline)
+        r_test = New Regex("<a href=""/film/fichefilm_gen_cfilm=(\d*).html"" class=""link1"">(.*?)</a>", RegexOptions.Singleline)
         ' With no match the list comes back empty, never Nothing.
         If r_test.IsMatch(data) Then
             For Each m In r_test.Matches(data)
