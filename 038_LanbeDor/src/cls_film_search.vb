@@ -226,8 +226,10 @@ Public Class cls_film_search
         data = cls_http.get_url(url)
 
         ' The search is limited to the codepostal select so that options from other selects on the
-        ' page are not picked up.
+        ' page are not picked up; a page without it (empty after a failed download) gives no
+        ' department.
         p1 = data.IndexOf("<select name=""codepostal"">")
+        If p1 < 0 Then Return New ArrayList
         p2 = data.IndexOf("</select>", p1)
         data = data.Substring(p1, p2 - p1)
 
