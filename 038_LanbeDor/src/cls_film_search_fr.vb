@@ -72,7 +72,7 @@ Partial Public Class cls_film_search_fr
     'director
     Dim l_start As Integer = l_html.IndexOf("<h4>Réalisé par") + Len("<h4>Réalisé par")
     Dim l_end As Integer = l_html.IndexOf("</h4>", l_start)
-    If (l_start < l_end) Then
+    If l_start >= Len("<h4>Réalisé par") And l_start < l_end Then
       l_tags.realisator = cls_http.remove_html_tags(l_html.Substring(l_start, l_end - l_start)).Trim(" ")
     End If
 

@@ -87,6 +87,7 @@ Public Class cinema_tests
             Assert.Contains(": 17:00, ", l_films(1).get_info("list_item_cinema_hours"))
             Assert.StartsWith(WeekdayName(Weekday(Now), True, FirstDayOfWeek.Sunday) & ": ", l_films(1).get_info("list_item_cinema_hours"))
             Assert.Null(l_films(1).get_info("list_item_img"))
+            Assert.Null(l_films(1).get_info("list_item_director"))
             test_env.restart("cinema")
         Next
         Assert.StartsWith(WeekdayName(Weekday(Now), True, FirstDayOfWeek.Sunday) & ": 14:00, ", films("0005").Cast(Of cls_listview_data).Single.get_info("list_item_cinema_hours"))

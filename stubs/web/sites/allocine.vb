@@ -32,7 +32,7 @@ Public Class allocine
             If l_film(9) = "1" Then l_html.Append("<td valign=""top"" width=""120""> <img src=""http://images.allocine.fr/medias/affiches/" & l_film(0) & ".jpg"" border=""0"" alt="""" class=""affichette"" /></td>")
             l_html.Append("<td><h4>Genre : <a href=""/film/alaffiche_genre_gen_genre=" & l_film(0) & "&genretxt=" & l_film(3).ToLower.Replace(" ", "") & ".html"" class=""link1"">" & l_film(3) & "</a></h4>" & _
                 "<h4>Durée : " & l_film(4) & "</h4>" & vbLf & "<h4>Année de production : " & l_film(5) & "</h4>" & vbLf & _
-                "<h4>Réalisé par <a href=""/personne/fichepersonne_gen_cpersonne=1.html"" class=""link1"">" & l_film(6) & "</a></h4>" & _
+                If(l_film(6) = "", "", "<h4>Réalisé par <a href=""/personne/fichepersonne_gen_cpersonne=1.html"" class=""link1"">" & l_film(6) & "</a></h4>") & _
                 "<h4>Avec " & l_film(7) & "&nbsp;&nbsp;<a href=""/film/casting_gen_cfilm=" & l_film(0) & ".html"">plus...</a></h4></td></tr>" & vbLf & _
                 "<tr><td valign=""top"" style=""padding:10 0 0 0""><div align=""justify""><h4>" & l_film(8) & "</h4></div></td></tr></table>")
         ElseIf l_path.StartsWith("/recherche/") Then
