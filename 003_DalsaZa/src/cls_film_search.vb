@@ -20,7 +20,7 @@ Public Class cls_film_search
         Dim html As String = cls_http.get_url(url)
         Dim ret As cls_movie_list = New cls_movie_list
 
-        Dim reg As Text.RegularExpressions.Regex = New Text.RegularExpressions.Regex("<a href=""/film/fichefilm_gen_cfilm=(\d*).html"" class=""link1"">(.*)</a>", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        Dim reg As Text.RegularExpressions.Regex = New Text.RegularExpressions.Regex("<a href=""/film/fichefilm_gen_cfilm=(\d*).html"" class=""link1"">(.*?)</a>", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         ' With no matching link the list is returned empty.
         If reg.IsMatch(html) Then
             Dim match As Text.RegularExpressions.Match
@@ -134,9 +134,8 @@ Public Class cls_film_search
                 Loop While dte.DayOfWeek <> DayOfWeek.Wednesday
         End Select
 
-        ' ToShortDateString follows the machine's culture, so the date format in the URL
-        ' depends on regional settings.
-        Dim url As String = "http://www.allocine.fr/film/agenda_gen_date=" & dte.ToShortDateString & ".html"
+        ' The site's dates are day first (dd/MM/yyyy), whatever the machine's culture.
+        Dim url As String = "http://www.allocine.fr/film/agenda_gen_date=" & dte.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & ".html"
         Dim html As String = cls_http.get_url(url)
         Dim ret As cls_movie_list = New cls_movie_list
 
