@@ -193,6 +193,8 @@ Public Class cls_control_program_grid : Inherits cls_control
             channel_count = channel_list.Count
         End If
         If (channel_count = 0) Then Return
+        ' More rows, in a taller grid, scroll the window back so the last row is the last channel.
+        If channel_start + channel_count > channel_list.Count Then channel_start = channel_list.Count - channel_count
         ' Spreads leftover height evenly between rows. For example, height 600, hour_height 40,
         ' top margin 10 and channel_height 80 gives 550 \ 80 = 6 rows and 70 / 6 = 11.67, which is
         ' stored as 12. When channel_count is 0 this returns first and the old margin stays.
@@ -410,7 +412,8 @@ Public Class cls_control_program_grid : Inherits cls_control
     Public Overrides Sub update_my_information(ByVal e_name As String, ByRef e_value As Object)
         MyBase.update_my_information(e_name, e_value)
         ' Only a col_listview_data value rebuilds channels and time bounds, and starts the hours
-        ' again at the current hour. channel_start and the selection are not reset.
+        ' again at the current hour. The selection is not reset, and channel_start is kept but
+        ' brought back inside a shorter channel list.
         If TypeOf e_value Is col_listview_data Then
             _hour_start = Today.AddHours(Now.Hour)
             ' Sentinels. On an empty list they stay at MaxValue and MinValue, so both hour moves
@@ -453,6 +456,8 @@ Public Class cls_control_program_grid : Inherits cls_control
 
             ' Sorts by list_item_channel_index through cls_chan.CompareTo.
             Me.channel_list.Sort()
+            If channel_count > channel_list.Count Then channel_count = channel_list.Count
+            channel_start = _channel_start
             Me.has_changes = True
         End If
     End Sub

@@ -249,6 +249,33 @@ Public Class tv_tests
                                                                               End Function), Object())
         Assert.Equal(l_blocks(0), l_blocks(1))
         Assert.Equal(2, CInt(test_env.field(l_grid, "_current_channel")))
+        ' Scrolled down to the last of 20 channels, the grid draws taller; scrolled down again, it
+        ' takes a guide of one channel and the down key before it draws again.
+        Dim l_guide As Func(Of Integer, col_listview_data) = Function(e_count)
+                                                                 Dim l_list As New col_listview_data
+                                                                 For l_i As Integer = 1 To e_count
+                                                                     l_list.add(New cls_listview_data With {.t_info = New Hashtable From {{"list_item_channel_index", l_i}, {"list_item_channel", "c" & l_i}, {"list_item_start", Now}, {"list_item_stop", Now.AddHours(1)}, {"list_item_num", l_i}}})
+                                                                 Next
+                                                                 Return l_list
+                                                             End Function
+        AlriLor.cls_navigator.main_form.Invoke(Sub()
+                                                   Dim l_draw As Action(Of Integer) = Sub(e_height)
+                                                                                          Using l_bitmap As New Drawing.Bitmap(l_grid.size.Width, e_height), l_g As Drawing.Graphics = Drawing.Graphics.FromImage(l_bitmap)
+                                                                                              l_grid.draw(l_g, New Drawing.Rectangle(0, 0, l_grid.size.Width, e_height))
+                                                                                          End Using
+                                                                                      End Sub
+                                                   Dim l_last As Action = Sub() l_grid.GetType.GetProperty("current_channel", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(l_grid, 19)
+                                                   l_grid.update_my_information("", l_guide(20))
+                                                   l_draw(l_grid.size.Height)
+                                                   l_last()
+                                                   l_draw(l_grid.size.Height * 2)
+                                                   l_draw(l_grid.size.Height)
+                                                   l_last()
+                                                   l_grid.update_my_information("", l_guide(1))
+                                                   CType(l_grid, AlriLor.cls_control_program_grid).down(Nothing, Nothing)
+                                                   l_draw(l_grid.size.Height)
+                                               End Sub)
+        Assert.Equal(1, CType(test_env.field(l_grid, "displayed_programs_list"), col_listview_data).Count)
         cls_binder.execute("navigator.show_screen", "home_menu", Nothing)
     End Sub
 
