@@ -398,6 +398,13 @@ Implements i_dialog, IDisposable
         shortcut.message.value = e_msg
         shortcut.has_finish = False
         cls_navigator.open_dialog("dialog_shortcut**", Nothing)
+        ' The lists open on the default's modifier (a leading +, ^ or %) and key, else on Aucun and
+        ' the first key, not on the previous call's choice.
+        Dim l_modifier As Integer = If(e_default_shortcut = "", -1, "+^%".IndexOf(e_default_shortcut.Chars(0)))
+        shortcut.list_keys.value.selected_index = 0
+        shortcut.list_keys.select_from_criteria("list_item_value=" & e_default_shortcut.Substring(If(l_modifier > -1, 1, 0)), Nothing)
+        cls_navigator.execute_screen_function("screen.dialog_shortcut.option.select_index", CStr(l_modifier + 1), "")
+        cls_navigator.execute_screen_function("screen.dialog_shortcut.keys.select_index", CStr(shortcut.list_keys.value.selected_index), "")
         Do Until shortcut.has_finish = True
             Application.DoEvents()
         Loop

@@ -129,6 +129,9 @@ Public Class main_program_tests
         Assert.Equal("/tmp", answer(Function() l_dialog.show_directory_selector("?"), "dialog_directory_selector", calls("dialog_directory_selector.validate|/tmp")))
         Assert.Equal("", answer(Function() l_dialog.show_file_selector("?"), "dialog_file_selector", calls("dialog_file_selector.cancel|")))
         Assert.Equal("/tmp/a.png", answer(Function() l_dialog.show_image_selector("?"), "dialog_image_selector", calls("dialog_image_selector.validate|/tmp/a.png")))
+        ' The shortcut dialog opens on its default, and with none on Aucun and A, not on the last choice.
+        Assert.Equal("^C", answer(Function() l_dialog.show_shortcut("?", "^C"), "dialog_shortcut", calls("dialog_shortcut.validate|")))
+        Assert.Equal("A", answer(Function() l_dialog.show_shortcut("?", ""), "dialog_shortcut", calls("dialog_shortcut.validate|")))
         answer(Function() As Boolean
                    l_dialog.show_info("!")
                    Return True
