@@ -43,6 +43,7 @@ Public Class col_condition
             Dim l_condition As cls_condition
             Dim l_source_name As String
             Dim l_source_type As String
+            Dim l_equal As Object
             For Each l_condition In InnerList
                 ' The whole expression is read as one source name, so "{temp}" looks up "temp".
                 l_source_name = l_condition.expression.Replace("{", "").Replace("}", "") ' on parse le nom de la source
@@ -65,17 +66,18 @@ Public Class col_condition
                                     Return l_condition.reverse
                                 End If
                             Case Else
-                                ' This stores "" on the condition object itself, so later
-                                ' evaluations also compare against "".
-                                If IsNothing(l_condition.equal) Then
-                                    l_condition.equal = ""
+                                ' A condition without equal compares against "", held in l_equal
+                                ' so the condition itself is left unchanged for later evaluations.
+                                l_equal = l_condition.equal
+                                If IsNothing(l_equal) Then
+                                    l_equal = ""
                                 End If
                                 ' Values are compared as text, so 1 and "1" match. With reverse
                                 ' set, the values must differ.
-                                If Not l_condition.reverse And e_h_sources.item(l_source_name).value.ToString <> l_condition.equal.ToString Then
+                                If Not l_condition.reverse And e_h_sources.item(l_source_name).value.ToString <> l_equal.ToString Then
                                     Return False
                                 End If
-                                If l_condition.reverse And e_h_sources.item(l_source_name).value.ToString = l_condition.equal.ToString Then
+                                If l_condition.reverse And e_h_sources.item(l_source_name).value.ToString = l_equal.ToString Then
                                     Return False
                                 End If
                         End Select

@@ -389,6 +389,14 @@ Public Class main_program_tests
         l_hidden.init_from_node(l_doc.DocumentElement, "/skin")
         cls_binder.bind_control_to_src(l_hidden)
         Assert.False(l_hidden.conditions.condition_is_satisfied)
+        ' A condition on a missing value, unmet once by a text, is met when its source is null again.
+        Dim l_conditions As New col_condition
+        l_conditions.add(New cls_condition("{v}", "nothing"))
+        Dim l_sources As New col_source
+        l_sources.add("v", "x")
+        Assert.False(l_conditions.evaluate_conditions(l_sources))
+        l_sources.item("v").value = Nothing
+        Assert.True(l_conditions.evaluate_conditions(l_sources))
 
         ' "back" at the initial path, before any goto, goes to the top level.
         l_doc.LoadXml("<c enable_explorer='1' initial_path='/tmp'><domotix_source value='{v}'/></c>")
