@@ -1127,13 +1127,13 @@ Public Class cls_control_listview
 
         If main_list_item = "" Then Return
 
-        ' select_index is given the item's stored index field. That is its position in load order,
-        ' which can differ from its position in displayed_data after filtering or sorting.
+        ' select_index is given the item's position in displayed_data, not its stored index field
+        ' (its position in load order), which differs after filtering or sorting.
         For Each item As cls_listview_data In displayed_data
             ' The item text is lowercased, and t_keys holds only lowercase letters, so the match
             ' ignores case.
             If Not IsNothing(item.t_info(main_list_item)) AndAlso item.t_info(main_list_item).ToString.ToLower.StartsWith(e_letter) Then
-                select_index(item.index, Nothing)
+                select_index(CType(displayed_data, IList).IndexOf(item), Nothing)
                 Return
             End If
         Next

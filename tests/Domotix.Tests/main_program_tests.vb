@@ -404,6 +404,12 @@ Public Class main_program_tests
         l_list.init_from_node(l_doc.DocumentElement, "/skin")
         l_list.back(Nothing, Nothing)
         Assert.Equal("", CType(test_env.field(l_list, "current_path"), ZalviVo.DomotixProperties.cls_property_string).value)
+        ' Sorted, the key 2 selects the item shown first with an a.
+        l_doc.LoadXml("<c enable_sort='1' sort_property='list_item_text' sort_order='ascending'><content>" & String.Concat("dbac".Select(Function(e_c) "<i><info type='text' name='text' value='" & e_c & "'/></i>")) & "</content></c>")
+        l_list = New cls_control_listview("s", "m", Nothing)
+        l_list.init_from_node(l_doc.DocumentElement, "/skin")
+        l_list.do_number("2", Nothing)
+        Assert.Equal(0, l_list.current_index)
     End Sub
 
 End Class
