@@ -818,11 +818,12 @@ Public Class cls_control_listview
 
     Public Sub select_next_page(ByVal e_param As Object, ByVal e_param2 As Object)
         ' Example: at index 0 with 5 items shown and 12 in the list, 0+5 <= 12, so the selection
-        ' moves to index 4.
+        ' moves to index 4. If fewer than a page of items lie after the selection, it goes to the
+        ' last item.
         If _current_index.value + _displayed_item_count.value <= _item_count.value Then
             current_index = _current_index.value + _displayed_item_count.value - 1
         Else
-            current_index = _item_count.value - _displayed_item_count.value
+            current_index = _item_count.value - 1
         End If
 
     End Sub

@@ -404,12 +404,17 @@ Public Class main_program_tests
         l_list.init_from_node(l_doc.DocumentElement, "/skin")
         l_list.back(Nothing, Nothing)
         Assert.Equal("", CType(test_env.field(l_list, "current_path"), ZalviVo.DomotixProperties.cls_property_string).value)
-        ' Sorted, the key 2 selects the item shown first with an a.
+        ' Sorted, the key 2 selects the item shown first with an a, and the next page, when less than
+        ' a page follows, goes to the last item.
         l_doc.LoadXml("<c enable_sort='1' sort_property='list_item_text' sort_order='ascending'><content>" & String.Concat("dbac".Select(Function(e_c) "<i><info type='text' name='text' value='" & e_c & "'/></i>")) & "</content></c>")
         l_list = New cls_control_listview("s", "m", Nothing)
         l_list.init_from_node(l_doc.DocumentElement, "/skin")
         l_list.do_number("2", Nothing)
         Assert.Equal(0, l_list.current_index)
+        CType(test_env.field(l_list, "_displayed_item_count"), ZalviVo.DomotixProperties.cls_property_integer).value = 3
+        l_list.current_index = 2
+        l_list.select_next_page(Nothing, Nothing)
+        Assert.Equal(3, l_list.current_index)
     End Sub
 
 End Class
