@@ -238,45 +238,50 @@ Private Sub timer_Tick(ByVal state As Object)
         If Not IsNothing(obj_pop) Then
             is_downloading_mail = True
 
-            Me.state.value = "Vérification des messages..."
-            ' A negative result means failure; otherwise messages i down to 1 are fetched, newest
-            ' first, using POP3's 1-based numbering.
-            Dim i As Integer = obj_pop.Connect(pop.value, login.value, password.value, port.value)
-            If i > -1 Then
+            Try
+                Me.state.value = "Vérification des messages..."
+                ' A negative result means failure; otherwise messages i down to 1 are fetched, newest
+                ' first, using POP3's 1-based numbering.
+                Dim i As Integer = obj_pop.Connect(pop.value, login.value, password.value, port.value)
+                If i > -1 Then
 
-                Dim j As Integer
-                Dim msg As cls_msg
-                For j = i To 1 Step -1
+                    Dim j As Integer
+                    Dim msg As cls_msg
+                    For j = i To 1 Step -1
 
-                    Me.state.value = "Récupération des messages (" & j & " / " & i & ")"
-                    msg = cls_msg.CreateFromText(obj_pop.GetMessage(j))
+                        Me.state.value = "Récupération des messages (" & j & " / " & i & ")"
+                        msg = cls_msg.CreateFromText(obj_pop.GetMessage(j))
 
-                    If obj_lib.mail_exists(msg) Then
-                        ' Stops at the first stored message: the older ones are stored too.
-                        Exit For
-                    Else
-                        msg.set_attachment_list()
-                        If obj_lib.insert_mail(msg) Then
-                            ' Listing, the alert and new_mail happen only when the insert
-                            ' succeeds; the unread count is refreshed either way.
-                            add_msg_to_list(msg)
+                        If obj_lib.mail_exists(msg) Then
+                            ' Stops at the first stored message: the older ones are stored too.
+                            Exit For
+                        Else
+                            msg.set_attachment_list()
+                            If obj_lib.insert_mail(msg) Then
+                                ' Listing, the alert and new_mail happen only when the insert
+                                ' succeeds; the unread count is refreshed either way.
+                                add_msg_to_list(msg)
 
-                            cls_binder.dialog_manager.show_alert(Nothing, "Nouveau message de " & msg.From, 5)
-                            Me.raise_event("new_mail", "")
+                                cls_binder.dialog_manager.show_alert(Nothing, "Nouveau message de " & msg.From, 5)
+                                Me.raise_event("new_mail", "")
 
+                            End If
+                            new_message_count.value = obj_lib.get_unread_msg_count
                         End If
-                        new_message_count.value = obj_lib.get_unread_msg_count
-                    End If
 
-                Next
+                    Next
 
-                ' Reached after Exit For as well, so the session is always closed after a
-                ' successful connect.
-                obj_pop.Quit()
-                Me.state.value = "Mise à jour terminée"
-            Else
+                    ' Reached after Exit For as well, so the session is always closed after a
+                    ' successful connect.
+                    obj_pop.Quit()
+                    Me.state.value = "Mise à jour terminée"
+                Else
+                    Me.state.value = "Communication avec le serveur impossible !"
+                End If
+            Catch ex As Exception
+                cls_log.log(cls_log.enum_log_criticity.error, "Impossible de récupérer les messages POP : " & ex.Message)
                 Me.state.value = "Communication avec le serveur impossible !"
-            End If
+            End Try
 
             is_downloading_mail = False
         End If

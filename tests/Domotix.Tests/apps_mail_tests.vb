@@ -81,6 +81,13 @@ Public Class apps_mail_tests
         ' A line that begins with "." comes back as it was written, though the server doubles the dot,
         ' and the body keeps its last character.
         Assert.EndsWith(vbLf & ".net tout neuf." & vbCrLf, CStr(messages(1).t_info("list_item_body")))
+        ' A message the fetch can't read fails that fetch only: the next one runs.
+        File.WriteAllText(Path.Combine(mailbox, "3.eml"), "Subject: Sans corps" & vbLf)
+        cls_binder.execute("mail.connect", Nothing, Nothing)
+        Assert.True(test_env.wait_for(Function() state() = "Communication avec le serveur impossible !"))
+        File.Delete(Path.Combine(mailbox, "3.eml"))
+        cls_binder.execute("mail.connect", Nothing, Nothing)
+        Assert.True(test_env.wait_for(Function() state() = "Mise à jour terminée"))
 
         Dim l_pref As New DomotixTools.cls_pref(Path.Combine(Application.StartupPath, "pref/mail/pref_mail.xml"))
         Assert.Equal("127.0.0.1", l_pref.get_param("pop"))
