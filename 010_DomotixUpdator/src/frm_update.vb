@@ -15,52 +15,56 @@ Public Class frm_update
         ' This constructor overwrites any log left by an earlier run.
         tw = New IO.StreamWriter(Application.StartupPath() & "\update_log.txt")
 
-        tw.WriteLine(Date.Now & " - Répertoire source: " & dir_source)
-        tw.WriteLine(Date.Now & " - Répertoire cible: " & dir_target)
+        Try
+            tw.WriteLine(Date.Now & " - Répertoire source: " & dir_source)
+            tw.WriteLine(Date.Now & " - Répertoire cible: " & dir_target)
 
-        ' Pauses 10 seconds before any Domotix process is closed or killed.
-        Threading.Thread.Sleep(10000)
+            ' Pauses 10 seconds before any Domotix process is closed or killed.
+            Threading.Thread.Sleep(10000)
 
-        Dim proc As System.Diagnostics.Process
-        Dim list As System.Diagnostics.Process()
-        Dim l_kill_failed As Boolean = False
+            Dim proc As System.Diagnostics.Process
+            Dim list As System.Diagnostics.Process()
+            Dim l_kill_failed As Boolean = False
 
-        list = System.Diagnostics.Process.GetProcessesByName("AlriLor")
-
-        ' Queries again after each pass and only leaves once no Domotix process remains, or after a
-        ' pass where one could not be ended.
-        Do Until list.Length <= 0 Or l_kill_failed
-            For Each proc In list
-                Try
-                    proc.CloseMainWindow()
-                    ' Kill follows without waiting, so the process ends even if it ignores the
-                    ' close request.
-                    proc.Kill()
-                    proc.WaitForExit()
-                Catch ex As Exception
-                    tw.WriteLine(Date.Now & " - Impossible de killer le process domotix : " & ex.Message)
-                    l_kill_failed = True
-                End Try
-            Next
             list = System.Diagnostics.Process.GetProcessesByName("AlriLor")
-        Loop
 
-        If Not l_kill_failed Then tw.WriteLine(Date.Now & " - Domotix a bien été tué :)")
-        Application.DoEvents()
+            ' Queries again after each pass and only leaves once no Domotix process remains, or after a
+            ' pass where one could not be ended.
+            Do Until list.Length <= 0 Or l_kill_failed
+                For Each proc In list
+                    Try
+                        proc.CloseMainWindow()
+                        ' Kill follows without waiting, so the process ends even if it ignores the
+                        ' close request.
+                        proc.Kill()
+                        proc.WaitForExit()
+                    Catch ex As Exception
+                        tw.WriteLine(Date.Now & " - Impossible de killer le process domotix : " & ex.Message)
+                        l_kill_failed = True
+                    End Try
+                Next
+                list = System.Diagnostics.Process.GetProcessesByName("AlriLor")
+            Loop
 
-        tw.WriteLine(Date.Now & " - début de la copie")
+            If Not l_kill_failed Then tw.WriteLine(Date.Now & " - Domotix a bien été tué :)")
+            Application.DoEvents()
 
-        ' Copying starts only after the loop above, so no Domotix process it could end holds the files
-        ' open.
-        CopyDirectory(dir_source, dir_target)
-        tw.WriteLine(Date.Now & " - fin de la copie")
+            tw.WriteLine(Date.Now & " - début de la copie")
 
-        Dim exe As String
-        exe = Application.StartupPath() & "\..\AlriLor.exe"
-        tw.WriteLine(Date.Now & " - relance domotix situé la: " & exe)
-        ' Quotes keep Shell from splitting a path that contains spaces.
-        Shell("""" & exe & """")
-        tw.WriteLine(Date.Now & " - fin de la maj")
+            ' Copying starts only after the loop above, so no Domotix process it could end holds the files
+            ' open.
+            CopyDirectory(dir_source, dir_target)
+            tw.WriteLine(Date.Now & " - fin de la copie")
+
+            Dim exe As String
+            exe = Application.StartupPath() & "\..\AlriLor.exe"
+            tw.WriteLine(Date.Now & " - relance domotix situé la: " & exe)
+            ' Quotes keep Shell from splitting a path that contains spaces.
+            Shell("""" & exe & """")
+            tw.WriteLine(Date.Now & " - fin de la maj")
+        Catch ex As Exception
+            tw.WriteLine(Date.Now & " - Erreur lors de la mise à jour : " & ex.Message)
+        End Try
 
         tw.Close()
 

@@ -59,6 +59,12 @@ Public Class apps_download_update_tests
             Catch ex As Exception
             End Try
         Next
+
+        ' An updater whose files folder is missing logs the error and ends.
+        Dim l_alone As String = test_env.new_temp_dir
+        File.Copy(l_folder & "DomotixUpdator.exe", Path.Combine(l_alone, "DomotixUpdator.exe"))
+        Assert.True(Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(l_alone, "DomotixUpdator.exe") & """") With {.UseShellExecute = False}).WaitForExit(60000))
+        Assert.Contains("Erreur lors de la mise à jour", File.ReadAllText(Path.Combine(l_alone, "update_log.txt")))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
