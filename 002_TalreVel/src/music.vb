@@ -149,10 +149,10 @@ Public Class music
                 If i_filename.LastIndexOf(".") > -1 Then
                     Dim extension As String
                     extension = i_filename.Substring(i_filename.LastIndexOf(".") + 1)
-                    ' The extension is searched as a substring of the ';'-separated preference,
-                    ' e.g. "flac" is found in ";mp3;...;flac;". Only files directly in the folder
+                    ' The extension, lowercased, is searched between ';' in the preference,
+                    ' e.g. "FLAC" as ";flac;" in ";mp3;...;flac;". Only files directly in the folder
                     ' are added, not subfolders.
-                    If pref.get_param("allowed_extensions").ToString.IndexOf(extension) > -1 Then
+                    If pref.get_param("allowed_extensions").ToString.IndexOf(";" & extension.ToLower & ";") > -1 Then
                         obj_playlist.add_item_in_playlist(i_filename)
                     End If
                 End If

@@ -85,6 +85,13 @@ Public Class music_tests
     <Fact>
     Public Sub playlist_is_edited_saved_loaded_generated_and_kept_across_a_restart()
         cls_binder.execute("music.clear_playlist", Nothing, Nothing)
+        ' A folder adds its files of an allowed type, whatever the case of the extension.
+        Dim l_folder As String = test_env.new_temp_dir
+        music_test_env.write_mp3(Path.Combine(l_folder, "x.MP3"), "Upper", "Lena Marsh", "Rain", "Jazz", 3)
+        File.WriteAllText(Path.Combine(l_folder, "x.p3"), "")
+        cls_binder.execute("music.add_item_in_playlist", l_folder, Nothing)
+        Assert.Equal({"Upper"}, music_test_env.list("music", "list_playlist"))
+        cls_binder.execute("music.clear_playlist", Nothing, Nothing)
         cls_binder.execute("music.add_item_in_playlist", song("a.mp3"), Nothing)
         cls_binder.execute("music.add_item_in_playlist", song("b.mp3"), Nothing)
         cls_binder.execute("music.add_item_in_playlist", song("none.mp3"), Nothing)
