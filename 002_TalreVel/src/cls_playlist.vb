@@ -80,10 +80,9 @@ Public Class cls_playlist
 
         For Each str_file In IO.Directory.GetFiles(e_path)
             str_extension = IO.Path.GetExtension(str_file)
-            ' GetExtension keeps the dot, so ".mp3" is searched as a substring of the extensions
-            ' string. Empty extensions are skipped because IndexOf("") returns 0 and would accept
-            ' every file.
-            If str_extension <> "" AndAlso extensions.IndexOf(str_extension) > -1 Then add_item_in_playlist(str_file)
+            ' GetExtension keeps the dot, so ".MP3" is searched as ";mp3;" in the extensions
+            ' string. Empty extensions are skipped, as they name no allowed type.
+            If str_extension <> "" AndAlso extensions.IndexOf(";" & str_extension.Substring(1).ToLower & ";") > -1 Then add_item_in_playlist(str_file)
         Next
 
 
@@ -289,10 +288,9 @@ Public Class cls_playlist
             If str_file.LastIndexOf(".") > -1 Then
                 str_extension = str_file.Substring(str_file.LastIndexOf(".") + 1)
                 If str_extension <> "" Then
-                    ' Here the extension has no dot and is lowercased before lookup in
-                    ' music.allowed_extensions. This differs from add_folder_to_playlist, which
-                    ' uses the instance extensions string with the dot and the case left as is.
-                    If music.allowed_extensions.IndexOf(str_extension.ToLower) > -1 Then
+                    ' Here the extension has no dot and is lowercased before lookup between ';'
+                    ' in music.allowed_extensions.
+                    If music.allowed_extensions.IndexOf(";" & str_extension.ToLower & ";") > -1 Then
                         add_item_in_playlist(str_file)
                     End If
                 End If

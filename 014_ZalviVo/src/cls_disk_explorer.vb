@@ -89,7 +89,7 @@ Public Class cls_disk_explorer
                         ' "Song.MP3" gives "mp3". A name with no dot is rejected unless the filter
                         ' is empty.
                         extension = fichier.text.Substring(fichier.text.LastIndexOf(".") + 1).ToLower
-                        If allowed_file_extensions.IndexOf(extension) > -1 Then
+                        If (";" & allowed_file_extensions & ";").IndexOf(";" & extension & ";") > -1 Then
                             ok = True
                         End If
                     End If

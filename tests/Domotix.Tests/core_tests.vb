@@ -168,6 +168,7 @@ Public Class core_tests
         Directory.CreateDirectory(Path.Combine(l_dir, "albums"))
         File.WriteAllText(Path.Combine(l_dir, "song.mp3"), "x")
         File.WriteAllText(Path.Combine(l_dir, "notes.txt"), "x")
+        File.WriteAllText(Path.Combine(l_dir, "notes.p3"), "x")
         Dim l_explorer As New cls_disk_explorer("mp3")
         l_explorer.add_root_folder(l_dir)
 

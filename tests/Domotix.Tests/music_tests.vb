@@ -89,8 +89,11 @@ Public Class music_tests
         Dim l_folder As String = test_env.new_temp_dir
         music_test_env.write_mp3(Path.Combine(l_folder, "x.MP3"), "Upper", "Lena Marsh", "Rain", "Jazz", 3)
         File.WriteAllText(Path.Combine(l_folder, "x.p3"), "")
-        cls_binder.execute("music.add_item_in_playlist", l_folder, Nothing)
-        Assert.Equal({"Upper"}, music_test_env.list("music", "list_playlist"))
+        For Each l_method As String In {"add_item_in_playlist", "create_from_folder", "create_playlist_from_directory"}
+            cls_binder.execute("music.clear_playlist", Nothing, Nothing)
+            cls_binder.execute("music." & l_method, l_folder, Nothing)
+            Assert.Equal({"Upper"}, music_test_env.list("music", "list_playlist"))
+        Next
         cls_binder.execute("music.clear_playlist", Nothing, Nothing)
         cls_binder.execute("music.add_item_in_playlist", song("a.mp3"), Nothing)
         cls_binder.execute("music.add_item_in_playlist", song("b.mp3"), Nothing)
