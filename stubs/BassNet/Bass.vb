@@ -1,5 +1,5 @@
 ' Stand-in for Bass.Net, the .NET wrapper of the BASS audio library, which no registry serves: the
-' members the audio player (019 WellaVik) calls, as a sound device that makes no sound. A stream is
+' members the audio player (WellaVik) calls, as a sound device that makes no sound. A stream is
 ' opened from the file itself (an MP3's frames, a WAV header, a CD track's .cda entry, a web radio
 ' through the default proxy); its length and position come from it; it plays in time, silently,
 ' and stops when its time is up. Tags come from the file's ID3 data or the radio's ICY metadata.

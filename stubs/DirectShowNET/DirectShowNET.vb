@@ -1,5 +1,5 @@
 ' Stand-in for the DirectShowNET library (DirectShow from .NET, namespaces DShowNET and
-' DShowNET.Dvd), which no registry serves, with the members 003 (cls_video_player_dx) and 023
+' DShowNET.Dvd), which no registry serves, with the members DalsaZa (cls_video_player_dx) and ValreRia
 ' (cls_dvd_player) call. DirectShow can't be had here: a FilterGraph hands its file on to Debian's
 ' libvlc, which plays it into the owner window, and reports the position, the length and the end
 ' (EC_COMPLETE) as a filter graph does. There is no DVD navigator: IsCorrectDirectXVersion answers

@@ -1,4 +1,4 @@
-' Stand-in for LorvelorMce.exe, the MCE remote's helper that the MCE remote (026 cls_mce_remote)
+' Stand-in for LorvelorMce.exe, the MCE remote's helper that the MCE remote (MimeTec cls_mce_remote)
 ' starts beside the program: the helper reads the MCE infrared receiver and sends each button to
 ' Domotix as the registered message "LorvelorMce". There is no such receiver here, so no button is
 ' ever sent; the helper runs until it is killed or the Domotix that started it has ended.

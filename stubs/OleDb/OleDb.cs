@@ -1,5 +1,5 @@
 // Stands for System.Data.OleDb over the Jet engine (Microsoft.Jet.OLEDB.4.0, the .mdb files), which
-// Mono lacks: the members that 018 cls_deezer_lib, 024 cls_vignette and 037 cls_guidetv_generator
+// Mono lacks: the members that DomotixDeezer2 cls_deezer_lib, BrilaDor cls_vignette and MimeLor cls_guidetv_generator
 // call, compiled into each of their projects (a type of the compilation takes precedence over
 // System.Data's), handing the work on to SQLite (Mono.Data.Sqlite). The connection string's Data
 // Source names the database, a SQLite file; its other keys are ignored. A database that is missing

@@ -1,6 +1,6 @@
 ' Stand-in for the outside players that the program starts and embeds and that can't be had here:
-' Media Player Classic (mplayerc.exe, 003 cls_video_player_mpc) and the TV viewers K!TV (K!TV.exe,
-' 015), ProgDVB (ProgDvb.exe, 033) and PouchinTV (PouchinTVMod.exe, 039). One program, built under
+' Media Player Classic (mplayerc.exe, DalsaZa cls_video_player_mpc) and the TV viewers K!TV (K!TV.exe,
+' MimeLorSourceKtv), ProgDVB (ProgDvb.exe, MimeLorSourceProgDvb) and PouchinTV (PouchinTVMod.exe, MimeLorSourcePouchin). One program, built under
 ' each of these names, plays the part its file name gives: it takes that program's command line
 ' and shows one window titled as the source looks it up, which the user32 stand-in finds and puts
 ' inside the source's control.

@@ -3,7 +3,7 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The calendar plug-in (012 domotix_calendar), under a dd/MM culture and a MM/dd one.
+''' The calendar plug-in (DomotixMiscellaneous domotix_calendar), under a dd/MM culture and a MM/dd one.
 ''' </summary>
 Public Class apps_calendar_tests
     Implements IDisposable

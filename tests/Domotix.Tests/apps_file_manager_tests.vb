@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The file manager plug-in (012 domotix_file_manager) on a folder of its own, bin/apps_fm.
+''' The file manager plug-in (DomotixMiscellaneous domotix_file_manager) on a folder of its own, bin/apps_fm.
 ''' </summary>
 Public Class apps_file_manager_tests
     Implements IDisposable

@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The mail plug-in (030) against the POP3 stand-in (bin/stub_pop3.exe), serving bin/pop3_test.
+''' The mail plug-in (CyvaVio) against the POP3 stand-in (bin/stub_pop3.exe), serving bin/pop3_test.
 ''' </summary>
 Public Class apps_mail_tests
     Implements IDisposable

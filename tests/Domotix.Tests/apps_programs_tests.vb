@@ -3,8 +3,8 @@ Imports ZalviVo.DomotixProperties
 Imports AlriLor
 
 ''' <summary>
-''' Outside programs: the programs plug-in (011), its waiter (017) and the skin's program control
-''' (001 program_ctrl), with xclock as the outside program and the user32 stand-in answering from the
+''' Outside programs: the programs plug-in (DomotixPrograms), its waiter (DomotixProgramsWaiter) and the skin's program control
+''' (AlriLor program_ctrl), with xclock as the outside program and the user32 stand-in answering from the
 ''' X display.
 ''' </summary>
 Public Class apps_programs_tests
@@ -106,7 +106,7 @@ Public Class apps_programs_tests
         script("domotix.sh", "touch " & l_marker)
         Using l_clock As Process = Process.Start("xclock", "-title apps_wait")
             Assert.True(test_env.wait_for(Function() Not window("apps_wait").Equals(IntPtr.Zero)))
-            Process.Start("mono", """" & Application.StartupPath & "/plugins/011_DomotixPrograms/DomotixProgramsWaiter.exe"" apps_wait """ & folder & "domotix.sh""")
+            Process.Start("mono", """" & Application.StartupPath & "/plugins/DomotixPrograms/DomotixProgramsWaiter.exe"" apps_wait """ & folder & "domotix.sh""")
             Threading.Thread.Sleep(2000)
             Assert.False(File.Exists(l_marker))
             l_clock.Kill()

@@ -2,8 +2,8 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The update plug-in (012 domotix_update) against the update service of the web stand-in, which
-''' offers the running version as stable and 2.10.0.1 as beta; and the updater (010) it starts.
+''' The update plug-in (DomotixMiscellaneous domotix_update) against the update service of the web stand-in, which
+''' offers the running version as stable and 2.10.0.1 as beta; and the updater (DomotixUpdator) it starts.
 ''' The update quits the program: this class runs (by its name) before any class starts it.
 ''' </summary>
 Public Class apps_download_update_tests

@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The cinema plug-in (038 cinema) as the program loads it, against the cinema and video sites
+''' The cinema plug-in (LanbeDor cinema) as the program loads it, against the cinema and video sites
 ''' of the web stand-in.
 ''' </summary>
 Public Class cinema_tests

@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' Two Domotix linked over TCP on 127.0.0.1 (014 communication_module over 007): the program's
+''' Two Domotix linked over TCP on 127.0.0.1 (ZalviVo communication_module over DrariNor): the program's
 ''' module, set up through its screen's dialogs as a client and restarted as the program's next start
 ''' does, and a second one started from its own prefs as a server, as a second program would.
 ''' </summary>

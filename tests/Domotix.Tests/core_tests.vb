@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports DomotixTools
 
 ''' <summary>
-''' The jobs of the core libraries (008, 007, 026, 014), through their own classes.
+''' The jobs of the core libraries (DomotixTools, DrariNor, MimeTec, ZalviVo), through their own classes.
 ''' </summary>
 Public Class core_tests
 

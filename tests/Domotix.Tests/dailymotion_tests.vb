@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The online-video plug-in (041 dailymotion) as the program loads it, against the video site of
+''' The online-video plug-in (MiraLix dailymotion) as the program loads it, against the video site of
 ''' the web stand-in.
 ''' </summary>
 Public Class dailymotion_tests

@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The home-automation plug-in (016 domotique) with its X10 controllers (004) on the powerline
+''' The home-automation plug-in (SelreBex domotique) with its X10 controllers (BelnoVex) on the powerline
 ''' stand-ins (stubs/DwellNet, stubs/ActiveHomeScriptLib) and its web components on the relay box
 ''' of the web stand-in.
 ''' </summary>

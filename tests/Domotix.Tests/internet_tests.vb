@@ -3,7 +3,7 @@ Imports ZalviVo.DomotixProperties
 Imports AlriLor
 
 ''' <summary>
-''' The internet plug-in (034) on its screen, whose web_ctrl (001) hosts the browser control (036),
+''' The internet plug-in (AlvaTro) on its screen, whose web_ctrl (AlriLor) hosts the browser control (PeldaVan),
 ''' against the web stand-in.
 ''' </summary>
 Public Class internet_tests

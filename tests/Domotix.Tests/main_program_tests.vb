@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports AlriLor
 
 ''' <summary>
-''' The main program's jobs (001), with the program started as AlriLor.exe starts it and driven
+''' The main program's jobs (AlriLor), with the program started as AlriLor.exe starts it and driven
 ''' through its modules as the skin and the remote drive them.
 ''' </summary>
 Public Class main_program_tests

@@ -58,7 +58,7 @@ Public Class misc_env
 End Class
 
 ''' <summary>
-''' The autoshutdown plug-in (025) with the built-in domotix_computer module; the clock is driven
+''' The autoshutdown plug-in (DomotixAutoShutdown) with the built-in domotix_computer module; the clock is driven
 ''' by firing the module's own timer at once.
 ''' </summary>
 Public Class autoshutdown_tests
@@ -189,7 +189,7 @@ Public Class autoshutdown_tests
 End Class
 
 ''' <summary>
-''' The start-up optimiser (027): with no ngen.exe in the framework folder here, each command it
+''' The start-up optimiser (DomotixStarterOptimizer): with no ngen.exe in the framework folder here, each command it
 ''' runs is seen in the log.
 ''' </summary>
 Public Class starter_optimizer_tests
@@ -230,7 +230,7 @@ Public Class starter_optimizer_tests
 End Class
 
 ''' <summary>
-''' The speech plug-in (031): espeak-ng speaks into bin/speech_output.wav, measured with sox.
+''' The speech plug-in (DomotixTextToSpeach): espeak-ng speaks into bin/speech_output.wav, measured with sox.
 ''' </summary>
 Public Class text_to_speach_tests
     Implements IDisposable
@@ -288,7 +288,7 @@ Public Class text_to_speach_tests
 End Class
 
 ''' <summary>
-''' The photo plug-in (024) over a folder of small pictures made here: a.jpg and b.png of March
+''' The photo plug-in (BrilaDor) over a folder of small pictures made here: a.jpg and b.png of March
 ''' 2021, c.jpg and sub/d.jpg of July 2022.
 ''' </summary>
 Public Class photo_tests
@@ -423,7 +423,7 @@ Public Class photo_tests
 End Class
 
 ''' <summary>
-''' The Deezer player plug-in (018), with a playlist saved by an earlier run and the song library
+''' The Deezer player plug-in (DomotixDeezer2), with a playlist saved by an earlier run and the song library
 ''' of its deezer.zip.
 ''' </summary>
 Public Class deezer_tests

@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The music plug-in (002 module music, 019 player): music folders, browsing, playing, playlists.
+''' The music plug-in (TalreVel module music, WellaVik player): music folders, browsing, playing, playlists.
 ''' </summary>
 Public Class music_tests
     Inherits music_test_base
@@ -109,7 +109,7 @@ Public Class music_tests
         Assert.Contains("test list", music_test_env.list("music", "list_saved_playlists"))
         cls_binder.execute("music.add_item_in_playlist", song("a.mp3"), Nothing)
         cls_binder.execute("music.clear_playlist", Nothing, Nothing)
-        Dim l_m3u As String = Application.StartupPath & "\plugins\002_TalreVel\playlist\test list.m3u"
+        Dim l_m3u As String = Application.StartupPath & "\plugins\TalreVel\playlist\test list.m3u"
         cls_binder.execute("music.add_item_in_playlist", l_m3u, Nothing)
         Assert.Equal({"Slow Rain"}, music_test_env.list("music", "list_playlist"))
 
@@ -135,7 +135,7 @@ Public Class music_tests
 End Class
 
 ''' <summary>
-''' The audio CD plug-in (002 module cdaudio) with the CD drive stand-in and the CDDB server of the
+''' The audio CD plug-in (TalreVel module cdaudio) with the CD drive stand-in and the CDDB server of the
 ''' web stand-in: a disc inserted and removed, played, ripped.
 ''' </summary>
 Public Class cdaudio_tests

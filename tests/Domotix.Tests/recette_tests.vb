@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The recipe plug-in (022 recette) as the program loads it, with its shipped recipes.
+''' The recipe plug-in (DomotixRecette recette) as the program loads it, with its shipped recipes.
 ''' </summary>
 Public Class recette_tests
     Implements IDisposable

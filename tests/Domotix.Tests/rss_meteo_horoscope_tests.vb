@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The plug-ins rss (013), meteo (029) and horoscope (032), found in bin/plugins by the started
+''' The plug-ins rss (DomotixRss), meteo (DomotixMeteo) and horoscope (DomotixHoroscope), found in bin/plugins by the started
 ''' program, against the web stand-in.
 ''' </summary>
 Public Class info_plugins

@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The TV jobs (037 with its sources and guide), the plug-in loaded by the started program and
+''' The TV jobs (MimeLor with its sources and guide), the plug-in loaded by the started program and
 ''' its methods run on the program's thread as the skin runs them; the sources reach the web
 ''' stand-in, the program-driven ones read the files in stubs/tv_programs.
 ''' </summary>

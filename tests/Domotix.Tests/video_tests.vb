@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The video plug-in (003) as the program loads it, its films played by libvlc (the VLC player)
+''' The video plug-in (DalsaZa) as the program loads it, its films played by libvlc (the VLC player)
 ''' and by the DirectShow stand-in (the default player), film information from the web stand-in.
 ''' </summary>
 Public Class video_tests

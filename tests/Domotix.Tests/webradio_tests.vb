@@ -2,7 +2,7 @@ Imports ZalviVo
 Imports ZalviVo.DomotixProperties
 
 ''' <summary>
-''' The web radio plug-in (009 module webradio) against the web stand-in: the station list and its
+''' The web radio plug-in (SynoZo module webradio) against the web stand-in: the station list and its
 ''' logos, streams with their metadata, the station directory and the image search.
 ''' </summary>
 Public Class webradio_tests

@@ -1,7 +1,7 @@
 Imports ZalviVo
 
 ''' <summary>
-''' The web TV plug-in (006) as the program loads it: its catalogue, and its channels played by
+''' The web TV plug-in (DomotixWebTv) as the program loads it: its catalogue, and its channels played by
 ''' libvlc from the web stand-in's streams.
 ''' </summary>
 Public Class webtv_tests
