@@ -209,22 +209,22 @@ Partial Public Class cls_film_search_fr
 
         If l_pos_start > 0 And l_pos_end > l_pos_start Then
           Dim l_chunk As String = l_html.Substring(l_pos_start, l_pos_end - l_pos_start)
-          Dim l_reg_2 As New Regex("div_seance(\d*)_jour(\d*)")
-          Dim l_match_2 As Match
+          Dim l_reg_seance As New Regex("div_seance(\d*)_jour(\d*)")
+          Dim l_match_seance As Match
           Dim l_day As Integer
           Dim l_film As Integer
-          If l_reg_2.IsMatch(l_chunk) Then
-            l_match_2 = l_reg_2.Match(l_chunk)
-            l_day = CInt(l_match_2.Groups(2).Value)
-            l_film = CInt(l_match_2.Groups(1).Value)
+          If l_reg_seance.IsMatch(l_chunk) Then
+            l_match_seance = l_reg_seance.Match(l_chunk)
+            l_day = CInt(l_match_seance.Groups(2).Value)
+            l_film = CInt(l_match_seance.Groups(1).Value)
           End If
 
           Dim l_hours As String = ""
-          Dim l_reg_4 As New Regex("<b>(\d\d:\d\d)</b>")
-          Dim l_match_4 As Match = Nothing
-          For Each l_match_4 In l_reg_4.Matches(l_chunk)
+          Dim l_reg_hour As New Regex("<b>(\d\d:\d\d)</b>")
+          Dim l_match_hour As Match = Nothing
+          For Each l_match_hour In l_reg_hour.Matches(l_chunk)
             ' Hours are joined as "hh:mm, hh:mm, ", with a trailing separator.
-            l_hours &= l_match_4.Groups(1).Value & ", "
+            l_hours &= l_match_hour.Groups(1).Value & ", "
           Next
 
           'assign information
