@@ -118,29 +118,29 @@ Public Class cls_dailymotion_grabber
 
     Public Sub search()
         Me.h_cache.Clear()
-        Dim s_file As String
+        Dim s_url As String
         Dim i As Byte
         ' Eight pages are requested, numbered 0 to 7.
         For i = 0 To 7
 
-            s_file = "http://www.dailymotion.com/rss/relevance/search/""" & Me.search_argument & """/" & i
+            s_url = "http://www.dailymotion.com/rss/relevance/search/""" & Me.search_argument & """/" & i
 
             ' evt_no_result is raised only when page 0 yields nothing new. Empty later pages
             ' stay silent.
-            If Not get_videos(s_file) And i = 0 Then
+            If Not get_videos(s_url) And i = 0 Then
                 RaiseEvent evt_no_result()
             End If
         Next
     End Sub
     Public Sub browse_per_category()
         Me.h_cache.Clear()
-        Dim s_file As String
+        Dim s_url As String
         Dim i As Byte
         For i = 0 To 7
 
-            s_file = "http://www.dailymotion.com/rss/cluster/" & Me.browse_argument & "/" & i
+            s_url = "http://www.dailymotion.com/rss/cluster/" & Me.browse_argument & "/" & i
 
-            If Not get_videos(s_file) And i = 0 Then
+            If Not get_videos(s_url) And i = 0 Then
                 RaiseEvent evt_no_result()
             End If
         Next
