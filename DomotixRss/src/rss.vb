@@ -95,7 +95,7 @@ Public Class rss
     ''' Redisplays the messages of the stream that raised the event when it is the one shown, or
     ''' when none is shown yet.
     ''' </summary>
-    Private Sub handlers_new_msg(ByVal e_rss_num As String, ByVal obj As DomotixTools.col_feed)
+    Private Sub handlers_new_msg(ByVal e_rss_num As String, ByVal e_feeds As DomotixTools.col_feed)
         If shown_rss_num = "" Or shown_rss_num = e_rss_num Then show_rss_msg(e_rss_num, Nothing)
     End Sub
 
