@@ -50,13 +50,13 @@ Public Class cls_meteo
         If t_meteo_forcasts.ContainsKey(e_city_code) Then Return CType(t_meteo_forcasts(e_city_code), ArrayList)
 
         Dim url As String = "http://" & url_prefix & ".weather.com/weather/10dayPrinterFriendly-XXX-" & e_city_code
-        Dim tx As String = DomotixTools.cls_http.instance.get_url(url)
+        Dim html_data As String = DomotixTools.cls_http.instance.get_url(url)
         ' The page is cut at the forecast table's opening tag so that the row pattern cannot match
         ' earlier markup. When the tag is absent, the empty list is returned and nothing is
         ' cached.
-        Dim start_index As Integer = tx.IndexOf("<table cellpadding=""0"" cellspacing=""0"" class=""prntTbl"" width=""732"">")
+        Dim start_index As Integer = html_data.IndexOf("<table cellpadding=""0"" cellspacing=""0"" class=""prntTbl"" width=""732"">")
         If start_index = -1 Then Return ar_data
-        tx = tx.Substring(start_index)
+        html_data = html_data.Substring(start_index)
 
         ' Group numbers read below: 2 is the day, 4 the maximum, 5 the text after the maximum up
         ' to the cell end (it holds the minimum), 9 the image file name without ".png", and 12 the
@@ -67,21 +67,21 @@ Public Class cls_meteo
         Dim regex_obj As New Regex(pattern, RegexOptions.IgnoreCase)
 
 
-        If regex_obj.IsMatch(tx) Then
+        If regex_obj.IsMatch(html_data) Then
             Dim j As Integer = 0
-            For Each match As Match In regex_obj.Matches(tx)
-                Dim ob As New cls_meteo_info
+            For Each match As Match In regex_obj.Matches(html_data)
+                Dim forecast As New cls_meteo_info
                 ' CR, LF and tab are removed before Trim, so a value spread over several source
                 ' lines becomes a single line.
-                ob.day = Trim(match.Groups(2).Value.Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, ""))
+                forecast.day = Trim(match.Groups(2).Value.Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, ""))
                 ' For example "25&deg;" gives "25°".
-                ob.temp_max = Trim(match.Groups(4).Value.Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, "")).Replace("&deg;", "°")
+                forecast.temp_max = Trim(match.Groups(4).Value.Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, "")).Replace("&deg;", "°")
                 ' The minimum cell follows a slash after the maximum, so the slash is dropped. For
                 ' example "/14&deg;" gives "14°".
-                ob.temp_min = Trim(match.Groups(5).Value.Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, "")).Replace("&deg;", "°").Replace("/", "")
-                ob.description = Trim(match.Groups(12).Value.Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, ""))
-                ob.weather_id = Trim(match.Groups(9).Value.Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, ""))
-                ar_data.Add(ob)
+                forecast.temp_min = Trim(match.Groups(5).Value.Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, "")).Replace("&deg;", "°").Replace("/", "")
+                forecast.description = Trim(match.Groups(12).Value.Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, ""))
+                forecast.weather_id = Trim(match.Groups(9).Value.Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, ""))
+                ar_data.Add(forecast)
                 j += 1
             Next
         End If
@@ -226,10 +226,10 @@ Public Class cls_meteo
         Dim regex_obj As New Regex(pattern)
         If regex_obj.IsMatch(html_data) Then
             For Each match As Match In regex_obj.Matches(html_data)
-                Dim nation As New cls_meteo_continent
-                nation.name = match.Groups(2).ToString
-                nation.code = match.Groups(1).ToString
-                ar_continent.Add(nation)
+                Dim continent As New cls_meteo_continent
+                continent.name = match.Groups(2).ToString
+                continent.code = match.Groups(1).ToString
+                ar_continent.Add(continent)
             Next
         End If
         ZalviVo.cls_binder.dialog_manager.close_wait()
@@ -427,11 +427,11 @@ Public Class cls_meteo_map
             xmldoc.Load(xml_path)
 
             For Each x_node As XmlNode In xmldoc.DocumentElement.ChildNodes
-                Dim nt As New cls_meteo_map_item
-                nt.map_url = x_node.Attributes("img").Value
-                nt.legend_url = x_node.Attributes("legend").Value
-                nt.caption = x_node.Attributes("caption").Value
-                maps.add(nt)
+                Dim map_item As New cls_meteo_map_item
+                map_item.map_url = x_node.Attributes("img").Value
+                map_item.legend_url = x_node.Attributes("legend").Value
+                map_item.caption = x_node.Attributes("caption").Value
+                maps.add(map_item)
             Next
         End If
     End Sub

@@ -120,10 +120,10 @@ Public Class meteo
         is_downloading.value = True
 
         Dim city_name As String = get_city_name(thread_param)
-        Dim ar_me As ArrayList = obj_meteo.get_meteo(thread_param)
+        Dim ar_forecasts As ArrayList = obj_meteo.get_meteo(thread_param)
 
         list_forecasts.clear(Nothing, Nothing)
-        For Each info As cls_meteo_info In ar_me
+        For Each info As cls_meteo_info In ar_forecasts
             Dim data As New cls_listview_data
             data.t_info.Add("list_item_day", info.day)
             data.t_info.Add("list_item_min", info.temp_min)
