@@ -489,7 +489,7 @@ Public Class col_meteo_map_item
             Return CType(InnerList(e_index), cls_meteo_map_item)
         End Get
         Set(ByVal value As cls_meteo_map_item)
-            InnerList(e_index) = CType(value, cls_meteo_map_item)
+            InnerList(e_index) = value
         End Set
     End Property
 
