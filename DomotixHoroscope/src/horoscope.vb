@@ -32,12 +32,12 @@ Public Class cls_horoscope_data
     Public Function description_tostring() As String
         description_tostring = ""
         For x As Integer = 0 To description.Count - 1
-            Dim t As cls_rubrique
-            t = CType(description.Item(x), cls_rubrique)
+            Dim rubrique As cls_rubrique
+            rubrique = CType(description.Item(x), cls_rubrique)
             ' With two sections the result is "A" CRLF "x" CRLF CRLF "B" CRLF "y" CRLF CRLF. With
             ' no sections it is "".
-            description_tostring &= t.name & vbCrLf & _
-                                    t.description & vbCrLf & _
+            description_tostring &= rubrique.name & vbCrLf & _
+                                    rubrique.description & vbCrLf & _
                                     vbCrLf
         Next
     End Function
@@ -63,7 +63,7 @@ Public Class cls_horoscope_grabber
     Public Function get_horoscope_for_signe(ByVal signe As String) As cls_horoscope_data
         Dim s_html_code As String
         Dim reg_data As Text.RegularExpressions.Regex
-        Dim str As Text.RegularExpressions.Match
+        Dim reg_match As Text.RegularExpressions.Match
         Dim int_pos As Integer
 
         get_horoscope_for_signe = New cls_horoscope_data
@@ -73,9 +73,9 @@ Public Class cls_horoscope_grabber
 
         reg_data = New Text.RegularExpressions.Regex("<td><span class=""hororub""><font color=""#000000""><img src=""([^""]*)""  alt="""">([^<]+)</font></span>", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         If reg_data.IsMatch(s_html_code) Then
-            For Each str In reg_data.Matches(s_html_code)
+            For Each reg_match In reg_data.Matches(s_html_code)
                 ' The body stays empty here and is filled by the second pass.
-                get_horoscope_for_signe.description.Add(New cls_rubrique(DomotixTools.cls_http.replace_html_entities(str.Groups(2).Value).Trim, ""))
+                get_horoscope_for_signe.description.Add(New cls_rubrique(DomotixTools.cls_http.replace_html_entities(reg_match.Groups(2).Value).Trim, ""))
             Next
         End If
 
@@ -83,9 +83,9 @@ Public Class cls_horoscope_grabber
         ' past the last heading gets a section of its own with no heading.
         reg_data = New Text.RegularExpressions.Regex("<td><span class=""horo4""><font color=""#000000"">([^<]+)</font></span>", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         If reg_data.IsMatch(s_html_code) Then
-            For Each str In reg_data.Matches(s_html_code)
+            For Each reg_match In reg_data.Matches(s_html_code)
                 If int_pos = get_horoscope_for_signe.description.Count Then get_horoscope_for_signe.description.Add(New cls_rubrique("", ""))
-                CType(get_horoscope_for_signe.description.Item(int_pos), cls_rubrique).description = DomotixTools.cls_http.replace_html_entities(str.Groups(1).Value)
+                CType(get_horoscope_for_signe.description.Item(int_pos), cls_rubrique).description = DomotixTools.cls_http.replace_html_entities(reg_match.Groups(1).Value)
                 int_pos += 1
             Next
         End If
