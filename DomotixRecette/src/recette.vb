@@ -67,13 +67,13 @@ Public Class recette
     End Sub
 
     Public Sub find_receipts(ByVal e_param As Object, ByVal e_param2 As Object)
-        Dim l_new_recipe As String
-        l_new_recipe = cls_binder.dialog_manager.show_keyboard(cls_translation.get_translation("recette", "title_search_recipes"), "")
+        Dim l_keyword As String
+        l_keyword = cls_binder.dialog_manager.show_keyboard(cls_translation.get_translation("recette", "title_search_recipes"), "")
         ' An empty or cancelled entry leaves the current results and any running load as they are.
-        If l_new_recipe = "" Then Exit Sub
+        If l_keyword = "" Then Exit Sub
         find_url_mode = "search"
 
-        find_url_param = l_new_recipe
+        find_url_param = l_keyword
         ' Only one load runs at a time. Starting a new search aborts the previous one.
         If Not IsNothing(t_urls) Then t_urls.Abort() : t_urls = Nothing
         t_urls = New Thread(AddressOf find_urls)
