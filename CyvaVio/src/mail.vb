@@ -240,17 +240,17 @@ Private Sub timer_Tick(ByVal state As Object)
 
             Try
                 Me.state.value = "Vérification des messages..."
-                ' A negative result means failure; otherwise messages i down to 1 are fetched, newest
+                ' A negative result means failure; otherwise messages msg_count down to 1 are fetched, newest
                 ' first, using POP3's 1-based numbering.
-                Dim i As Integer = obj_pop.Connect(pop.value, login.value, password.value, port.value)
-                If i > -1 Then
+                Dim msg_count As Integer = obj_pop.Connect(pop.value, login.value, password.value, port.value)
+                If msg_count > -1 Then
 
-                    Dim j As Integer
+                    Dim msg_index As Integer
                     Dim msg As cls_msg
-                    For j = i To 1 Step -1
+                    For msg_index = msg_count To 1 Step -1
 
-                        Me.state.value = "Récupération des messages (" & j & " / " & i & ")"
-                        msg = cls_msg.CreateFromText(obj_pop.GetMessage(j))
+                        Me.state.value = "Récupération des messages (" & msg_index & " / " & msg_count & ")"
+                        msg = cls_msg.CreateFromText(obj_pop.GetMessage(msg_index))
 
                         If obj_lib.mail_exists(msg) Then
                             ' Stops at the first stored message: the older ones are stored too.
