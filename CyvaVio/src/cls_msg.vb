@@ -126,18 +126,18 @@ Public Shared Function CreateFromText(ByVal strMessage As String) As cls_msg
 
         ' Every text/plain part overwrites Body, so the last one found wins; the StartsWith test
         ' is case-sensitive.
-        For Each sub_s As cls_mime_part In m.mime_parts
-            For Each de In sub_s.headers
+        For Each part As cls_mime_part In m.mime_parts
+            For Each de In part.headers
 
                 If de.Key.ToString.ToLower.StartsWith("content-type") Then
                     If de.Value.ToString.StartsWith("text/plain") Then
-                        m.Body = sub_s.content
+                        m.Body = part.content
                     End If
                 End If
 
                 If de.Key.ToString.ToLower.StartsWith("filename") Then
                     If de.Value.ToString.StartsWith("text/plain") Then
-                        m.Body = sub_s.content
+                        m.Body = part.content
                     End If
                 End If
             Next
