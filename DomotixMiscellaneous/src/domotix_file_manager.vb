@@ -91,12 +91,12 @@ Public Class domotix_file_manager
         End If
         Dim str_folder As String = str_item.Substring(0, str_item.LastIndexOf("\"c) + 1)
         Dim str_item_name As String = str_item.Substring(str_item.LastIndexOf("\"c) + 1)
-        Dim str_txt As String = dialog_manager.show_keyboard(DomotixTools.cls_translation.get_translation("domotix_file_manager", "rename_item"), str_item_name)
-        If str_txt = "" Then Return
+        Dim str_new_name As String = dialog_manager.show_keyboard(DomotixTools.cls_translation.get_translation("domotix_file_manager", "rename_item"), str_item_name)
+        If str_new_name = "" Then Return
 
         If IO.File.Exists(str_item) Then
             Try
-                IO.File.Move(str_folder + str_item_name, str_folder + str_txt)
+                IO.File.Move(str_folder + str_item_name, str_folder + str_new_name)
                 file_manager_explorer.update_your_target()
             Catch ex As Exception
                 dialog_manager.show_info(DomotixTools.cls_translation.get_translation("domotix_file_manager", "unable_to_rename_file"))
@@ -104,7 +104,7 @@ Public Class domotix_file_manager
         End If
         If IO.Directory.Exists(str_item) Then
             Try
-                IO.Directory.Move(str_folder + str_item_name, str_folder + str_txt)
+                IO.Directory.Move(str_folder + str_item_name, str_folder + str_new_name)
                 file_manager_explorer.update_your_target()
             Catch ex As Exception
                 dialog_manager.show_info(DomotixTools.cls_translation.get_translation("domotix_file_manager", "unable_to_rename_folder"))
