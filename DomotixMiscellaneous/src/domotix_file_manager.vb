@@ -138,7 +138,7 @@ Public Class domotix_file_manager
         copy_src = New cls_property_string("copy_src", MyBase.module_name)
         e_properties.add(copy_src)
         file_manager_explorer = New cls_property_explorer("list_explorer", MyBase.module_name, CType(obj_explorer, i_explorer))
-        e_properties.add(CType(file_manager_explorer, cls_property))
+        e_properties.add(file_manager_explorer)
     End Sub
 
     Public Overrides Sub create_objects()
