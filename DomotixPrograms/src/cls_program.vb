@@ -168,7 +168,7 @@ Public Class cls_program
     ''' Cached XPath copy of the program file. save and set_shortcut reset it to Nothing so the
     ''' next lookup reads the file again.
     ''' </summary>
-    Private xpathdoc_miscpicture As XPathDocument
+    Private xpathdoc_program As XPathDocument
     Private xmlNav As XPathNavigator
     Private xmlNI As XPathNodeIterator
 
@@ -181,9 +181,9 @@ Public Class cls_program
         Dim r_shortcut As String
 
         Dim xmlnode As XPathNavigator
-        If IsNothing(xpathdoc_miscpicture) Then
-            xpathdoc_miscpicture = New XPathDocument(xml_path)
-            xmlNav = xpathdoc_miscpicture.CreateNavigator()
+        If IsNothing(xpathdoc_program) Then
+            xpathdoc_program = New XPathDocument(xml_path)
+            xmlNav = xpathdoc_program.CreateNavigator()
         End If
 
         xmlNI = xmlNav.Select("/program/commands/command[@value='" & e_cmd & "']")
@@ -233,7 +233,7 @@ error_no_shortcut:
         Next
 
         ' Drop the cached XPath copy so shortcut lookups see the saved file.
-        xpathdoc_miscpicture = Nothing
+        xpathdoc_program = Nothing
         xmlDoc.Save(xml_path)
     End Sub
 
@@ -242,65 +242,65 @@ error_no_shortcut:
     ''' enum_action_commands name, replacing any existing file.
     ''' </summary>
     Public Function create_xml() As Boolean
-        Dim doc_xml_rom As New XmlDocument
-        doc_xml_rom.LoadXml("<?xml version=""1.0"" standalone=""yes"" ?>" & vbCrLf & _
+        Dim doc_xml_program As New XmlDocument
+        doc_xml_program.LoadXml("<?xml version=""1.0"" standalone=""yes"" ?>" & vbCrLf & _
         "<program></program>")
 
-        Dim node_info As XmlElement = doc_xml_rom.CreateElement("name")
+        Dim node_info As XmlElement = doc_xml_program.CreateElement("name")
         node_info.InnerText = name
-        doc_xml_rom.DocumentElement.AppendChild(node_info)
+        doc_xml_program.DocumentElement.AppendChild(node_info)
 
         ' path and window_name are written empty here even if the object already holds values.
         ' They reach the file on the next save.
-        node_info = doc_xml_rom.CreateElement("img")
+        node_info = doc_xml_program.CreateElement("img")
         node_info.InnerText = "" ' image
-        doc_xml_rom.DocumentElement.AppendChild(node_info)
+        doc_xml_program.DocumentElement.AppendChild(node_info)
 
-        node_info = doc_xml_rom.CreateElement("path")
+        node_info = doc_xml_program.CreateElement("path")
         node_info.InnerText = "" ' path
-        doc_xml_rom.DocumentElement.AppendChild(node_info)
+        doc_xml_program.DocumentElement.AppendChild(node_info)
 
-        node_info = doc_xml_rom.CreateElement("category")
+        node_info = doc_xml_program.CreateElement("category")
         node_info.InnerText = "Divers"
         ' The object takes the same category as the file, replacing any value set before this
         ' call.
         category = "Divers"
-        doc_xml_rom.DocumentElement.AppendChild(node_info)
+        doc_xml_program.DocumentElement.AppendChild(node_info)
 
-        node_info = doc_xml_rom.CreateElement("hide_domotix")
+        node_info = doc_xml_program.CreateElement("hide_domotix")
         node_info.InnerText = "1"
         hide_domotix = True
-        doc_xml_rom.DocumentElement.AppendChild(node_info)
+        doc_xml_program.DocumentElement.AppendChild(node_info)
 
-        node_info = doc_xml_rom.CreateElement("window_name")
+        node_info = doc_xml_program.CreateElement("window_name")
         node_info.InnerText = ""
-        doc_xml_rom.DocumentElement.AppendChild(node_info)
+        doc_xml_program.DocumentElement.AppendChild(node_info)
 
-        node_info = doc_xml_rom.CreateElement("hook_keyboard")
+        node_info = doc_xml_program.CreateElement("hook_keyboard")
         node_info.InnerText = "1"
-        doc_xml_rom.DocumentElement.AppendChild(node_info)
+        doc_xml_program.DocumentElement.AppendChild(node_info)
 
-        node_info = doc_xml_rom.CreateElement("quit_domotix")
+        node_info = doc_xml_program.CreateElement("quit_domotix")
         node_info.InnerText = "0"
-        doc_xml_rom.DocumentElement.AppendChild(node_info)
+        doc_xml_program.DocumentElement.AppendChild(node_info)
 
-        node_info = doc_xml_rom.CreateElement("commands")
+        node_info = doc_xml_program.CreateElement("commands")
         node_info.InnerText = ""
         Dim t_commands As Array = System.Enum.GetNames(GetType(enum_action_commands))
         For i As Integer = 0 To t_commands.Length - 1
-            Dim node_buttons As XmlElement = doc_xml_rom.CreateElement("command")
-            Dim node_value As XmlAttribute = doc_xml_rom.CreateAttribute("value")
+            Dim node_command As XmlElement = doc_xml_program.CreateElement("command")
+            Dim node_value As XmlAttribute = doc_xml_program.CreateAttribute("value")
             node_value.Value = t_commands.GetValue(i).ToString
-            node_buttons.Attributes.Append(node_value)
-            Dim node_name As XmlAttribute = doc_xml_rom.CreateAttribute("shortcut")
-            node_name.Value = ""
-            node_buttons.Attributes.Append(node_name)
-            node_info.AppendChild(node_buttons)
+            node_command.Attributes.Append(node_value)
+            Dim node_shortcut As XmlAttribute = doc_xml_program.CreateAttribute("shortcut")
+            node_shortcut.Value = ""
+            node_command.Attributes.Append(node_shortcut)
+            node_info.AppendChild(node_command)
         Next
 
-        doc_xml_rom.DocumentElement.AppendChild(node_info)
+        doc_xml_program.DocumentElement.AppendChild(node_info)
 
-        doc_xml_rom.Save(xml_path)
+        doc_xml_program.Save(xml_path)
     End Function
 
     ''' <summary>
@@ -343,7 +343,7 @@ error_no_shortcut:
 
         ' The cache is reset after the file is saved, so the next remote command uses the new
         ' shortcut.
-        xpathdoc_miscpicture = Nothing
+        xpathdoc_program = Nothing
 
         fill_shortcut_list()
     End Sub
