@@ -37,16 +37,16 @@ Public Class cls_programs_lib
     Public Function get_file_list(ByVal e_current_path As String) As col_explorer_item Implements ZalviVo.i_explorer.get_file_list
         Dim r_t_explorer_item As New col_explorer_item
 
-        Dim oManagerItem As DictionaryEntry
+        Dim oProgramItem As DictionaryEntry
 
         Dim newItem As cls_explorer_item
-        For Each oManagerItem In t_programs
-            If DirectCast(oManagerItem.Value, cls_program).category = e_current_path Or (e_current_path = cls_translation.get_translation("programs", "all_programs")) Then
+        For Each oProgramItem In t_programs
+            If DirectCast(oProgramItem.Value, cls_program).category = e_current_path Or (e_current_path = cls_translation.get_translation("programs", "all_programs")) Then
                 newItem = New cls_explorer_item
-                newItem.path = DirectCast(oManagerItem.Value, cls_program).name
+                newItem.path = DirectCast(oProgramItem.Value, cls_program).name
                 newItem.type = enum_explorer_item_type.file
-                newItem.text = DirectCast(oManagerItem.Value, cls_program).name
-                newItem.image = DirectCast(oManagerItem.Value, cls_program).img
+                newItem.text = DirectCast(oProgramItem.Value, cls_program).name
+                newItem.image = DirectCast(oProgramItem.Value, cls_program).img
                 r_t_explorer_item.add(newItem)
             End If
         Next
@@ -79,11 +79,11 @@ Public Class cls_programs_lib
             newItem.type = enum_explorer_item_type.folder
             r_t_explorer_item.add(newItem)
 
-            Dim oManagerItem As DictionaryEntry
-            For Each oManagerItem In t_programs
+            Dim oProgramItem As DictionaryEntry
+            For Each oProgramItem In t_programs
                 newItem = New cls_explorer_item
-                newItem.path = DirectCast(oManagerItem.Value, cls_program).category
-                newItem.text = DirectCast(oManagerItem.Value, cls_program).category
+                newItem.path = DirectCast(oProgramItem.Value, cls_program).category
+                newItem.text = DirectCast(oProgramItem.Value, cls_program).category
                 newItem.type = enum_explorer_item_type.folder
                 If Not r_t_explorer_item.does_item_text_exist(newItem.text) Then
                     r_t_explorer_item.add(newItem)
@@ -117,9 +117,9 @@ Public Class cls_programs_lib
 
     Public Function get_arraylist_programs() As ArrayList
         Dim r_t_programs As New ArrayList
-        Dim oManagerItem As DictionaryEntry
-        For Each oManagerItem In t_programs
-            r_t_programs.Add(oManagerItem.Value)
+        Dim oProgramItem As DictionaryEntry
+        For Each oProgramItem In t_programs
+            r_t_programs.Add(oProgramItem.Value)
         Next
         Return r_t_programs
     End Function
