@@ -8,7 +8,7 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Public Class programs
     Inherits ZalviVo.DomotixModules.cls_module
-    Private obj_program As cls_programs_lib
+    Private obj_programs_lib As cls_programs_lib
     ''' <summary>
     ''' page des programmes
     ''' </summary>
@@ -83,7 +83,7 @@ Public Class programs
     Public Sub delete_program(ByVal e_param As Object, ByVal e_param2 As Object)
         If ZalviVo.cls_binder.dialog_manager.show_yes_no(DomotixTools.cls_translation.get_translation("programs", "confirm_delete_program", e_param.ToString)) Then
             ' e_param is the program name shown in the confirmation and used as the catalogue key.
-            obj_program.delete_program(obj_program.t_programs(e_param.ToString))
+            obj_programs_lib.delete_program(obj_programs_lib.t_programs(e_param.ToString))
             programs_explorer.update_your_target()
         End If
     End Sub
@@ -96,14 +96,14 @@ Public Class programs
         If l_name = "" Then Exit Sub
         ' The new entry becomes the current one at once, so the edit fields show it straight after
         ' creation.
-        current_program_to_edit = obj_program.create_program(l_name)
+        current_program_to_edit = obj_programs_lib.create_program(l_name)
         programs_explorer.update_your_target()
     End Sub
 
     Public Sub set_program_to_edit(ByVal e_param As Object, ByVal e_param2 As Object)
         ' The raw parameter is used as the key here, whereas the other handlers convert it with
         ' ToString.
-        current_program_to_edit = obj_program.t_programs(e_param)
+        current_program_to_edit = obj_programs_lib.t_programs(e_param)
     End Sub
 
     Public Sub set_program_name(ByVal e_param As Object, ByVal e_param2 As Object)
@@ -115,7 +115,7 @@ Public Class programs
         current_program_to_edit.save()
         ' The catalogue is reloaded from storage after each save so the explorer lists the changed
         ' entry.
-        obj_program.load_programs()
+        obj_programs_lib.load_programs()
         programs_explorer.update_your_target()
         ' Assigning the property to itself re-runs its setter, which copies the saved fields back
         ' into the displayed prog_* properties; the same self-assignment closes every setter
@@ -130,7 +130,7 @@ Public Class programs
         If l_category = "" Then Exit Sub
         current_program_to_edit.category = l_category
         current_program_to_edit.save()
-        obj_program.load_programs()
+        obj_programs_lib.load_programs()
         programs_explorer.update_your_target()
         current_program_to_edit = current_program_to_edit
     End Sub
@@ -142,7 +142,7 @@ Public Class programs
         If l_path = "" Then Exit Sub
         current_program_to_edit.path = l_path
         current_program_to_edit.save()
-        obj_program.load_programs()
+        obj_programs_lib.load_programs()
         programs_explorer.update_your_target()
         current_program_to_edit = current_program_to_edit
     End Sub
@@ -156,7 +156,7 @@ Public Class programs
         ' There is no cancel path here: answering no stores False.
         current_program_to_edit.quit_domotix = l_quit
         current_program_to_edit.save()
-        obj_program.load_programs()
+        obj_programs_lib.load_programs()
         programs_explorer.update_your_target()
         current_program_to_edit = current_program_to_edit
     End Sub
@@ -165,7 +165,7 @@ Public Class programs
         If IsNothing(current_program_to_edit) Then Exit Sub
         ' No save is called here before the reload and refresh.
         current_program_to_edit.set_window_name()
-        obj_program.load_programs()
+        obj_programs_lib.load_programs()
         programs_explorer.update_your_target()
         current_program_to_edit = current_program_to_edit
     End Sub
@@ -177,7 +177,7 @@ Public Class programs
         If l_image = "" Then Exit Sub
         current_program_to_edit.set_image(l_image)
         current_program_to_edit.save()
-        obj_program.load_programs()
+        obj_programs_lib.load_programs()
         programs_explorer.update_your_target()
         current_program_to_edit = current_program_to_edit
     End Sub
@@ -200,16 +200,16 @@ Public Class programs
         ' As with the quit option, a no answer stores False.
         current_program_to_edit.hook_application = l_on
         current_program_to_edit.save()
-        obj_program.load_programs()
+        obj_programs_lib.load_programs()
         programs_explorer.update_your_target()
         current_program_to_edit = current_program_to_edit
     End Sub
 
     Public Overrides Sub declare_properties(ByRef e_properties As ZalviVo.DomotixProperties.col_properties)
-        ' obj_program is only created in create_objects, which must run before this or the
+        ' obj_programs_lib is only created in create_objects, which must run before this or the
         ' explorer receives Nothing.
         programs_explorer = New ZalviVo.DomotixProperties.cls_property_explorer("programs_explorer", Me.module_name, _
-                                                                                 obj_program)
+                                                                                 obj_programs_lib)
         e_properties.add(programs_explorer)
         prog_category = New ZalviVo.DomotixProperties.cls_property_string("prog_category", Me.module_name)
         e_properties.add(prog_category)
@@ -233,7 +233,7 @@ Public Class programs
     End Sub
 
     Public Overrides Sub create_objects()
-        obj_program = New cls_programs_lib(Me.pref_directory)
+        obj_programs_lib = New cls_programs_lib(Me.pref_directory)
     End Sub
 
     Private Sub launch_program(ByVal e_param As Object, ByVal e_param2 As Object)
@@ -242,7 +242,7 @@ Public Class programs
         l_prog_name = e_param.ToString
 
         ' The program is looked up by name, and a lookup that returns Nothing launches nothing.
-        l_prog = obj_program.t_programs(l_prog_name)
+        l_prog = obj_programs_lib.t_programs(l_prog_name)
         If Not IsNothing(l_prog) Then l_prog.launch()
     End Sub
 
