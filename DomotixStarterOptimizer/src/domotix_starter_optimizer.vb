@@ -47,8 +47,8 @@ Public Class domotix_starter_optimizer : Inherits cls_module
 
    
     Private Sub parse_paths(ByVal e_directory As String, ByVal e_optimize As Boolean)
-        Dim folder_bins As String = "dll;exe"
-        For Each bin_type As String In folder_bins.Split(CChar(";"))
+        Dim bin_extensions As String = "dll;exe"
+        For Each bin_type As String In bin_extensions.Split(CChar(";"))
              ' Both kinds of file in each folder are handled before its subfolders, so the whole
              ' tree under the start folder is covered.
              For Each file_path As String In Directory.GetFiles(e_directory, "*." & bin_type)
@@ -65,14 +65,14 @@ Public Class domotix_starter_optimizer : Inherits cls_module
     End Sub
 
     Private Sub create_native_image(ByVal e_file_path As String)
-        Dim build_info As StringBuilder = New StringBuilder(1024)
+        Dim runtime_directory As StringBuilder = New StringBuilder(1024)
         Dim api_directory_result As Integer
         ' The runtime folder is used as a prefix with no separator added before "ngen.exe".
-        GetCORSystemDirectory(build_info, build_info.Capacity, api_directory_result)
+        GetCORSystemDirectory(runtime_directory, runtime_directory.Capacity, api_directory_result)
        
 
         ' The path is quoted so that folders with spaces reach ngen as one argument.
-        Dim proc_info As System.Diagnostics.ProcessStartInfo = New System.Diagnostics.ProcessStartInfo(build_info.ToString & "ngen.exe", """" & e_file_path & """")
+        Dim proc_info As System.Diagnostics.ProcessStartInfo = New System.Diagnostics.ProcessStartInfo(runtime_directory.ToString & "ngen.exe", """" & e_file_path & """")
         proc_info.WindowStyle = ProcessWindowStyle.Hidden
         cls_log.log(cls_log.enum_log_criticity.debug, proc_info.FileName & " " & proc_info.Arguments)
         Dim proc As System.Diagnostics.Process
@@ -91,17 +91,17 @@ Public Class domotix_starter_optimizer : Inherits cls_module
     End Sub
 
     Private Sub remove_native_image(ByVal e_file_path As String)
-        Dim module_name As String
-        module_name = e_file_path.Substring(e_file_path.LastIndexOf("\") + 1)
-        ' The module name ends at the last dot, so "C:\app\Bass.Net.dll" gives "Bass.Net".
-        If module_name.IndexOf(".") > -1 Then module_name = module_name.Substring(0, module_name.LastIndexOf("."))
+        Dim assembly_name As String
+        assembly_name = e_file_path.Substring(e_file_path.LastIndexOf("\") + 1)
+        ' The assembly name ends at the last dot, so "C:\app\Bass.Net.dll" gives "Bass.Net".
+        If assembly_name.IndexOf(".") > -1 Then assembly_name = assembly_name.Substring(0, assembly_name.LastIndexOf("."))
 
-        Dim build_info As StringBuilder = New StringBuilder(1024)
+        Dim runtime_directory As StringBuilder = New StringBuilder(1024)
         Dim api_directory_result As Integer
-        GetCORSystemDirectory(build_info, build_info.Capacity, api_directory_result)
+        GetCORSystemDirectory(runtime_directory, runtime_directory.Capacity, api_directory_result)
 
 
-        Dim proc_info As System.Diagnostics.ProcessStartInfo = New System.Diagnostics.ProcessStartInfo(build_info.ToString & "ngen.exe", " /delete """ & (module_name) & """")
+        Dim proc_info As System.Diagnostics.ProcessStartInfo = New System.Diagnostics.ProcessStartInfo(runtime_directory.ToString & "ngen.exe", " /delete """ & (assembly_name) & """")
         proc_info.WindowStyle = ProcessWindowStyle.Hidden
         cls_log.log(cls_log.enum_log_criticity.debug, proc_info.FileName & " " & proc_info.Arguments)
         Dim proc As System.Diagnostics.Process
@@ -110,7 +110,7 @@ Public Class domotix_starter_optimizer : Inherits cls_module
             proc = Process.Start(proc_info)
             proc.WaitForExit()
         Catch ex As Exception
-            cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de la suppression de l'image native pour le fichier " & module_name & " :" & ex.Message)
+            cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de la suppression de l'image native pour le fichier " & assembly_name & " :" & ex.Message)
         End Try
 
         System.Windows.Forms.Application.DoEvents()
