@@ -414,21 +414,21 @@ namespace DomotixAutoShutdown
 			// Check auto-screensave
 			if (this.enable_screensaver.value)
 			{
-				cls_property_string screen_saver = (cls_property_string)cls_binder.get_property("navigator", "last_function_time");
+				cls_property_string last_activity = (cls_property_string)cls_binder.get_property("navigator", "last_function_time");
 
 				// A stored timestamp that is unchanged means the screensaver was already started
 				// for this idle period, so it is not started again until activity changes it.
-				if (Operators.CompareString(screen_saver.value, last_screensave_idle_time, false) != 0)
+				if (Operators.CompareString(last_activity.value, last_screensave_idle_time, false) != 0)
 				{
 					// The screensaver only starts while the current_playing module allows sleep.
-					bool bool_value = ((cls_property_boolean)cls_binder.get_property("current_playing", "enable_sleep")).value;
+					bool sleep_enabled = ((cls_property_boolean)cls_binder.get_property("current_playing", "enable_sleep")).value;
 
-					if (bool_value)
+					if (sleep_enabled)
 					{
 						long ms;
 						double idle_minutes;
 
-						ms = Environment.TickCount - Conversions.ToLong(screen_saver.value);
+						ms = Environment.TickCount - Conversions.ToLong(last_activity.value);
 
 						idle_minutes = ms / (1000d * 60);
 
@@ -439,7 +439,7 @@ namespace DomotixAutoShutdown
 							// the same inactivity from triggering the screensaver again each
 							// minute.
 							cls_binder.execute("navigator.reset_idletime", "", "");
-							last_screensave_idle_time = screen_saver.value;
+							last_screensave_idle_time = last_activity.value;
 						}
 					}
 				}
