@@ -120,7 +120,7 @@ namespace DomotixTextToSpeach
             var installedVoices = oVoice.GetVoices("", "");
 
             var listeVoix = new ArrayList();
-            var loopTo = (int)(installedVoices.Count - 1);
+            var loopTo = installedVoices.Count - 1;
 
             for (int i = 0; i <= loopTo; i++)
             {
