@@ -104,10 +104,9 @@ namespace DomotixTextToSpeach
                     oVoice.Speak("", SpeechLib.SpeechVoiceSpeakFlags.SVSFPurgeBeforeSpeak | SpeechLib.SpeechVoiceSpeakFlags.SVSFlagsAsync);
                     oVoice = null;
                 }
-                catch (Exception exception1)
+                catch (Exception ex)
                 {
-                    ProjectData.SetProjectError(exception1);
-                    Exception ex = exception1;
+                    ProjectData.SetProjectError(ex);
                     ProjectData.ClearProjectError();
                 }
             }
@@ -315,10 +314,9 @@ namespace DomotixTextToSpeach
                 retour = installedVoices.Item(voiceIndex).GetDescription(0);
                 oVoice = null;
             }
-            catch (Exception exception1)
+            catch (Exception ex)
             {
-                ProjectData.SetProjectError(exception1);
-                Exception ex = exception1;
+                ProjectData.SetProjectError(ex);
                 ProjectData.ClearProjectError();
             }
 
