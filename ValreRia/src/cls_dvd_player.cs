@@ -257,7 +257,7 @@ namespace ValreRia
             bool result;
             try
             {
-                int num;
+                int hr;
                 this.pendingCmd = true;
 
                 //initlialize Directshow interfaces
@@ -268,26 +268,26 @@ namespace ValreRia
                 }
                 else
                 {
-                    num = this.dvdCtrl.SetOption(DShowNET.Dvd.DvdOptionFlag.HmsfTimeCodeEvents, true);
-                    if(num >= 0) num = this.dvdCtrl.SetOption(DShowNET.Dvd.DvdOptionFlag.ResetOnStop, false);
+                    hr = this.dvdCtrl.SetOption(DShowNET.Dvd.DvdOptionFlag.HmsfTimeCodeEvents, true);
+                    if(hr >= 0) hr = this.dvdCtrl.SetOption(DShowNET.Dvd.DvdOptionFlag.ResetOnStop, false);
 
                     //Have the graph signal event via window callbacks for performance
-                    if(num >= 0) num = this.mediaEvt.SetNotifyWindow(this.Handle, cls_dvd_player.WM_DVD_EVENT, System.IntPtr.Zero);
+                    if(hr >= 0) hr = this.mediaEvt.SetNotifyWindow(this.Handle, cls_dvd_player.WM_DVD_EVENT, System.IntPtr.Zero);
 
-                    if(num >= 0) num = this.videoWin.put_Owner(this.Handle);
+                    if(hr >= 0) hr = this.videoWin.put_Owner(this.Handle);
 
-                    if(num >= 0) num = this.videoWin.put_WindowStyle(1174405120);
+                    if(hr >= 0) hr = this.videoWin.put_WindowStyle(1174405120);
 
                     //Place and size video window
                     this.ResizeVideoWindow();
 
                     //Start Playback
-                    num = this.mediaCtrl.Run();
+                    hr = this.mediaCtrl.Run();
 
                     //Have the video renderer filter handle repaints
-                    if(num >= 0) num = this.videoWin.put_MessageDrain(this.Handle);
+                    if(hr >= 0) hr = this.videoWin.put_MessageDrain(this.Handle);
 
-                    if(num >= 0) num = this.dvdCtrl.PlayForwards(1.0, DShowNET.Dvd.DvdCmdFlags.None, null);
+                    if(hr >= 0) hr = this.dvdCtrl.PlayForwards(1.0, DShowNET.Dvd.DvdCmdFlags.None, null);
 
                     this.playState=cls_dvd_player.enumPlayState.Playing;
                     this.pendingCmd = false;
@@ -532,16 +532,16 @@ namespace ValreRia
         private void OnDvdEvent()
         {
             DShowNET.DsEvCode code;
-            int num;
+            int hr;
             int param1 = 0;
             int param2 = 0;
-            num = 0;
+            hr = 0;
         
             do 
             {
-                num = this.mediaEvt.GetEvent(out code, out param1, out param2, 0);
+                hr = this.mediaEvt.GetEvent(out code, out param1, out param2, 0);
 
-                if(num < 0)
+                if(hr < 0)
                     return;
 
                 //le segment suivant sert à intégrer le déroulement du dvd  dans une GUI externe
@@ -595,7 +595,7 @@ namespace ValreRia
                     
                     case DShowNET.DsEvCode.DvdNoFpPgc :
                         if(!Microsoft.VisualBasic.Information.IsNothing(this.dvdCtrl))
-                            num = this.dvdCtrl.PlayTitle(1, DShowNET.Dvd.DvdCmdFlags.None, null);
+                            hr = this.dvdCtrl.PlayTitle(1, DShowNET.Dvd.DvdCmdFlags.None, null);
                         break;
                     
                     case DShowNET.DsEvCode.DvdDiscEjected :
@@ -603,8 +603,8 @@ namespace ValreRia
                         break;
                 }
             
-                num = this.mediaEvt.FreeEventParams(code, param1, param2);
-            } while(num==0);
+                hr = this.mediaEvt.FreeEventParams(code, param1, param2);
+            } while(hr==0);
         }
 
 
