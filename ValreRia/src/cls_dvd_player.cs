@@ -276,7 +276,7 @@ namespace ValreRia
 
                     if(hr >= 0) hr = this.videoWin.put_Owner(this.Handle);
 
-                    if(hr >= 0) hr = this.videoWin.put_WindowStyle(1174405120);
+                    if(hr >= 0) hr = this.videoWin.put_WindowStyle(cls_dvd_player.WS_CHILD | cls_dvd_player.WS_CLIPCHILDREN | cls_dvd_player.WS_CLIPSIBLINGS);
 
                     //Place and size video window
                     this.ResizeVideoWindow();
