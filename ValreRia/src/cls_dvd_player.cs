@@ -380,7 +380,7 @@ namespace ValreRia
             }
             catch(System.Exception ex)
             {
-                System.Windows.Forms.MessageBox.Show((System.Windows.Forms.IWin32Window) this, "Could not get interfaces\r\n" + ex.Message, "DVDPlayer.NET", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Hand);
+                System.Windows.Forms.MessageBox.Show(this, "Could not get interfaces\r\n" + ex.Message, "DVDPlayer.NET", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Hand);
                 this.CloseInterfaces();
                 result = false;
             }
@@ -515,14 +515,14 @@ namespace ValreRia
 
             this.dvdInfo.GetTotalTitleTime(out this.TotalTitleTime, out j);
 
-            dm_DateRestant = new System.DateTime(1, 1, 1,(int) this.currnTime.bHours,(int) this.currnTime.bMinutes,(int) this.currnTime.bSeconds);
-            dm_DateDurée = new System.DateTime(1, 1, 1, (int) this.TotalTitleTime.bHours, (int) this.TotalTitleTime.bMinutes, (int) this.TotalTitleTime.bSeconds);
+            dm_DateRestant = new System.DateTime(1, 1, 1,this.currnTime.bHours,this.currnTime.bMinutes,this.currnTime.bSeconds);
+            dm_DateDurée = new System.DateTime(1, 1, 1, this.TotalTitleTime.bHours, this.TotalTitleTime.bMinutes, this.TotalTitleTime.bSeconds);
             i=checked((int) Microsoft.VisualBasic.DateAndTime.DateDiff(Microsoft.VisualBasic.DateInterval.Second, dm_DateRestant, dm_DateDurée, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1));
 
             this.current_chapitre = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(this.currnChapter) + "/" + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(this.chapter_count);
             this.remaining_time= DomotixTools.cls_tools.second_to_time(i,true,true);
-            this.duration=DomotixTools.cls_tools.second_to_time(checked((int) this.TotalTitleTime.bHours * 3600 + checked((int) this.TotalTitleTime.bMinutes * 60) + checked((int) this.TotalTitleTime.bSeconds)),false,true);
-            this.elapsed_time=DomotixTools.cls_tools.second_to_time(checked((int) this.currnTime.bHours * 3600 + checked((int) this.currnTime.bMinutes * 60) + checked((int) this.currnTime.bSeconds)),false,true);
+            this.duration=DomotixTools.cls_tools.second_to_time(this.TotalTitleTime.bHours * 3600 + this.TotalTitleTime.bMinutes * 60 + this.TotalTitleTime.bSeconds,false,true);
+            this.elapsed_time=DomotixTools.cls_tools.second_to_time(this.currnTime.bHours * 3600 + this.currnTime.bMinutes * 60 + this.currnTime.bSeconds,false,true);
             this.current_title=Microsoft.VisualBasic.CompilerServices.Conversions.ToString(this.currnTitle) + "/" + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(this.get_title_number());
 
             if(this.evt_information_has_changeEvent!=null)
@@ -615,7 +615,7 @@ namespace ValreRia
 
             //permet de reculer le temps de lecture de 30 sec dans le film
 
-            dm_DateTemps = new System.DateTime(1,1,1,(int) this.currnTime.bHours,(int) this.currnTime.bMinutes,(int) this.currnTime.bSeconds);
+            dm_DateTemps = new System.DateTime(1,1,1,this.currnTime.bHours,this.currnTime.bMinutes,this.currnTime.bSeconds);
             try
             {
                 //recule de 30 sec
@@ -644,7 +644,7 @@ namespace ValreRia
             if(Microsoft.VisualBasic.Information.IsNothing(this.dvdCtrl))
                 return;
 
-            dm_DateTemps=new System.DateTime(1,1,1,(int) this.currnTime.bHours,(int) this.currnTime.bMinutes,(int) this.currnTime.bSeconds);
+            dm_DateTemps=new System.DateTime(1,1,1,this.currnTime.bHours,this.currnTime.bMinutes,this.currnTime.bSeconds);
 
             dm_DateTemps=dm_DateTemps.AddSeconds(30);
 
