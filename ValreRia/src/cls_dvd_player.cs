@@ -680,9 +680,7 @@ namespace ValreRia
 
             int T=1;
             int L=0;
-            short i;
 
-            i=0;
             do
             {
                 this.dvdInfo.GetNumberOfChapters(T, out L);
@@ -693,7 +691,7 @@ namespace ValreRia
                 checked{T+=1;}
             }
             while(T <= 255);
-            return i;
+            return 0;
         }
 
         #endregion
