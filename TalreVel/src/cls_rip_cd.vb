@@ -58,7 +58,7 @@ Public Class cls_rip_cd
         Dim l_res As Boolean
         Dim l_bitrate As Integer
         Dim l_bitrates As ArrayList
-        Dim l_no_cddb As Boolean
+        Dim l_has_cddb As Boolean
 
         If Not l_cdr.Open(cd_path) Then
 
@@ -77,9 +77,9 @@ Public Class cls_rip_cd
         End If
 
         ' True when a lookup result exists, so the first branch below is the manual-entry path.
-        l_no_cddb = Not IsNothing(e_obj_cddb.queryResult)
+        l_has_cddb = Not IsNothing(e_obj_cddb.queryResult)
 
-        If Not l_no_cddb Then
+        If Not l_has_cddb Then
 
             cls_binder.dialog_manager.show_info(cls_translation.get_translation("music", "no_cddb_information_available"))
             l_artist_name = cls_binder.dialog_manager.show_keyboard(cls_translation.get_translation("music", "fill_artist_name"), "")
@@ -179,7 +179,7 @@ Public Class cls_rip_cd
                 m_writer.Close()
                 l_file_stream.Close()
 
-                If Not l_no_cddb Then
+                If Not l_has_cddb Then
 
                     l_track_name = cls_translation.get_translation("music", "track") & " " & CStr(l_track)
 
@@ -202,7 +202,7 @@ Public Class cls_rip_cd
                     System.Windows.Forms.Application.DoEvents()
                 End While
 
-                If l_no_cddb Then
+                If l_has_cddb Then
 
                     ' A failed tag write does not stop the rip. A CD has at most 99 tracks, so
                     ' CByte fits.
