@@ -13,10 +13,10 @@ Public Class cls_main_music_explorer : Implements i_explorer
 
     Private Event evt_clear_cache() Implements ZalviVo.i_explorer.evt_data_changed
 
-    Public Sub New(ByRef e_video_lib As cls_audio_lib, _
+    Public Sub New(ByRef e_audio_lib As cls_audio_lib, _
                    ByRef e_disk_explorer As cls_audio_explorer, _
                    ByVal e_playlist_directory As String)
-        Me.audio_lib = e_video_lib
+        Me.audio_lib = e_audio_lib
         Me.disk_explorer = e_disk_explorer
         Me.playlist_directory = e_playlist_directory
     End Sub
