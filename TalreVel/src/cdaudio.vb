@@ -438,9 +438,7 @@ Public Class cls_cddb
         Return True
     End Function
     Public Function get_duration(ByVal e_track_index As Integer) As Integer
-        Dim t_out
-        t_out = Me.GetSeconds(e_track_index)
-        Return t_out
+        Return Me.GetSeconds(e_track_index)
     End Function
 
 End Class
