@@ -10,7 +10,7 @@ Public Class cls_lyrics
     Public Function get_possibilities(ByVal e_search As String) As ArrayList
         Dim ret As New ArrayList
         Dim s As String
-        Dim h As Byte
+        Dim last_page As Byte
         Dim wr_r As Regex
         Dim m As Match
         Dim ar_url As New ArrayList
@@ -18,23 +18,23 @@ Public Class cls_lyrics
         ar_url.Add("http://search.azlyrics.com/cgi-bin/azseek.cgi?q=" & HttpUtility.UrlEncode(e_search))
         ' Bold tags are stripped so the link patterns below match the plain caption text.
         s = cls_http.instance.get_url(ar_url(0).ToString).Replace("<b>", "").Replace("<B>", "").Replace("</b>", "").Replace("</B>", "")
-        h = 0
+        last_page = 0
         ' Set the link of all the "see more available self.results"
         wr_r = New Regex("<a href=" & Chr(34) & "/cgi-bin/azseek.cgi\?q=" + e_search + "&fm=off&gr=off&np=(.)" & Chr(34) & ">", RegexOptions.IgnoreCase)
         If wr_r.IsMatch(s) Then
             For Each m In wr_r.Matches(s)
-                ' h holds the highest page seen so far, so each higher page is queued once in
+                ' last_page holds the highest page seen so far, so each higher page is queued once in
                 ' order of appearance.
-                If CByte(m.Groups(1).Value) > h Then
-                    h = CByte(m.Groups(1).Value)
-                    ar_url.Add("http://search.azlyrics.com/cgi-bin/azseek.cgi\?q=" + e_search + "&fm=off&gr=off&np=" & h)
+                If CByte(m.Groups(1).Value) > last_page Then
+                    last_page = CByte(m.Groups(1).Value)
+                    ar_url.Add("http://search.azlyrics.com/cgi-bin/azseek.cgi\?q=" + e_search + "&fm=off&gr=off&np=" & last_page)
                 End If
             Next
         End If
         ' The first URL is the first result page, and the rest are the extra pages found
         ' above.
-        For Each sss As String In ar_url
-            s = cls_http.instance.get_url(sss).Replace("<b>", "").Replace("<B>", "").Replace("</b>", "").Replace("</B>", "")
+        For Each page_url As String In ar_url
+            s = cls_http.instance.get_url(page_url).Replace("<b>", "").Replace("<B>", "").Replace("</b>", "").Replace("</B>", "")
             ' Group 1 is the lyrics page slug and group 2 is the caption shown to the user.
             wr_r = New Regex("<a href=" & Chr(34) & "http://www.azlyrics.com/lyrics/([^" & Chr(34) & "]*)" & Chr(34) & " TARGET=" & Chr(34) & "_blank" & Chr(34) & ">([^<]*)</a>", RegexOptions.IgnoreCase)
             If wr_r.IsMatch(s) Then
@@ -52,13 +52,13 @@ Public Class cls_lyrics
 
     Function get_lyrics(ByRef e_result As cls_lyric_result) As Boolean
         Dim s As String
-        Dim h As Integer
+        Dim lyrics_start As Integer
         Try
             s = cls_http.instance.get_url(e_result.link)
             ' The lyrics are taken from the text after this table cell marker. Tags and
             ' entities are then removed from everything that follows.
-            h = s.IndexOf("<TR><TD width=750 align=center valign=top>") + Len("<TR><TD width=750 align=center valign=top>")
-            e_result.lyrics = cls_http.remove_html_tags(cls_http.replace_html_entities(s.Substring(h)))
+            lyrics_start = s.IndexOf("<TR><TD width=750 align=center valign=top>") + Len("<TR><TD width=750 align=center valign=top>")
+            e_result.lyrics = cls_http.remove_html_tags(cls_http.replace_html_entities(s.Substring(lyrics_start)))
             ' Collapses each run of carriage returns into one.
             e_result.lyrics = System.Text.RegularExpressions.Regex.Replace(e_result.lyrics, "(\r)+", "" & Chr(13) & "")
         Catch ex As Exception
