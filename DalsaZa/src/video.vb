@@ -133,7 +133,7 @@ Partial Public Class video
             Dim j As Integer
             ' This builds one entry per slot, video_dir1 to video_dir8, in order, so the index
             ' returned by show_choice is always the slot number minus one.
-            For j = 1 To 8
+            For j = 1 To k_directory_count
                 Dim param As String
                 param = pref.get_param("video_dir" & j.ToString)
                 If param = "" Then
@@ -542,7 +542,7 @@ Partial Public Class video
             End If
         Else
             If Me.current_video_path <> "" Then
-                Me.video_lib.store_movie_progress(Me.current_video_path, 99999)
+                Me.video_lib.store_movie_progress(Me.current_video_path, cls_video_lib.k_seen)
             End If
         End If
         Me.raise_event("video_end", "")
