@@ -87,7 +87,6 @@ namespace DomotixDeezer2
 
         public void search(object e_param, object e_param2)
         {
-            cls_song o_song;
             col_song o_songs;
             string t_search = cls_binder.dialog_manager.show_keyboard("Rechercher une chanson", "");
 
@@ -99,9 +98,8 @@ namespace DomotixDeezer2
             cls_binder.dialog_manager.show_wait("Recherche en cours...");
             o_songs = obj_lib.search(t_search);
             list_search.clear();
-            foreach (cls_song o_song_tmp in o_songs)
+            foreach (cls_song o_song in o_songs)
             {
-                o_song = o_song_tmp;
                 cls_listview_data o_data = new cls_listview_data();
                 o_data.add_info("list_item_artist", o_song.artist);
                 o_data.add_info("list_item_title", o_song.title);
