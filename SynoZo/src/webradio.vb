@@ -108,7 +108,7 @@ Public Class webradio : Inherits cls_module_player
         list_search_result = New cls_property_list("list_search_result", Me.module_name)
         radio_to_edit = New cls_property_hashtable("radio_to_edit", Me.module_name)
 
-        e_properties.add(CType(is_loading_list, cls_property))
+        e_properties.add(is_loading_list)
 
         e_properties.add(search_string)
         e_properties.add(list_search_result)
