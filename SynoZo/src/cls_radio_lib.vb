@@ -52,10 +52,8 @@ Public Class cls_radio_lib
 			Return ret
 		End If
 		'On remplit la liste avec tous les items correspondant à la catégorie spécifiée dans le chemin courant
-		Dim slash_index As String
 		Dim filter As String
-		slash_index = e_current_path
-		Dim temp_split() As String = slash_index.Split(New Char() {"\"c})
+		Dim temp_split() As String = e_current_path.Split(New Char() {"\"c})
 		' The category is the first segment of the path before "\". The "all" path set in
 		' root_folders lists every row.
 		If e_current_path = "all" Then
