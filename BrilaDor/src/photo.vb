@@ -237,13 +237,13 @@ Public Class photo
     '---------------------------------------------------------------------------------------------------------------------------
     Public Sub set_picture_for_rotation(ByVal e_param As Object, ByVal e_param2 As Object)
         list_rotation.clear(Nothing, Nothing)
-        Dim b_empised As Image = current_picture.value.Clone
+        Dim b_picture As Image = current_picture.value.Clone
         ' The height/width ratio keeps the aspect. For example, a 2000x1000 photo gives 0.5 and a
         ' 250x125 preview.
-        Dim d_high As Double = b_empised.Height / b_empised.Width
+        Dim d_ratio As Double = b_picture.Height / b_picture.Width
         ' The previews rotate clones of one small thumbnail instead of the full image.
-        Dim b_normal As Image = b_empised.GetThumbnailImage(250, 250 * d_high, Nothing, New IntPtr)
-        b_empised.Dispose()
+        Dim b_normal As Image = b_picture.GetThumbnailImage(250, 250 * d_ratio, Nothing, New IntPtr)
+        b_picture.Dispose()
         Dim b_90 As Image, b_180 As Image, b_270 As Image
         Dim data As New cls_listview_data()
         data.add_info("list_item_text", "Normal")
