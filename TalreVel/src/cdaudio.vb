@@ -71,20 +71,20 @@ Public Class cdaudio
 
     'recupere les fichier sur la drive definie dans la config
     Public Sub update_cd_audio_tracks(ByVal e_param, ByVal e_param2)
-        Dim music_repository As String = cls_cd_drive.cd_drive_letter
+        Dim drive_letter As String = cls_cd_drive.cd_drive_letter
 
         ' Cleared first, so a missing drive or an access error still publishes an empty list
         ' below.
         list_tracks.clear()
 
-        If music_repository <> "" Then ' La drive est valorisé
+        If drive_letter <> "" Then ' La drive est valorisé
             Try
 
-                If IO.Directory.Exists(music_repository) Then
+                If IO.Directory.Exists(drive_letter) Then
                     Dim filename As String
                     ' Listed in track order, as the drive lists them, so that the CDDB titles land on
                     ' their tracks.
-                    Dim l_files As String() = IO.Directory.GetFiles(music_repository, "*.cda")
+                    Dim l_files As String() = IO.Directory.GetFiles(drive_letter, "*.cda")
                     Array.Sort(l_files)
                     For Each filename In l_files
                         ' Turns "D:\Track01.cda" into "Track01". Replace is case-sensitive, so a
@@ -99,7 +99,7 @@ Public Class cdaudio
                     Next
                 End If
             Catch ex As Exception
-                cls_log.log(cls_log.enum_log_criticity.error, "Impossible d'accéder au lecteur CD: " & music_repository)
+                cls_log.log(cls_log.enum_log_criticity.error, "Impossible d'accéder au lecteur CD: " & drive_letter)
             End Try
         End If
         list_tracks.update_your_target()
