@@ -272,11 +272,11 @@ Public Class music
 
     Private Sub init_explorer_root_folders()
         obj_explorer.remove_all_root_folder()
-        For iname As Byte = 1 To k_directory_count
-            If pref.get_param("audio_dir" & iname) <> "" Then
-                obj_explorer.add_root_folder(pref.get_param("audio_dir" & iname))
+        For i_dir As Byte = 1 To k_directory_count
+            If pref.get_param("audio_dir" & i_dir) <> "" Then
+                obj_explorer.add_root_folder(pref.get_param("audio_dir" & i_dir))
             End If
-        Next iname
+        Next i_dir
         ' With no slot configured, the explorer falls back to partitions, desktop, removable
         ' drives and CD drives.
         If obj_explorer.root_folders.Count = 0 Then
@@ -471,15 +471,15 @@ Public Class music
     Private Sub init_and_launch_analyse()
         ' Cleared first so slots emptied since the last run drop out of the indexer.
         obj_indexer.clear_root_folders()
-        For iname As Byte = 1 To k_directory_count
+        For i_dir As Byte = 1 To k_directory_count
             Dim directory_name As String
 
-            directory_name = pref.get_param("audio_dir" & iname)
+            directory_name = pref.get_param("audio_dir" & i_dir)
             If directory_name <> "" AndAlso Not (IsNothing(directory_name)) Then
                 obj_indexer.add_root_folder(directory_name)
             End If
 
-        Next iname
+        Next i_dir
 
         obj_indexer.analyse()
     End Sub
