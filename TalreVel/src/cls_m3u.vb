@@ -42,11 +42,11 @@ Public Class cls_m3u
         Dim i As Integer
         Try
             ' Writes each entry as given, one per line, with no "#" header lines.
-            Dim sr As New IO.StreamWriter(e_path, False) 'False=overwrite
+            Dim sw As New IO.StreamWriter(e_path, False) 'False=overwrite
             For i = 0 To e_ar.Count - 1
-                sr.WriteLine(e_ar.Item(i))
+                sw.WriteLine(e_ar.Item(i))
             Next
-            sr.Close()
+            sw.Close()
         Catch ex As Exception
             Return False
         End Try
