@@ -117,7 +117,7 @@ Public Class cls_program_manager
     ''' <summary>
     ''' The programme with this number (list_item_num of the guide), or Nothing.
     ''' </summary>
-    Public Shared Function get_channel_from_id(ByVal e_num As Integer) As cls_program
+    Public Shared Function get_program_from_id(ByVal e_num As Integer) As cls_program
         Dim l_rows As DataRowCollection = query("select * from tbl_program where prog_num = ?", e_num).Rows
         If l_rows.Count = 0 Then Return Nothing
         Return create_program(l_rows(0))

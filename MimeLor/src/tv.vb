@@ -436,9 +436,9 @@ Public Class tv
     '* Gestion des notifications
     '*****************************************************
     Public Sub notify_program(ByVal e_param As Object, ByVal e_param2 As Object)
-        ' get_channel_from_id returns the programme with that id. An unknown id is logged and
+        ' get_program_from_id returns the programme with that id. An unknown id is logged and
         ' ignored.
-        Dim program_notif As cls_program = cls_program_manager.get_channel_from_id(CInt(e_param))
+        Dim program_notif As cls_program = cls_program_manager.get_program_from_id(CInt(e_param))
 
         If IsNothing(program_notif) Then
             cls_log.log(cls_log.enum_log_criticity.error, "Erreur: impossible de retrouver le programme à partir de son numéro (" & e_param.ToString & ")")
@@ -473,7 +473,7 @@ Public Class tv
     '*****************************************************
 #Region "Gestion des enregistrements"
     Public Sub record_program(ByVal e_param As Object, ByVal e_param2 As Object)
-        Dim program As cls_program = cls_program_manager.get_channel_from_id(CInt(e_param))
+        Dim program As cls_program = cls_program_manager.get_program_from_id(CInt(e_param))
         Dim rec As cls_record
         Dim channel As cls_tv_channel
 
