@@ -82,13 +82,13 @@ Public Class cls_program_manager
     ''' The guide's channels; name, EPG name and code are the guide's channel name.
     ''' </summary>
     Public Shared Function get_channel_list() As col_tv_channel
-        Return get_channel_list2(False)
+        Return get_channel_list(False)
     End Function
 
     ''' <summary>
-    ''' As get_channel_list, with the channels' logos when e_with_logo is True.
+    ''' As get_channel_list(), with the channels' logos when e_with_logo is True.
     ''' </summary>
-    Public Shared Function get_channel_list2(ByVal e_with_logo As Boolean) As col_tv_channel
+    Public Shared Function get_channel_list(ByVal e_with_logo As Boolean) As col_tv_channel
         Dim l_list As New col_tv_channel
         Dim l_rows As DataRowCollection = query("select chan_name, chan_image from tbl_channel order by chan_name").Rows
         For l_index As Integer = 0 To l_rows.Count - 1
@@ -131,7 +131,7 @@ Public Class cls_program_manager
     Public Sub fill_guide(ByVal e_param As Object, ByVal e_param2 As Object)
         Dim l_channels As col_tv_channel
         If IsNothing(cls_tv_source_manager.current_source) Then
-            l_channels = get_channel_list2(True)
+            l_channels = get_channel_list(True)
         Else
             l_channels = cls_tv_source_manager.current_source.get_channel_list()
         End If

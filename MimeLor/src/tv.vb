@@ -685,7 +685,7 @@ Public Class tv
                 Else
                     ' With no active source, the channel is looked up in the guide's own channel
                     ' list instead.
-                    channel = cls_program_manager.get_channel_list2(True).get_channel_by_code(channel_code)
+                    channel = cls_program_manager.get_channel_list(True).get_channel_by_code(channel_code)
                 End If
                 _current_program = cls_program_manager.get_channel_current_program(channel)
                 ' The hashtable is cleared before refilling because Hashtable.Add throws on a
