@@ -69,23 +69,23 @@ Namespace MimeLor
                     IO.Directory.CreateDirectory(logo_directory)
                 End If
 
-                Dim filepath As String = logo_directory_url + e_channel_name + ".gif"
+                Dim logo_url As String = logo_directory_url + e_channel_name + ".gif"
                 ZalviVo.cls_binder.dialog_manager.show_wait(DomotixTools.cls_translation.get_translation("tv", "downloading_channel_logo", e_channel_name))
-                If DomotixTools.cls_http.instance.download_file(filepath, local_path) = True Then
+                If DomotixTools.cls_http.instance.download_file(logo_url, local_path) = True Then
                     Return DomotixTools.cls_image.load_image(local_path, False)
                 Else
                     ' When the download fails, the built-in placeholder is saved under this
                     ' channel's file name. Later calls then load it locally and never retry the
                     ' download.
-                    Dim str As System.IO.Stream
-                    Dim i As Image
-                    str = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("MimeLor.no_logo.gif")
-                    i = Image.FromStream(str)
+                    Dim no_logo_stream As System.IO.Stream
+                    Dim no_logo As Image
+                    no_logo_stream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("MimeLor.no_logo.gif")
+                    no_logo = Image.FromStream(no_logo_stream)
                     Try
                         ' GDI+ gets a stream: given the path, it would not read it as the
                         ' program's files do.
                         Using l_stream As New IO.FileStream(local_path, IO.FileMode.Create)
-                            i.Save(l_stream, Imaging.ImageFormat.Gif)
+                            no_logo.Save(l_stream, Imaging.ImageFormat.Gif)
                         End Using
                     Catch ex As Exception
                         cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors de l'enregistremetn du logo pour la chaine : " + e_channel_name)

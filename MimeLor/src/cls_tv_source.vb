@@ -303,11 +303,11 @@ Public MustInherit Class cls_tv_source
                 ' One -> BBC1", IndexOf gives 8 and Substring(0, 7) gives "BBC One". A name
                 ' containing "->" is cut short.
                 channel_to_associate = channel_to_associate.Substring(0, channel_to_associate.IndexOf("->") - 1)
-                Dim l As Integer = dialog_manager.show_choice(cls_translation.get_translation("tv", "title_select_channel_to_associate_with", channel_to_associate), epg_list.get_as_arraylist)
-                If l >= 0 Then
+                Dim epg_index As Integer = dialog_manager.show_choice(cls_translation.get_translation("tv", "title_select_channel_to_associate_with", channel_to_associate), epg_list.get_as_arraylist)
+                If epg_index >= 0 Then
                     For Each node As Xml.XmlNode In xmldoc.DocumentElement
                         If node.ChildNodes(0).InnerText = channel_to_associate Then
-                            node.ChildNodes(3).InnerText = epg_list.get_as_arraylist()(l).ToString
+                            node.ChildNodes(3).InnerText = epg_list.get_as_arraylist()(epg_index).ToString
                             Exit For
                         End If
                     Next
