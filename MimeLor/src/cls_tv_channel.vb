@@ -22,13 +22,12 @@ Namespace MimeLor
 
     '---- Comparer method to sort tv_channels by position
     Public Function CompareTo(ByVal obj As Object) As Integer Implements System.IComparable.CompareTo
-        Dim me_obj, other As cls_tv_channel
-        me_obj = Me
+        Dim other As cls_tv_channel
         other = CType(obj, cls_tv_channel)
-        If me_obj.position = other.position Then
+        If position = other.position Then
             Return 0
         Else
-            If me_obj.position < other.position Then
+            If position < other.position Then
                 Return -1
             Else
                 Return 1
@@ -229,7 +228,6 @@ Public Class col_tv_channel : Inherits CollectionBase
     '---- 4. try to find the channel with his position
     Public Function find_channel(ByVal e_value As String) As cls_tv_channel
         Dim channel As cls_tv_channel
-        Dim ret As cls_tv_channel
         channel = get_channel_by_name(e_value)
         If Not IsNothing(channel) Then Return channel
         channel = get_channel_by_epg_name(e_value)
@@ -241,7 +239,7 @@ Public Class col_tv_channel : Inherits CollectionBase
             channel = get_channel_by_position(CInt(e_value))
             If Not IsNothing(channel) Then Return channel
         End If
-        Return ret
+        Return Nothing
     End Function
 End Class
 End Namespace
