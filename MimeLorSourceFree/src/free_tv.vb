@@ -134,15 +134,15 @@ Public Class free_tv
         Try
             obj_vlc.Stop()
             obj_vlc.PlaylistClear()
-            Dim [lib] As DomotixVlc.cls_vlc.Error
+            Dim err As DomotixVlc.cls_vlc.Error
             ' An empty force_port lets VLC choose its own RTP client port.
             If pref.get_param("force_port") <> "" Then
-                [lib] = obj_vlc.AddTarget(channel_code, New String() {":rtp-client-port=" & pref.get_param("force_port")})
-                ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.info, "VLC: resultat du forcage de port: " & [lib].ToString)
+                err = obj_vlc.AddTarget(channel_code, New String() {":rtp-client-port=" & pref.get_param("force_port")})
+                ZalviVo.cls_log.log(ZalviVo.cls_log.enum_log_criticity.info, "VLC: resultat du forcage de port: " & err.ToString)
             Else
                 obj_vlc.AddTarget(channel_code, Nothing)
             End If
-            [lib] = obj_vlc.Play()
+            err = obj_vlc.Play()
         Catch ex As Exception
             ZalviVo.cls_binder.dialog_manager.show_info(DomotixTools.cls_translation.get_translation("tv", "unable_to_show_channel", channel_code) & ControlChars.CrLf & ex.Message)
         End Try
@@ -173,9 +173,9 @@ Public Class free_tv
         End Select
     End Function
     Public Overrides Sub start_record(ByVal e_record As MimeLor.cls_record)
-        Dim t(0) As String
-        t(0) = pref.get_param("command_record")
-        t(0) = t(0).Replace("xxxxx", e_record.path)
+        Dim t_params(0) As String
+        t_params(0) = pref.get_param("command_record")
+        t_params(0) = t_params(0).Replace("xxxxx", e_record.path)
         Dim ret As DomotixVlc.cls_vlc.Error
         ' Recording uses a second VLC instance, created on first use and then reused, so viewing
         ' through obj_vlc can continue.
@@ -184,7 +184,7 @@ Public Class free_tv
             Dim init_ok As Boolean = obj_recorder.Initialize()
         End If
         ret = obj_recorder.PlaylistClear()
-        ret = obj_recorder.AddTarget(e_record.channel_code, t)
+        ret = obj_recorder.AddTarget(e_record.channel_code, t_params)
         ret = obj_recorder.Play()
         MyBase.start_record(e_record)
     End Sub
