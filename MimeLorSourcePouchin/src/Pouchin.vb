@@ -26,7 +26,7 @@ Public Class Pouchin
     Private coef As Integer = -1
     Private WithEvents ctrl As uc_source_control
     Private WinMsgID As Integer = cls_api.RegisterWindowMessage("Domotix").ToString
-    Private p As Process
+    Private pouchin_process As Process
     Private current_channel_code As String
     Private Shared fsw As FileSystemWatcher
     Private created_record_file_path As String
@@ -89,37 +89,37 @@ Public Class Pouchin
 
 #Region "privates"
     Private Sub update_config_file()
-        Dim config_path As String
+        Dim config_text As String
         If File.Exists(pouchin_config_path) Then
             ' Encoding.Default is used for both reading and writing, so the accented key names
             ' keep matching and are written back in the same encoding.
             Dim sr As New StreamReader(pouchin_config_path, Encoding.Default)
-            Dim str As String
+            Dim line As String
 
             ' Rebuilds the whole file in memory. The video and screenshot folders are pointed at
             ' the records directory, the window is forced menu-less at 0,0 sized 10x10, and every
             ' other line is copied unchanged.
             Do
-                str = sr.ReadLine
-                If IsNothing(str) Then
+                line = sr.ReadLine
+                If IsNothing(line) Then
                     Exit Do
-                ElseIf str.StartsWith("Répertoire vidéo=") Then
-                    config_path &= "Répertoire vidéo=" & cls_tv_source.records_directory & vbCrLf
-                ElseIf str.StartsWith("Répertoire screenshots=") Then
-                    config_path &= "Répertoire screenshots=" & cls_tv_source.records_directory & vbCrLf
-                ElseIf str.StartsWith("État fenêtre=") Then
-                    config_path &= "État fenêtre=Sans menus" & vbCrLf
-                ElseIf str.StartsWith("Position fenêtre=") Then
-                    config_path &= "Position fenêtre=0,0,10,10" & vbCrLf
+                ElseIf line.StartsWith("Répertoire vidéo=") Then
+                    config_text &= "Répertoire vidéo=" & cls_tv_source.records_directory & vbCrLf
+                ElseIf line.StartsWith("Répertoire screenshots=") Then
+                    config_text &= "Répertoire screenshots=" & cls_tv_source.records_directory & vbCrLf
+                ElseIf line.StartsWith("État fenêtre=") Then
+                    config_text &= "État fenêtre=Sans menus" & vbCrLf
+                ElseIf line.StartsWith("Position fenêtre=") Then
+                    config_text &= "Position fenêtre=0,0,10,10" & vbCrLf
                 Else
-                    config_path &= str & vbCrLf
+                    config_text &= line & vbCrLf
                 End If
-            Loop While Not IsNothing(str)
+            Loop While Not IsNothing(line)
             sr.Close()
 
             ' Overwrites the config file with the rebuilt text.
             Dim sw As New StreamWriter(pouchin_config_path, False, Encoding.Default)
-            sw.Write(config_path)
+            sw.Write(config_text)
             sw.Close()
         Else
             cls_log.log(cls_log.enum_log_criticity.error, cls_translation.get_translation("tv", "unable_to_edit_pouchin_preferences"))
@@ -131,10 +131,10 @@ Public Class Pouchin
             cls_log.log(cls_log.enum_log_criticity.error, "Impossible de lancer Pouchin a cet emplacement: " & pouchin_path)
             cls_binder.dialog_manager.show_info(cls_translation.get_translation("tv", "pouchin_path_is_incorrect"))
         Else
-            p = New Process
-            p.StartInfo.FileName = pouchin_path
-            p.StartInfo.WorkingDirectory = pref.get_param("pouchin_directory")
-            p.Start()
+            pouchin_process = New Process
+            pouchin_process.StartInfo.FileName = pouchin_path
+            pouchin_process.StartInfo.WorkingDirectory = pref.get_param("pouchin_directory")
+            pouchin_process.Start()
             ' Waits the configured delay (default 5000 ms) for the viewer's window to appear
             ' before looking it up by its title. The setting must parse as an integer or CInt
             ' throws here.
@@ -167,10 +167,10 @@ Public Class Pouchin
             cls_log.log(cls_log.enum_log_criticity.error, "Impossible de fermer ktv: " & ex.Message)
         End Try
         Try
-            If Not IsNothing(p) Then
-                p.CloseMainWindow()
-                p.Kill()
-                p = Nothing
+            If Not IsNothing(pouchin_process) Then
+                pouchin_process.CloseMainWindow()
+                pouchin_process.Kill()
+                pouchin_process = Nothing
             End If
         Catch ex As Exception
             cls_log.log(cls_log.enum_log_criticity.error, "Impossible de fermer le process pouchin:" & ex.Message)
@@ -310,13 +310,13 @@ Public Class Pouchin
                     End If
                 End If
             Case 1
-                Dim l As New Collections.ArrayList
-                l.Add("PS")
-                l.Add("TS")
-                choice = cls_binder.dialog_manager.show_choice(cls_translation.get_translation("tv", "pouchin_record_type"), l)
+                Dim record_types As New Collections.ArrayList
+                record_types.Add("PS")
+                record_types.Add("TS")
+                choice = cls_binder.dialog_manager.show_choice(cls_translation.get_translation("tv", "pouchin_record_type"), record_types)
                 ' A negative index means no choice was made, and the setting is left unchanged.
                 If choice > -1 Then
-                    pref.set_param("record_type", l(choice).ToString)
+                    pref.set_param("record_type", record_types(choice).ToString)
                     pref.save()
                     Return True
                 End If
