@@ -65,28 +65,28 @@ namespace MimeLorSourceProgDvb
 
         protected override col_tv_channel get_inner_list()
         {
-            col_tv_channel channel = new col_tv_channel();
+            col_tv_channel channels = new col_tv_channel();
 
 
             // The preference path is expected to end in a backslash, since file names are appended
             // directly.
-            string directory = pref.get_param("progdvb_directory") + @"Channels\Channels.dat";
+            string channels_dat_path = pref.get_param("progdvb_directory") + @"Channels\Channels.dat";
 
             // A missing or unreadable channel file yields an empty list rather than an error.
-            if (!File.Exists(directory))
+            if (!File.Exists(channels_dat_path))
             {
                 cls_log.log(cls_log.enum_log_criticity.error, "Impossible de trouver le fichier des chaines de ProgDvb" );
-                return channel;
+                return channels;
             }
 
 
             DvbTable DVBTable;
 
             DVBTable = new DvbTable();
-            if (!DVBTable.Load(directory))
+            if (!DVBTable.Load(channels_dat_path))
             {
                 cls_log.log(cls_log.enum_log_criticity.error, "Impossible d'extraire la liste des chaines de ProgDvb");
-                return channel;
+                return channels;
             }
 
             foreach (System.Collections.DictionaryEntry c in DVBTable.Table )
@@ -101,11 +101,11 @@ namespace MimeLorSourceProgDvb
                 tv_channel.code = dvbChannel.Num.ToString() ;
 
                 tv_channel.position = dvbChannel.Num;
-                channel.add(tv_channel);
+                channels.add(tv_channel);
             }
 
 
-            return channel;
+            return channels;
         }
 
         public progdvb(string e_working_path, string e_record_directory)
