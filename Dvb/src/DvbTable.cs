@@ -37,11 +37,11 @@ namespace Dvb
 					uint versionType = reader.ReadUInt32();
 					uint headerLength = reader.ReadUInt32();
 					uint structLength = reader.ReadUInt32();
-					uint header = reader.ReadUInt32();
+					uint channelCount = reader.ReadUInt32();
 
-				TotalCount = header;
-					Table = new Hashtable( (int)header );
-					int w = 1;
+				TotalCount = channelCount;
+					Table = new Hashtable( (int)channelCount );
+					int charSize = 1;
 					byte[] data;
 					string s;
 
@@ -51,22 +51,22 @@ namespace Dvb
 						dec = Encoding.Default;
 					else
 					{
-						w = 2;
+						charSize = 2;
 						dec = Encoding.Unicode;
 					}
 					if( versionType == 0x006F || versionType == 0x0070 ) // Old File Format (Dvb)
 					{
 						// The header count is a record count; records that are skipped or have
 						// duplicate keys still count in TotalCount.
-						for( int i = 0; i < header; i++ )
+						for( int i = 0; i < channelCount; i++ )
 						{
 							DvbChannel dataChannel = new DvbChannel();
 							long filepos = filestream.Position;
 							int recordSize = reader.ReadInt32();
-							data = reader.ReadBytes( 32 * w );
+							data = reader.ReadBytes( 32 * charSize );
 							string name = dec.GetString( data ).Split( '\0' )[0];
 							dataChannel.Name = name;
-							data = reader.ReadBytes( 32 * w );
+							data = reader.ReadBytes( 32 * charSize );
 							string provider = dec.GetString( data ).Split( '\0' )[0];
 							dataChannel.Provider = provider;
 							ushort PMT_V_PID = reader.ReadUInt16();
@@ -95,8 +95,8 @@ namespace Dvb
 							// not fixed here.
 							for(;;)
 							{
-								data = reader.ReadBytes(1 * w);
-								if(data.Length < w || dec.GetString(data) == "\0") 
+								data = reader.ReadBytes(1 * charSize);
+								if(data.Length < charSize || dec.GetString(data) == "\0") 
 								{
 									break;
 								}
@@ -137,7 +137,7 @@ namespace Dvb
 					}
 					else if( versionType == 0x0071 || versionType == 0x0072 ) //New File Format
 					{
-						for( int i = 0; i < header; i++ )
+						for( int i = 0; i < channelCount; i++ )
 						{
 							DvbChannel chn = new DvbChannel();
 							// This format stores no channel number: channels are numbered in file
@@ -155,14 +155,14 @@ namespace Dvb
 							ushort ecmType = reader.ReadUInt16();
 							uint hValue = reader.ReadUInt32();
 
-							s = dec.GetString( reader.ReadBytes( 64 * w ) ).Split( '\0' )[0];
+							s = dec.GetString( reader.ReadBytes( 64 * charSize ) ).Split( '\0' )[0];
 							chn.Name = s;
 
-							s = dec.GetString( reader.ReadBytes( 32 * w ) ).Split( '\0' )[0];
-							s = dec.GetString( reader.ReadBytes( 32 * w ) ).Split( '\0' )[0];
+							s = dec.GetString( reader.ReadBytes( 32 * charSize ) ).Split( '\0' )[0];
+							s = dec.GetString( reader.ReadBytes( 32 * charSize ) ).Split( '\0' )[0];
 							chn.Provider = s;
 
-							s = dec.GetString( reader.ReadBytes( 32 * w ) ).Split( '\0' )[0];
+							s = dec.GetString( reader.ReadBytes( 32 * charSize ) ).Split( '\0' )[0];
 							ushort v_pid = reader.ReadUInt16();
 							ushort a_pid = reader.ReadUInt16();
 							ushort v_type = reader.ReadUInt16();
