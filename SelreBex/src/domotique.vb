@@ -357,13 +357,13 @@ Public Class domotique
     Public Sub show_scenario_popup(ByVal e_param As Object, ByVal e_param2 As Object)
         Dim l_list_scenario As ArrayList
         Dim l_selection As Integer
-        Dim obj_scenario, obj_obj_scenario As cls_scenario
+        Dim obj_scenario As cls_scenario
 
         'Scénario 
         If obj_component_manager.scenarios.Count = 0 Then Exit Sub
         l_list_scenario = New ArrayList
-        For Each obj_obj_scenario In obj_component_manager.scenarios
-            l_list_scenario.Add(obj_obj_scenario)
+        For Each obj_scenario In obj_component_manager.scenarios
+            l_list_scenario.Add(obj_scenario)
         Next
 
         l_selection = ZalviVo.cls_binder.dialog_manager.show_choice("Scénarios", l_list_scenario)
@@ -631,9 +631,9 @@ Public Class domotique
 
     Public Sub component_do_ok(ByVal e_param As Object, ByVal e_param2 As Object)
         Dim obj_component As cls_component_base
-        Dim avec_text, sans_text, combi As String
-        Dim ntxt(0) As Char
-        Dim nroom As Integer
+        Dim l_room_id, l_room_num_text, l_action As String
+        Dim l_separator(0) As Char
+        Dim l_room_num As Integer
         'OK du composant
         If IsNumeric(e_param) Then
             obj_component = obj_component_manager.components.get_item_by_num(e_param)
@@ -650,24 +650,24 @@ Public Class domotique
             End If
             'Si c'est une piece
             If e_param.ToString.StartsWith("room") Then
-                avec_text = e_param.ToString
+                l_room_id = e_param.ToString
 
-                Dim stringArr() As String
-                Dim str As String = avec_text
+                Dim l_parts() As String
+                Dim str As String = l_room_id
                 ' Room rows carry ids built in load_component_list, such as "room_3_light".
                 ' Splitting on "_" gives ["room", "3", "light"], so index 1 is the room number and
                 ' index 2 the action. This parsing must stay in step with that format.
-                ntxt(0) = "_"
-                stringArr = str.Split(ntxt)
-                sans_text = stringArr(1)
-                nroom = CInt(sans_text)
-                combi = stringArr(2)
+                l_separator(0) = "_"
+                l_parts = str.Split(l_separator)
+                l_room_num_text = l_parts(1)
+                l_room_num = CInt(l_room_num_text)
+                l_action = l_parts(2)
 
-                Select Case combi
+                Select Case l_action
                     Case "light"
-                        obj_component_manager.light_room(CInt(nroom))
+                        obj_component_manager.light_room(CInt(l_room_num))
                     Case "dark"
-                        obj_component_manager.dark_room(CInt(nroom))
+                        obj_component_manager.dark_room(CInt(l_room_num))
                 End Select
 
 
