@@ -631,7 +631,7 @@ Public Class domotique
 
     Public Sub component_do_ok(ByVal e_param As Object, ByVal e_param2 As Object)
         Dim obj_component As cls_component_base
-        Dim l_room_id, l_room_num_text, l_action As String
+        Dim l_room_id, l_action As String
         Dim l_separator(0) As Char
         Dim l_room_num As Integer
         'OK du composant
@@ -653,21 +653,19 @@ Public Class domotique
                 l_room_id = e_param.ToString
 
                 Dim l_parts() As String
-                Dim str As String = l_room_id
                 ' Room rows carry ids built in load_component_list, such as "room_3_light".
                 ' Splitting on "_" gives ["room", "3", "light"], so index 1 is the room number and
                 ' index 2 the action. This parsing must stay in step with that format.
                 l_separator(0) = "_"
-                l_parts = str.Split(l_separator)
-                l_room_num_text = l_parts(1)
-                l_room_num = CInt(l_room_num_text)
+                l_parts = l_room_id.Split(l_separator)
+                l_room_num = CInt(l_parts(1))
                 l_action = l_parts(2)
 
                 Select Case l_action
                     Case "light"
-                        obj_component_manager.light_room(CInt(l_room_num))
+                        obj_component_manager.light_room(l_room_num)
                     Case "dark"
-                        obj_component_manager.dark_room(CInt(l_room_num))
+                        obj_component_manager.dark_room(l_room_num)
                 End Select
 
 
