@@ -102,14 +102,14 @@ namespace Dvb
 								}
 								scriptname += dec.GetString(data);
 							}
-							uint unk1 = (uint)(reader.ReadByte());
-							uint unk = (uint)(reader.ReadByte());
-							uint unk2 = (uint)reader.ReadByte();
-							uint unk3 = (uint)reader.ReadByte();
-							uint unk4 = (uint)reader.ReadByte();
+							uint unk1 = reader.ReadByte();
+							uint unk = reader.ReadByte();
+							uint unk2 = reader.ReadByte();
+							uint unk3 = reader.ReadByte();
+							uint unk4 = reader.ReadByte();
 							short dummy = reader.ReadInt16();
-							uint unk7 = (uint)reader.ReadByte();
-							uint unk8 = (uint)reader.ReadByte();
+							uint unk7 = reader.ReadByte();
+							uint unk8 = reader.ReadByte();
 
 							// Video PID marks TV; otherwise a nonzero byte marks Radio; anything
 							// else stays "other" but is still added.

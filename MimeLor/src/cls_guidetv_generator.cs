@@ -300,7 +300,7 @@ namespace MimeLor
                 if(count_nodes % 50 == 0)
                 {
                     System.Threading.Thread.Sleep(500);
-                    generation_progress.value = "Avancement: " + ((int)Math.Round(((double)count_nodes / (double)(doc.DocumentElement.ChildNodes.Count) * 100.0))).ToString() + " %";
+                    generation_progress.value = "Avancement: " + ((int)Math.Round(((double)count_nodes / doc.DocumentElement.ChildNodes.Count * 100.0))).ToString() + " %";
                     System.Threading.Thread.Sleep(100);
                 }
             }

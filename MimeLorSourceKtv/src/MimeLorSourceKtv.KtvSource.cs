@@ -484,9 +484,9 @@ namespace MimeLorSourceKtv
 		{
 			// The directory preference is used as a prefix, so it must end with a backslash, as
 			// the default does.
-			this.ktv_path = Conversions.ToString(this.pref.get_param("ktv_directory")) + "K!TV.exe";
-			this.ktv_ini_path = Conversions.ToString(this.pref.get_param("ktv_directory")) + "K!TV.ini";
-			this.zoomout_ini_path = Conversions.ToString(this.pref.get_param("ktv_directory")) + "Plugins\\ZoomOut\\ZoomOut.ini";
+			this.ktv_path = this.pref.get_param("ktv_directory") + "K!TV.exe";
+			this.ktv_ini_path = this.pref.get_param("ktv_directory") + "K!TV.ini";
+			this.zoomout_ini_path = this.pref.get_param("ktv_directory") + "Plugins\\ZoomOut\\ZoomOut.ini";
 			if (!File.Exists(this.ktv_path))
 			{
 				cls_log.log(cls_log.enum_log_criticity.error, "Erreur: impossible de trouver le logiciel KTV à cet emplacement: " + this.ktv_path);

@@ -54,8 +54,7 @@ Public Class Pouchin
 
         For Each xn In doc.DocumentElement.ChildNodes
             Dim chaine As New cls_tv_channel
-            For Each c As Object In xn.ChildNodes
-                Dim xn2 As Xml.XmlNode = DirectCast(c, Xml.XmlNode)
+            For Each xn2 As Xml.XmlNode In xn.ChildNodes
                 Select Case xn2.Name
                     Case "Nom"
                         chaine.name = xn2.InnerText

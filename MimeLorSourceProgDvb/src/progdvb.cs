@@ -311,7 +311,7 @@ namespace MimeLorSourceProgDvb
                 int height = ctrl.Height + coef;
                 int width = ctrl.Width + coef;
 
-                bool result = cls_api.MoveWindow(this.progdvb_window_handle, 0, 0, width, height, true);
+                cls_api.MoveWindow(this.progdvb_window_handle, 0, 0, width, height, true);
                 // The size offset flips between -1 and +1 on every call, so consecutive resizes
                 // always differ by one pixel and the child window is made to repaint even when the
                 // panel size is unchanged.
