@@ -39,7 +39,7 @@ Public Class cls_tv_source_manager
     ''' never cleared.
     ''' </summary>
     Private Sub load_tv_sources(ByVal e_directory As String)
-        Dim npath, asm_path As String
+        Dim sub_directory, asm_path As String
         For Each asm_path In IO.Directory.GetFiles(e_directory)
             If asm_path.EndsWith(".dll") Then
                 Try
@@ -61,8 +61,8 @@ Public Class cls_tv_source_manager
                 End Try
             End If
         Next
-        For Each npath In IO.Directory.GetDirectories(e_directory)
-            load_tv_sources(npath)
+        For Each sub_directory In IO.Directory.GetDirectories(e_directory)
+            load_tv_sources(sub_directory)
         Next
     End Sub
 
