@@ -426,15 +426,15 @@ Public Class cls_control_listview
                         ' "list_item_" + name, holding its text, or an image loaded from a path
                         ' relative to the XML folder.
                         temp_data.index = i
-                        Dim type_bidouille
+                        Dim info_value
                         For Each info_element In child_2.ChildNodes
                             Select Case info_element.Attributes("type").Value
                                 Case "text"
-                                    type_bidouille = info_element.Attributes("value").Value
+                                    info_value = info_element.Attributes("value").Value
                                 Case "image"
-                                    type_bidouille = DomotixTools.cls_image.load_image(e_xml_dir & "\" & info_element.Attributes("value").Value, True)
+                                    info_value = DomotixTools.cls_image.load_image(e_xml_dir & "\" & info_element.Attributes("value").Value, True)
                             End Select
-                            temp_data.t_info.Add("list_item_" & info_element.Attributes("name").Value, type_bidouille)
+                            temp_data.t_info.Add("list_item_" & info_element.Attributes("name").Value, info_value)
                         Next
                         data.add(temp_data)
                         i += 1
@@ -449,15 +449,15 @@ Public Class cls_control_listview
                 Case "display_empty_selected"
                     cls_xml_to_screen.create_control_from_node(child, control_on_empty_selected.controls, e_xml_dir, name, screen)
                 Case "display_layouts"
-                    Dim layout_grafcet As XmlNode
-                    Dim loopo As XmlNode
+                    Dim layout_node As XmlNode
+                    Dim layout_child As XmlNode
                     Dim temp_layout As cls_control_listview_layout
                     Dim temp_type As cls_enumeration.enum_listview_display_layout
-                    For Each layout_grafcet In child.ChildNodes
-                        If layout_grafcet.Name.ToLower = "display_layout" Then
+                    For Each layout_node In child.ChildNodes
+                        If layout_node.Name.ToLower = "display_layout" Then
                             'On crée un layout selon son type
-                            If Not IsNothing(layout_grafcet.Attributes("type")) Then
-                                Select Case layout_grafcet.Attributes("type").Value
+                            If Not IsNothing(layout_node.Attributes("type")) Then
+                                Select Case layout_node.Attributes("type").Value
                                     Case "list"
                                         temp_type = cls_enumeration.enum_listview_display_layout.list
                                         temp_layout = New cls_control_listview_layout_list(screen)
@@ -473,27 +473,27 @@ Public Class cls_control_listview
                                 End Select
 
                             End If
-                            For Each loopo In layout_grafcet.ChildNodes
-                                Select Case loopo.Name.ToLower
+                            For Each layout_child In layout_node.ChildNodes
+                                Select Case layout_child.Name.ToLower
                                     Case "item_size"
-                                        temp_layout.formule_item_height = loopo.Attributes("height").Value
-                                        temp_layout.formule_item_width = loopo.Attributes("width").Value
+                                        temp_layout.formule_item_height = layout_child.Attributes("height").Value
+                                        temp_layout.formule_item_width = layout_child.Attributes("width").Value
                                     Case "special_properties"
-                                        Dim lassroom As XmlNode
-                                        For Each lassroom In loopo.ChildNodes
-                                            If lassroom.Name.ToLower = "property" AndAlso (Not IsNothing(lassroom.Attributes("name")) And Not IsNothing(lassroom.Attributes("value"))) Then
+                                        Dim property_node As XmlNode
+                                        For Each property_node In layout_child.ChildNodes
+                                            If property_node.Name.ToLower = "property" AndAlso (Not IsNothing(property_node.Attributes("name")) And Not IsNothing(property_node.Attributes("value"))) Then
                                                 ' When a property name repeats, the first value is
                                                 ' kept.
-                                                If temp_layout.special_properties.ContainsKey(lassroom.Attributes("name").Value) = False Then
-                                                    temp_layout.special_properties.Add(lassroom.Attributes("name").Value, lassroom.Attributes("value").Value)
+                                                If temp_layout.special_properties.ContainsKey(property_node.Attributes("name").Value) = False Then
+                                                    temp_layout.special_properties.Add(property_node.Attributes("name").Value, property_node.Attributes("value").Value)
                                                 End If
                                             End If
 
                                         Next
                                     Case "normal_item"
-                                        cls_xml_to_screen.create_control_from_node(loopo, temp_layout.controls_normal.controls, e_xml_dir, name, screen)
+                                        cls_xml_to_screen.create_control_from_node(layout_child, temp_layout.controls_normal.controls, e_xml_dir, name, screen)
                                     Case "selected_item"
-                                        cls_xml_to_screen.create_control_from_node(loopo, temp_layout.controls_selected.controls, e_xml_dir, name, screen)
+                                        cls_xml_to_screen.create_control_from_node(layout_child, temp_layout.controls_selected.controls, e_xml_dir, name, screen)
                                 End Select
                             Next
                             temp_layout.maximize_item_size = maximize_item_size
@@ -629,18 +629,18 @@ Public Class cls_control_listview
 
         If IsNothing(target_function) Then target_function = domotix_function_validate
 
-        Dim loopo As cls_function
-        Dim test As String
+        Dim fct As cls_function
+        Dim function_param As String
 
-        For Each loopo In target_function
+        For Each fct In target_function
 
-            If loopo.get_param_value.Length > 0 Then
-                test = loopo.get_param_value()
+            If fct.get_param_value.Length > 0 Then
+                function_param = fct.get_param_value()
                 ' A parameter naming an item field, such as "list_item_text", is replaced by that
                 ' field's value for the current item. A name not present in the item is passed as
                 ' written.
-                If loopo.get_param_value.StartsWith("list_item") AndAlso displayed_data.item(current_index).t_info.ContainsKey(test) Then
-                    test = displayed_data.item(current_index).t_info(loopo.get_param_value).ToString
+                If fct.get_param_value.StartsWith("list_item") AndAlso displayed_data.item(current_index).t_info.ContainsKey(function_param) Then
+                    function_param = displayed_data.item(current_index).t_info(fct.get_param_value).ToString
                 End If
 
                 'Vérifie si le parametre veut être remplacé (genre {name})
@@ -649,46 +649,46 @@ Public Class cls_control_listview
                 ' {list_item_text}" becomes "play Song". A key not found in the item leaves the
                 ' braces in place.
                 Dim regexp As New System.Text.RegularExpressions.Regex("{([^}]*)}", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-                match = regexp.Match(test)
+                match = regexp.Match(function_param)
                 If match.Success Then
                     If match.Groups.Count >= 2 Then
                         'si la clef correspond à un champ du selection set
                         If displayed_data.item(current_index).t_info.ContainsKey(match.Groups(1).Value) Then
-                            test = test.Replace(match.Groups(0).Value, displayed_data.item(current_index).t_info(match.Groups(1).Value).ToString)
+                            function_param = function_param.Replace(match.Groups(0).Value, displayed_data.item(current_index).t_info(match.Groups(1).Value).ToString)
                         End If
                     End If
 
                 End If
             Else
                 ' With no parameter, the function receives the selected index as text.
-                test = current_index.ToString
+                function_param = current_index.ToString
             End If
 
             ' The parameter is computed even for functions whose conditions then skip them.
-            If loopo.conditions.condition_is_satisfied Then
-                cls_navigator.execute_function(loopo, test, Nothing)
+            If fct.conditions.condition_is_satisfied Then
+                cls_navigator.execute_function(fct, function_param, Nothing)
             End If
 
         Next
     End Sub
 
     Public Overrides Sub do_option()
-        Dim loopo As cls_function
+        Dim fct As cls_function
 
-        For Each loopo In domotix_function_option
+        For Each fct In domotix_function_option
 
             'Execute les fonctions avec les parametres
-            Dim test As String
-            If loopo.get_param_value.Length > 0 Then
-                test = loopo.get_param_value()
-                If loopo.get_param_value.StartsWith("list_item") Then
+            Dim function_param As String
+            If fct.get_param_value.Length > 0 Then
+                function_param = fct.get_param_value()
+                If fct.get_param_value.StartsWith("list_item") Then
                     ' Here a list_item parameter is looked up without a ContainsKey test, and the
                     ' parameterless case passes current_index as a Short, not as text.
-                    test = displayed_data.item(current_index).t_info(loopo.get_param_value).ToString
+                    function_param = displayed_data.item(current_index).t_info(fct.get_param_value).ToString
                 End If
-                cls_navigator.execute_function(loopo, test, Nothing)
+                cls_navigator.execute_function(fct, function_param, Nothing)
             Else
-                cls_navigator.execute_function(loopo, current_index, Nothing)
+                cls_navigator.execute_function(fct, current_index, Nothing)
             End If
 
         Next
@@ -1165,10 +1165,10 @@ Public Class cls_control_listview
         displayed_data = MyClass.data
         ' Nothing compares equal to "" for VB strings, so an unset filter also skips this block.
         If filter <> "" Then
-            Dim test As New col_filter(filter)
+            Dim filters As New col_filter(filter)
             ' hide_files, hide_folders and show_return only decide whether a filtered copy is
             ' made. Which items are removed is decided by col_filter alone.
-            If test.Count > 0 Or hide_files Or hide_folders Or show_return = False Then
+            If filters.Count > 0 Or hide_files Or hide_folders Or show_return = False Then
 
                 displayed_data = MyClass.data.Clone
                 Dim i As Integer
@@ -1176,7 +1176,7 @@ Public Class cls_control_listview
                 ' positions still to be tested.
                 For i = displayed_data.Count - 1 To 0 Step -1
                     Dim hidden As Boolean = False
-                    If test.test_item(displayed_data.item(i).t_info) = False Then
+                    If filters.test_item(displayed_data.item(i).t_info) = False Then
                         displayed_data.RemoveAt(i)
                         hidden = True
                     End If
