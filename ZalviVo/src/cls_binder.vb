@@ -245,8 +245,7 @@ Public Class cls_binder
 
     For Each l_module As ZalviVo.DomotixModules.cls_module_referer In h_modules
       If Not IsNothing(l_module.objet) AndAlso Not IsNothing(l_module.objet.methods) Then
-        For Each l_method_name In l_module.objet.methods
-          Dim l_method As ZalviVo.DomotixMethods.cls_method = l_method_name
+        For Each l_method As ZalviVo.DomotixMethods.cls_method In l_module.objet.methods
           Dim dr_method As ds_domotix_functions.tbl_domotix_methodRow = ds.tbl_domotix_method.Newtbl_domotix_methodRow
 
           ' The module column comes from the referer name here, while the properties file uses
@@ -272,8 +271,7 @@ Public Class cls_binder
     For Each l_module As ZalviVo.DomotixModules.cls_module_referer In h_modules
       ' Referers without an instance are skipped.
       If Not IsNothing(l_module.objet) AndAlso Not IsNothing(l_module.objet.methods) Then
-        For Each l_cls_event In l_module.objet.events
-          Dim l_event As ZalviVo.DomotixEvent.cls_event = l_cls_event
+        For Each l_event As ZalviVo.DomotixEvent.cls_event In l_module.objet.events
           Dim dr_event As ds_domotix_event.tbl_domotix_eventRow = ds.tbl_domotix_event.Newtbl_domotix_eventRow
 
           dr_event.ev_module_name = l_event.module
