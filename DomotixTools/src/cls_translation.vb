@@ -17,9 +17,7 @@ Public Class cls_translation
 
     Public Shared Sub set_language(ByVal e_language As String)
         ' Enum.Parse is case-sensitive. An unknown name throws, and language is left unchanged.
-        Dim toto As cls_translation.enum_languages = CType([Enum].Parse(GetType(cls_translation.enum_languages), e_language), cls_translation.enum_languages)
-
-        language = toto
+        language = CType([Enum].Parse(GetType(cls_translation.enum_languages), e_language), cls_translation.enum_languages)
     End Sub
 
     Public Shared Function get_language() As String
