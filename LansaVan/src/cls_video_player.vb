@@ -19,7 +19,7 @@ Public Class cls_video_player
         obj_vlc = New cls_vlc
         obj_vlc.VlcInstallDir = Application.StartupPath + "\vlc"
         obj_vlc.VideoOutput = Me
-        Dim z = obj_vlc.Initialize
+        obj_vlc.Initialize()
 
     End Sub
     Public ReadOnly Property CurrentTime() As Long
