@@ -128,7 +128,7 @@ Public Class cls_mce_remote
     ''' </summary>
     Public Sub start_hook()
         If hHook.Equals(0) Then
-            hookproc = New CallBack(AddressOf cls_mce_remote.MouseHookProc)
+            hookproc = New CallBack(AddressOf cls_mce_remote.WndProcHookProc)
             ' Hooks only messages sent to windows of the current thread. The same string
             ' registered in any process yields the same message ID.
             hHook = SetWindowsHookEx(WH_CALLWNDPROC, hookproc, IntPtr.Zero, AppDomain.GetCurrentThreadId())
@@ -177,7 +177,7 @@ Public Class cls_mce_remote
 
     Private Shared WinMsgID As Integer
 
-    Private Shared Function MouseHookProc(ByVal nCode As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Integer
+    Private Shared Function WndProcHookProc(ByVal nCode As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Integer
         Dim WndProc As New WndProcStruct
         WndProc = CType(Runtime.InteropServices.Marshal.PtrToStructure(lParam, WndProc.GetType), WndProcStruct)
         ' Only the registered message is converted, with the button code in its wParam. A matched
