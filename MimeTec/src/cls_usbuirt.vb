@@ -314,14 +314,14 @@ fin_boucle:
         End If
 
         'Check if driver is installed
-        Dim driverfolder As String
+        Dim driver_path As String
 
         Try
-            driverfolder = Environment.GetFolderPath(Environment.SpecialFolder.System) & "\uuirtdrv.dll"
+            driver_path = Environment.GetFolderPath(Environment.SpecialFolder.System) & "\uuirtdrv.dll"
 
             ' Without the driver DLL, mc stays Nothing and no Received handler is attached;
             ' wait_for_code then fails into its driver message.
-            If Not File.Exists(driverfolder) Then Exit Sub
+            If Not File.Exists(driver_path) Then Exit Sub
             mc = New UsbUirt.Controller()
         Catch ex As Exception
             Exit Sub
