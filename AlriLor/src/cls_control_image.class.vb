@@ -132,9 +132,9 @@ Public Class cls_control_image
                         ' Zoom fits the whole picture and centres it. Example: an 800x600 picture
                         ' in a 400x400 area gives ratios 2 and 1.5, so zoom is 2 and it draws
                         ' 400x300 at a y offset of 50.
-                        Dim img_ratio As Double = image.Width / e_area.Width
-                        Dim screen_ratio As Double = image.Height / e_area.Height
-                        zoom = IIf(img_ratio > screen_ratio, img_ratio, screen_ratio)
+                        Dim width_ratio As Double = image.Width / e_area.Width
+                        Dim height_ratio As Double = image.Height / e_area.Height
+                        zoom = IIf(width_ratio > height_ratio, width_ratio, height_ratio)
                         Dim redim_img_width As Integer = image.Width / zoom
                         Dim redim_img_height As Integer = image.Height / zoom
                         Dim drawing_img_X As Integer = e_area.X + ((e_area.Width - redim_img_width) / 2)
@@ -176,9 +176,9 @@ Public Class cls_control_image
 
             Case cls_enumeration.enum_img_size.zoom
                 Dim zoom As Double
-                Dim img_ratio As Double = image.Width / e_area.Width
-                Dim screen_ratio As Double = image.Height / e_area.Height
-                zoom = IIf(img_ratio > screen_ratio, img_ratio, screen_ratio)
+                Dim width_ratio As Double = image.Width / e_area.Width
+                Dim height_ratio As Double = image.Height / e_area.Height
+                zoom = IIf(width_ratio > height_ratio, width_ratio, height_ratio)
                 re.X = image.Width / zoom
                 re.Y = image.Height / zoom
         End Select
@@ -350,9 +350,9 @@ Public Class cls_control_image
                 ' the bigger ratio. Example: a 100x50 picture with a 200x200 overlay gives ratios
                 ' 2 and 4, so the picture becomes 400x200 plus margins.
                 If Me._image.Width < Me.overlapped_image.Width Or Me._image.Height < Me.overlapped_image.Height Then
-                    Dim img_ratio As Double = Me.overlapped_image.Width / Me._image.Width
-                    Dim screen_ratio As Double = Me.overlapped_image.Height / Me._image.Height
-                    re_dim = IIf(img_ratio > screen_ratio, img_ratio, screen_ratio)
+                    Dim width_ratio As Double = Me.overlapped_image.Width / Me._image.Width
+                    Dim height_ratio As Double = Me.overlapped_image.Height / Me._image.Height
+                    re_dim = IIf(width_ratio > height_ratio, width_ratio, height_ratio)
                 End If
 
                 Dim img_combinee As New Bitmap(CInt(Me._image.Width * re_dim + margin_left + margin_right), CInt(Me.image.Height * re_dim + (margin_bottom + margin_top)))
