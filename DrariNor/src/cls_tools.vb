@@ -8,22 +8,22 @@ Public Class cls_tools
     ''' interface is reported.
     ''' </summary>
     Public Shared Function get_current_ip() As String
-        Dim a As String
-        Dim my_str As String
-        my_str = System.Net.Dns.GetHostName
-        a = System.Net.Dns.Resolve(my_str).AddressList(0).ToString
-        Return a
+        Dim ip As String
+        Dim host_name As String
+        host_name = System.Net.Dns.GetHostName
+        ip = System.Net.Dns.Resolve(host_name).AddressList(0).ToString
+        Return ip
     End Function
 
     ''' <summary>
     ''' Same lookup as get_current_ip, returned as an IPAddress.
     ''' </summary>
     Public Shared Function get_current_ip2() As System.Net.IPAddress
-        Dim a As System.Net.IPAddress
-        Dim my_str As String
-        my_str = System.Net.Dns.GetHostName
-        a = System.Net.Dns.Resolve(my_str).AddressList(0)
-        Return a
+        Dim ip As System.Net.IPAddress
+        Dim host_name As String
+        host_name = System.Net.Dns.GetHostName
+        ip = System.Net.Dns.Resolve(host_name).AddressList(0)
+        Return ip
     End Function
 
 End Class
