@@ -174,7 +174,7 @@ Public Class communication_module
         cls_log.log(cls_log.enum_log_criticity.info, e_log)
     End Sub
 
-    Private Sub obj_tcp_comm_evt_msg_received(ByVal e_msg As DrariNor.cls_tcp_message) Handles obj_communication.evt_msg_received
+    Private Sub obj_communication_evt_msg_received(ByVal e_msg As DrariNor.cls_tcp_message) Handles obj_communication.evt_msg_received
         communication_impossible = False
         If Not IsNothing(e_msg) Then
             Select Case e_msg.msg_type
