@@ -330,7 +330,7 @@ Public Class cls_Sound
         <FieldOffset(136)> _
         Public vDriverVersion As Integer   'MMVERSION vDriverVersion;
         <FieldOffset(168)> _
-        <MarshalAs(UnmanagedType.ByValTStr, sizeconst:=32)> _
+        <MarshalAs(UnmanagedType.ByValTStr, sizeconst:=MAXPNAMELEN)> _
         Public szPname As String           'CHAR   szPname[MAXPNAMELEN];
     End Structure
 
