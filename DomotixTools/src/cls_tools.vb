@@ -6,8 +6,8 @@ Public Class cls_tools
     ''' text form never shows seconds.
     ''' </summary>
     Public Shared Function second_to_time(ByVal e_seconds As Integer, Optional ByVal e_show_chars As Boolean = True, Optional ByVal e_show_hours As Boolean = True) As String
-        Dim int_hours As Integer = CInt(e_seconds \ 3600)
-        Dim int_minutes As Integer = CInt((e_seconds - (int_hours * 3600)) \ 60)
+        Dim int_hours As Integer = e_seconds \ 3600
+        Dim int_minutes As Integer = (e_seconds - (int_hours * 3600)) \ 60
         Dim int_sencondes As Integer = e_seconds - (int_hours * 3600) - (int_minutes * 60)
 
         'si e_time_char on affiche par exemple "5min" ou bien "2h 35min"
