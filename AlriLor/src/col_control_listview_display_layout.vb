@@ -8,7 +8,7 @@ Public Class col_control_listview_display_layout
     ''' The enumeration order of this Hashtable, not insertion order, sets the order
     ''' select_next_layout cycles through.
     ''' </summary>
-    Private h As New Hashtable
+    Private h_layouts As New Hashtable
 
 #Region "Accesseurs"
     Private _current_layout_type As cls_enumeration.enum_listview_display_layout = cls_enumeration.enum_listview_display_layout.list
@@ -33,23 +33,23 @@ Public Class col_control_listview_display_layout
     ''' Returns Nothing when no layout of that type was added. This includes the default list type.
     ''' </summary>
     Public Function get_layout(ByVal e_layout_type As cls_enumeration.enum_listview_display_layout) As cls_control_listview_layout
-        If h.ContainsKey(e_layout_type) Then
-            Return CType(h(e_layout_type), cls_control_listview_layout)
+        If h_layouts.ContainsKey(e_layout_type) Then
+            Return CType(h_layouts(e_layout_type), cls_control_listview_layout)
         End If
     End Function
 
     Public Sub add_layout(ByVal e_layout As cls_control_listview_layout)
         ' A second layout of an existing type is ignored and gets no handler.
-        If Not h.ContainsKey(e_layout.display_layout) Then
+        If Not h_layouts.ContainsKey(e_layout.display_layout) Then
             AddHandler e_layout.evt_has_changes, AddressOf handler_has_changes
-            h.Add(e_layout.display_layout, e_layout)
+            h_layouts.Add(e_layout.display_layout, e_layout)
         End If
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Dim l_entry As DictionaryEntry
         Dim l_item As cls_control_listview_layout
-        For Each l_entry In h
+        For Each l_entry In h_layouts
             l_item = CType(l_entry.Value, cls_control_listview_layout)
             l_item.Dispose()
             l_item = Nothing
@@ -62,7 +62,7 @@ Public Class col_control_listview_display_layout
 
     Public Sub on_resize()
         Dim l_entry As DictionaryEntry
-        For Each l_entry In h
+        For Each l_entry In h_layouts
             CType(l_entry.Value, cls_control_listview_layout).on_resize()
         Next
     End Sub
@@ -73,14 +73,14 @@ Public Class col_control_listview_display_layout
     ''' </summary>
     Public Sub select_next_layout()
         'On ne cherche la couche suivante que si plusieurs couches sont disponibles
-        If Me.h.Count <= 1 Then Exit Sub
+        If Me.h_layouts.Count <= 1 Then Exit Sub
 
         Dim l_entry As DictionaryEntry
         Dim l_candidate As cls_control_listview_layout
         Dim l_next_is_good As Boolean = False
         l_candidate = Nothing
         Dim l_layout As cls_control_listview_layout
-        For Each l_entry In Me.h
+        For Each l_entry In Me.h_layouts
             l_layout = CType(l_entry.Value, cls_control_listview_layout)
             ' Keeps the first enumerated layout for the wrap-around.
             If IsNothing(l_candidate) Then l_candidate = l_layout
