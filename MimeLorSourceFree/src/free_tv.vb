@@ -128,7 +128,7 @@ Public Class free_tv
         obj_free_tv = New cls_free_tv(working_path)
         obj_vlc = New DomotixVlc.cls_vlc
         obj_vlc.VideoOutput = ctrl.Panel1
-        Dim ret As Boolean = obj_vlc.Initialize()
+        obj_vlc.Initialize()
     End Sub
     Public Overrides Sub show_channel(ByVal channel_code As String)
         Try
@@ -181,7 +181,7 @@ Public Class free_tv
         ' through obj_vlc can continue.
         If IsNothing(obj_recorder) Then
             obj_recorder = New DomotixVlc.cls_vlc
-            Dim init_ok As Boolean = obj_recorder.Initialize()
+            obj_recorder.Initialize()
         End If
         ret = obj_recorder.PlaylistClear()
         ret = obj_recorder.AddTarget(e_record.channel_code, t_params)

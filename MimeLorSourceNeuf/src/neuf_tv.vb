@@ -146,7 +146,7 @@ Public Class neuf_tv
         'Init the vlc control
         Me.obj_vlc = New DomotixVlc.cls_vlc
         Me.obj_vlc.VideoOutput = Me.ctrl.Panel1
-        Dim ret As Boolean = Me.obj_vlc.Initialize
+        Me.obj_vlc.Initialize()
     End Sub
 
     Public Overrides Sub show_channel(ByVal channel_code As String)
@@ -216,7 +216,7 @@ Public Class neuf_tv
         ' recording run separately.
         If IsNothing(Me.obj_recorder) Then
             Me.obj_recorder = New DomotixVlc.cls_vlc
-            Dim ret As Boolean = Me.obj_recorder.Initialize
+            Me.obj_recorder.Initialize()
         End If
         err = Me.obj_recorder.PlaylistClear
         err = Me.obj_recorder.AddTarget(e_record.channel_code, t_params)
