@@ -401,7 +401,7 @@ Public Class domotique
         load_component_list()
     End Sub
     Public Sub fill_scenario_actions(ByVal e_param As Object, ByVal e_param2 As Object)
-        Dim l_no_scenario As String
+        Dim l_scenario_num As String
         Dim obj_scenario As cls_scenario
         Dim obj_component As cls_component_base
         Dim obj_scenario_action As cls_scenario_action
@@ -410,13 +410,13 @@ Public Class domotique
 
         ' Accepts either "scenario_<n>" from list rows or a bare number, as passed back by
         ' customize_action_state. "scenario_4" and "4" both give "4".
-        l_no_scenario = e_param.ToString.Replace("scenario_", "")
+        l_scenario_num = e_param.ToString.Replace("scenario_", "")
 
-        obj_scenario = obj_component_manager.scenarios.get_item_by_num(l_no_scenario)
+        obj_scenario = obj_component_manager.scenarios.get_item_by_num(l_scenario_num)
         If Not IsNothing(obj_scenario) Then
             ' Remembered for customize_action_state. It is updated only when the number matches an
             ' existing scenario.
-            current_scenario_num = CInt(l_no_scenario)
+            current_scenario_num = CInt(l_scenario_num)
             list_scenario_actions.clear()
             For Each obj_component In obj_component_manager.components
                 l_data = New ZalviVo.DomotixProperties.cls_listview_data
@@ -450,15 +450,15 @@ Public Class domotique
     End Sub
     Public Sub customize_action_state(ByVal e_param As Object, ByVal e_param2 As Object)
         Dim obj_component As cls_component_base
-        Dim l_no_composant As String
+        Dim l_component_num As String
         Dim l_list_choice As ArrayList
         Dim l_selection As Integer
         Dim l_new_value As String
 
-        l_no_composant = e_param.ToString
+        l_component_num = e_param.ToString
         ' Works on current_scenario_num, which only fill_scenario_actions sets. Before any
         ' successful call it is still 0.
-        obj_component = obj_component_manager.components.get_item_by_num(CInt(l_no_composant))
+        obj_component = obj_component_manager.components.get_item_by_num(CInt(l_component_num))
 
         If Not IsNothing(obj_component) Then
             l_list_choice = New ArrayList
@@ -491,13 +491,13 @@ Public Class domotique
         End If
     End Sub
     Public Sub play_scenario(ByVal e_param As Object, ByVal e_param2 As Object)
-        Dim l_no_scenario As String
+        Dim l_scenario_num As String
 
         Try
-            l_no_scenario = e_param.ToString.Replace("scenario_", "")
+            l_scenario_num = e_param.ToString.Replace("scenario_", "")
             ' Any exception from parsing or playing is caught and dropped, so callers such as
             ' component_do_ok and show_scenario_popup continue.
-            obj_component_manager.play_scenario(l_no_scenario)
+            obj_component_manager.play_scenario(l_scenario_num)
         Catch ex As Exception
 
         End Try
