@@ -57,7 +57,7 @@ Public Class cls_property_hashtable
             my_col_target = myentry.Value
             For i = 0 To my_col_target.Count - 1
                 If value.ContainsKey(myentry.Key) Then
-                    CType(my_col_target.Item(i), I_bindable_target).update_my_information(module_name & "." & name & "[" & myentry.Key.ToString & "]", value(myentry.Key))
+                    my_col_target.Item(i).update_my_information(module_name & "." & name & "[" & myentry.Key.ToString & "]", value(myentry.Key))
                 End If
             Next
         End While
