@@ -30,19 +30,19 @@ Public Class cls_property_explorer
     Public Overrides Sub add_handler(ByRef e_target As I_bindable_target, Optional ByVal e_param As col_sh_data = Nothing)
         targets.add(e_target)
         If Not IsNothing(e_target) And Not IsNothing(_value) Then
-            Dim e_list As col_listview_data
-            Dim e_f_param As col_sh_data
+            Dim my_listview_data As col_listview_data
+            Dim my_param As col_sh_data
             ' Parameters passed in take precedence over the target's own bind parameters.
             If IsNothing(e_param) Then
-                e_f_param = e_target.get_bind_parameters
+                my_param = e_target.get_bind_parameters
             Else
-                e_f_param = e_param
+                my_param = e_param
             End If
-            e_list = create_list(e_f_param)
+            my_listview_data = create_list(my_param)
             ' The "id" parameter is copied onto the list so the receiver can tell which target the
             ' list is meant for.
-            If e_f_param.ContainsKey("id") Then e_list.target_id = e_f_param.item("id").value.ToString
-            e_target.update_my_information(module_name & "." & name, e_list)
+            If my_param.ContainsKey("id") Then my_listview_data.target_id = my_param.item("id").value.ToString
+            e_target.update_my_information(module_name & "." & name, my_listview_data)
         End If
     End Sub
     ''' <summary>
@@ -97,12 +97,12 @@ Public Class cls_property_explorer
             ' A current path equal to "lock_root_path" counts as root, so the back row is hidden
             ' there.
             If show_return And Not (is_at_root(e_param)) Then
-                Dim selected_data As New cls_listview_data
-                selected_data.add_info("list_item_type", "back")
-                selected_data.add_info("list_item_text", cls_translation.get_translation("dmtx", "back"))
-                selected_data.add_info("list_item_image", Nothing)
-                selected_data.add_info("list_item_path", "back")
-                my_listview_data.add(selected_data)
+                Dim back_data As New cls_listview_data
+                back_data.add_info("list_item_type", "back")
+                back_data.add_info("list_item_text", cls_translation.get_translation("dmtx", "back"))
+                back_data.add_info("list_item_image", Nothing)
+                back_data.add_info("list_item_path", "back")
+                my_listview_data.add(back_data)
             End If
 
             If Not hide_folders Then
