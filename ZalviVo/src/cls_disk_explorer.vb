@@ -218,14 +218,14 @@ Public Class cls_disk_explorer
     End Sub
 
     Public Sub add_cdrom()
-        Dim fichier As New cls_explorer_item
+        Dim cd_drive As New cls_explorer_item
 
         'Ajout du CDROM aux folders'
-        fichier.text = cls_translation.get_translation("dmtx", "cd_drive")
-        fichier.path = cls_cd_drive.cd_drive_letter
-        fichier.type = enum_explorer_item_type.root
+        cd_drive.text = cls_translation.get_translation("dmtx", "cd_drive")
+        cd_drive.path = cls_cd_drive.cd_drive_letter
+        cd_drive.type = enum_explorer_item_type.root
         ' The drive is added only when its path is not ":\".
-        If fichier.path <> ":\" Then Me.root_folders.add(fichier)
+        If cd_drive.path <> ":\" Then Me.root_folders.add(cd_drive)
     End Sub
 
     Public Sub add_partitions()
@@ -300,11 +300,11 @@ Public Class cls_disk_explorer
     End Function
 
     Public Function add_my_documents() As Boolean
-        Dim desktop As New cls_explorer_item
-        desktop.type = enum_explorer_item_type.root
-        desktop.text = cls_translation.get_translation("dmtx", "my_documents")
-        desktop.path = Environment.GetFolderPath(Environment.SpecialFolder.Personal) + "\"
-        Me.root_folders.add(desktop)
+        Dim my_documents As New cls_explorer_item
+        my_documents.type = enum_explorer_item_type.root
+        my_documents.text = cls_translation.get_translation("dmtx", "my_documents")
+        my_documents.path = Environment.GetFolderPath(Environment.SpecialFolder.Personal) + "\"
+        Me.root_folders.add(my_documents)
     End Function
 
     ''' <summary>
