@@ -37,7 +37,7 @@ Public Class cls_disk_explorer
     Public Overridable Function get_file_list(ByVal e_current_path As String) As ZalviVo.col_explorer_item Implements i_explorer.get_file_list
         Dim path As String
         Dim fichier As cls_explorer_item
-        Dim i, k As Integer
+        Dim i As Integer
         Dim extension, cover_path As String
         Dim ok As Boolean
 
@@ -58,8 +58,6 @@ Public Class cls_disk_explorer
         Catch ex As Exception
             Return get_file_list
         End Try
-
-        k = 1
 
         '=====================================================================================
         'AJOUT DES FICHIERS
@@ -280,7 +278,7 @@ Public Class cls_disk_explorer
                     ' "\\nas\music", splitting on "\" gives "", "", "nas", "music", so the label
                     ' becomes "music sur nas". Any failure falls back to the drive letter.
                     cls_api.WNetGetConnection(Left(path, 2), text, Len(text))
-                    t_part = CType(text, String).Split("\"c)
+                    t_part = text.Split("\"c)
                     lecteur.text = Trim(t_part(t_part.Length - 1).Replace(vbNullChar, "")) + " sur " + t_part(2)
                 Catch ex As Exception
                     lecteur.text = path.ToUpper
