@@ -162,7 +162,6 @@ Public MustInherit Class cls_file_indexer_base
     ''' </summary>
     Private Sub parse_folder(ByVal e_directory As String, ByVal last_scan_date As DateTime)
         Dim fichier, dir, extension As String
-        Dim i, j, k As Integer
 
         If Directory.Exists(e_directory) = False Then Exit Sub
 
@@ -182,13 +181,9 @@ Public MustInherit Class cls_file_indexer_base
                 End If
             Next
 
-            i = Directory.GetDirectories(e_directory).Length
-            j = Directory.GetDirectories(e_directory).Length
             For Each dir In Directory.GetDirectories(e_directory)
 
                 parse_folder(dir, last_scan_date)
-
-                k += 1
 
             Next
 
