@@ -70,9 +70,9 @@ Public Class col_source
     End Get
     Set(ByVal Value As cls_source)
       ' Every entry with this name is replaced. If none exists, nothing is added.
-      For l_sources As Integer = 0 To Me.InnerList.Count - 1
-        If CType(Me.InnerList.Item(l_sources), cls_source).name = e_name Then
-          Me.InnerList.Item(l_sources) = Value
+      For l_index As Integer = 0 To Me.InnerList.Count - 1
+        If CType(Me.InnerList.Item(l_index), cls_source).name = e_name Then
+          Me.InnerList.Item(l_index) = Value
         End If
       Next
     End Set
@@ -91,9 +91,9 @@ Public Class col_source
   End Sub
 
   Private Function get_item_by_name(ByVal e_name As String) As cls_source
-    For l_sources As Integer = 0 To Me.InnerList.Count - 1
-      If CType(Me.InnerList.Item(l_sources), cls_source).name = e_name Then
-        Return CType(Me.InnerList.Item(l_sources), cls_source)
+    For l_index As Integer = 0 To Me.InnerList.Count - 1
+      If CType(Me.InnerList.Item(l_index), cls_source).name = e_name Then
+        Return CType(Me.InnerList.Item(l_index), cls_source)
       End If
     Next
     Return Nothing
