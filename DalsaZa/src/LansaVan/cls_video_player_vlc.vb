@@ -18,8 +18,7 @@ Namespace LansaVan
             obj_vlc.VlcInstallDir = Application.StartupPath & "\vlc"
 
             obj_vlc.VideoOutput = Me
-            Dim eError As Boolean
-            eError = obj_vlc.Initialize()
+            obj_vlc.Initialize()
             AddHandler tim.Tick, AddressOf check_end
 
         End Sub
@@ -176,7 +175,7 @@ Namespace LansaVan
         Public Overrides Sub MoveToTime(ByVal e_position As Long)
             Threading.Thread.Sleep(500)
             ' Milliseconds to seconds: 90000 becomes 90.0.
-            Dim eError As DomotixVlc.cls_vlc.Error = obj_vlc.TimeSet(e_position / 1000.0, False)
+            obj_vlc.TimeSet(e_position / 1000.0, False)
         End Sub
 
         Public Overrides Sub configure()
