@@ -229,7 +229,6 @@ Namespace LansaVan
 
             ' Width 800 gives 819 on one call and 821 on the next, because coef alternates.
             Dim i_height As Int32 = Me.Height + coef + 20
-            Dim res As Boolean
             Dim i_width As Int32 = Me.Width + coef + 20
 
             ' The child window is shifted up and left by the parent and control offsets plus 10
@@ -248,7 +247,7 @@ Namespace LansaVan
             End If
 
 
-            res = cls_api.MoveWindow(mpc_handle, i_left, _
+            cls_api.MoveWindow(mpc_handle, i_left, _
                     i_top, i_width, i_height, False)
 
             coef = -coef
