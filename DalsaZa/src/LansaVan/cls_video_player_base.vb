@@ -72,19 +72,19 @@ Public MustInherit Class cls_video_player_base
             ' Times are in milliseconds. CInt rounds half to even, so 2500 ms becomes 2 s.
             Dim remaining_time As Integer = CInt((TotalTime - CurrentTime) / 1000)
             'Remaining Time
-            Dim mins As Integer = CInt(remaining_time \ 60)
+            Dim mins As Integer = remaining_time \ 60
             Dim sec As Integer = remaining_time Mod 60
             remaining_time_str = "-" & Format(mins, "00") & ":" & Format(sec, "00")
 
             'Elapsed Time
             remaining_time = CInt(CurrentTime / 1000)
-            mins = CInt(remaining_time \ 60)
+            mins = remaining_time \ 60
             sec = remaining_time Mod 60
             elapsed_time_str = Format(mins, "00") & ":" & Format(sec, "00")
 
             'Total Time
             remaining_time = CInt(TotalTime / 1000)
-            mins = CInt(remaining_time \ 60)
+            mins = remaining_time \ 60
             sec = remaining_time Mod 60
             total_time_str = Format(mins, "00") & ":" & Format(sec, "00")
 
