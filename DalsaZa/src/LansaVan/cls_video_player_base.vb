@@ -70,22 +70,22 @@ Public MustInherit Class cls_video_player_base
             Dim elapsed_time_str As String, int_purcent As Integer
 
             ' Times are in milliseconds. CInt rounds half to even, so 2500 ms becomes 2 s.
-            Dim remaining_time As Integer = CInt((TotalTime - CurrentTime) / 1000)
+            Dim time_seconds As Integer = CInt((TotalTime - CurrentTime) / 1000)
             'Remaining Time
-            Dim mins As Integer = remaining_time \ 60
-            Dim sec As Integer = remaining_time Mod 60
+            Dim mins As Integer = time_seconds \ 60
+            Dim sec As Integer = time_seconds Mod 60
             remaining_time_str = "-" & Format(mins, "00") & ":" & Format(sec, "00")
 
             'Elapsed Time
-            remaining_time = CInt(CurrentTime / 1000)
-            mins = remaining_time \ 60
-            sec = remaining_time Mod 60
+            time_seconds = CInt(CurrentTime / 1000)
+            mins = time_seconds \ 60
+            sec = time_seconds Mod 60
             elapsed_time_str = Format(mins, "00") & ":" & Format(sec, "00")
 
             'Total Time
-            remaining_time = CInt(TotalTime / 1000)
-            mins = remaining_time \ 60
-            sec = remaining_time Mod 60
+            time_seconds = CInt(TotalTime / 1000)
+            mins = time_seconds \ 60
+            sec = time_seconds Mod 60
             total_time_str = Format(mins, "00") & ":" & Format(sec, "00")
 
             ' If TotalTime is zero, the division yields NaN or Infinity and CInt throws. The empty
