@@ -7,7 +7,7 @@ Public Class cls_movie_ant
         Dim l_result As New cls_movie_list
 
         ' Folder of the catalogue file; picture paths in the XML are resolved against it.
-        Dim l_pref_path As String = IO.Path.GetDirectoryName(e_path)
+        Dim l_catalog_directory As String = IO.Path.GetDirectoryName(e_path)
         ' On a missing or unloadable file the result is Nothing, not an empty list, so callers
         ' must test for Nothing.
         If Not System.IO.File.Exists(e_path) Then
@@ -64,7 +64,7 @@ Public Class cls_movie_ant
                                     l_film.synopsis = l_film_node.Attributes("Description").Value
                                 End If
                                 If Not IsNothing(l_film_node.Attributes("Picture")) Then
-                                    l_film.image = get_picture(l_pref_path & "\" & l_film_node.Attributes("Picture").Value)
+                                    l_film.image = get_picture(l_catalog_directory & "\" & l_film_node.Attributes("Picture").Value)
                                 End If
 
                                 l_result.add(l_film)
