@@ -118,7 +118,7 @@ Public Class cls_lyrics
                 For i = 0 To 2
                     index = ly.IndexOf(Chr(13) & Chr(10))
                     If index > -1 Then
-                        ly = ly.Substring(CInt(index + 1))
+                        ly = ly.Substring(index + 1)
                     End If
                 Next
                 current_song_lyrics.value = ly
