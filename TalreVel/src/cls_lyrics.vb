@@ -11,7 +11,7 @@ Public Class cls_lyrics
         Dim ret As New ArrayList
         Dim s As String
         Dim last_page As Byte
-        Dim wr_r As Regex
+        Dim reg As Regex
         Dim m As Match
         Dim ar_url As New ArrayList
         Dim lr As cls_lyric_result
@@ -20,9 +20,9 @@ Public Class cls_lyrics
         s = cls_http.instance.get_url(ar_url(0).ToString).Replace("<b>", "").Replace("<B>", "").Replace("</b>", "").Replace("</B>", "")
         last_page = 0
         ' Set the link of all the "see more available self.results"
-        wr_r = New Regex("<a href=" & Chr(34) & "/cgi-bin/azseek.cgi\?q=" + e_search + "&fm=off&gr=off&np=(.)" & Chr(34) & ">", RegexOptions.IgnoreCase)
-        If wr_r.IsMatch(s) Then
-            For Each m In wr_r.Matches(s)
+        reg = New Regex("<a href=" & Chr(34) & "/cgi-bin/azseek.cgi\?q=" + e_search + "&fm=off&gr=off&np=(.)" & Chr(34) & ">", RegexOptions.IgnoreCase)
+        If reg.IsMatch(s) Then
+            For Each m In reg.Matches(s)
                 ' last_page holds the highest page seen so far, so each higher page is queued once in
                 ' order of appearance.
                 If CByte(m.Groups(1).Value) > last_page Then
@@ -36,9 +36,9 @@ Public Class cls_lyrics
         For Each page_url As String In ar_url
             s = cls_http.instance.get_url(page_url).Replace("<b>", "").Replace("<B>", "").Replace("</b>", "").Replace("</B>", "")
             ' Group 1 is the lyrics page slug and group 2 is the caption shown to the user.
-            wr_r = New Regex("<a href=" & Chr(34) & "http://www.azlyrics.com/lyrics/([^" & Chr(34) & "]*)" & Chr(34) & " TARGET=" & Chr(34) & "_blank" & Chr(34) & ">([^<]*)</a>", RegexOptions.IgnoreCase)
-            If wr_r.IsMatch(s) Then
-                For Each m In wr_r.Matches(s)
+            reg = New Regex("<a href=" & Chr(34) & "http://www.azlyrics.com/lyrics/([^" & Chr(34) & "]*)" & Chr(34) & " TARGET=" & Chr(34) & "_blank" & Chr(34) & ">([^<]*)</a>", RegexOptions.IgnoreCase)
+            If reg.IsMatch(s) Then
+                For Each m In reg.Matches(s)
                     lr = New cls_lyric_result
                     lr.caption = m.Groups(2).Value
                     lr.link = "http://www.azlyrics.com/lyrics/" & m.Groups(1).Value
