@@ -2,12 +2,12 @@ Public Class cls_m3u
 
     Public Shared Function transform_m3u_to_arraylist(ByVal e_path As String) As ArrayList
         Dim ret As New ArrayList
-        Dim d As String
+        Dim m3u_directory As String
         Dim sr As IO.StreamReader
         Dim s As String
         ' e_path must contain a backslash. Otherwise LastIndexOf gives -1 and Substring
         ' throws, even before the existence check.
-        d = e_path.Substring(0, e_path.LastIndexOf("\"))
+        m3u_directory = e_path.Substring(0, e_path.LastIndexOf("\"))
         If Not IO.File.Exists(e_path) Then Return ret
         Try
             sr = New IO.StreamReader(e_path)
@@ -26,7 +26,7 @@ Public Class cls_m3u
                         ret.Add(s)
                     Else
                         'C'est un chemin relatif
-                        ret.Add(d & "\" & s)
+                        ret.Add(m3u_directory & "\" & s)
                     End If
                 End If
                 s = sr.ReadLine
