@@ -264,7 +264,7 @@ Public Class cls_rip_cd
     Public Sub WriteWaveData(ByVal sender As Object, ByVal ea As DataReadEventArgs)
 
         If Not IsNothing(m_writer) Then
-            m_writer.Write(ea.Data, 0, CInt(ea.DataSize.ToString()))
+            m_writer.Write(ea.Data, 0, CInt(ea.DataSize))
         End If
     End Sub
 
