@@ -388,7 +388,7 @@ Public Class music
             remaining_time.value = audio_player.remaining_time()
             elapsed_time.value = audio_player.elapsed_time()
             total_time.value = audio_player.total_time()
-            progress.value = CInt(audio_player.progress_purcent())
+            progress.value = audio_player.progress_purcent()
         Catch ex As Exception
             cls_log.log(cls_log.enum_log_criticity.error, "Erreur dans audio_player_evt_info_has_change : " & ex.Message)
         End Try
