@@ -160,7 +160,6 @@ Public Class cls_record_manager
     End Sub
 
     Sub fill_records_list()
-        Dim arr As New ArrayList
         ' Rebuilt from scratch, one entry per table row in table order.
         list_records.value.Clear()
 
