@@ -121,7 +121,7 @@ Public Class cls_film_search
 
         Dim r_test As Regex
         Dim date_to_search As Date
-        Dim date_str, url As String
+        Dim data, url As String
         Dim movies As cls_movie_list
 
         ' This one table caches both weekly lists, keyed by the enum value, and cinema film lists,
@@ -148,12 +148,12 @@ Public Class cls_film_search
 
             'get list of new films
             url = "http://www.allocine.fr/film/agenda_gen_date=" & date_to_search.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & ".html"
-            date_str = cls_http.get_url(url)
+            data = cls_http.get_url(url)
             movies = New cls_movie_list
 
             r_test = New Regex("<a class=""link1"" href=""/film/fichefilm_gen_cfilm=(\d*).html"">([^<]*)</a>", RegexOptions.Singleline)
-            If r_test.IsMatch(date_str) Then
-                For Each m As Match In r_test.Matches(date_str)
+            If r_test.IsMatch(data) Then
+                For Each m As Match In r_test.Matches(data)
                     Dim film_num As Integer = CInt(m.Groups(1).Value)
                     ' Each listed film costs a full details fetch: its page, its poster and its
                     ' trailer lookup. Films whose page gives no title are dropped.
@@ -278,7 +278,7 @@ Public Class cls_film_search
         Dim p1, p2 As Integer
         Dim i As Integer
         Dim m As Match
-        Dim x As cls_movie_list
+        Dim movies As cls_movie_list
         Dim page_films As New cls_movie_list
         Dim f1 As cls_movie_tags
         Dim s As String
@@ -286,7 +286,7 @@ Public Class cls_film_search
         '------------------------------------------------------------------------
         'search in cache
         '------------------------------------------------------------------------
-        x = New cls_movie_list
+        movies = New cls_movie_list
         If h_film_cache.ContainsKey(e_cinema_code) Then
             Return h_film_cache(e_cinema_code)
         Else
@@ -296,7 +296,7 @@ Public Class cls_film_search
             url = "http://www.allocine.fr/seance/salle_gen_csalle=P" & e_cinema_code & ".html"
             data = cls_http.get_url(url)
             ' An empty page returns the empty list, and it is not cached.
-            If data = "" Then Return x
+            If data = "" Then Return movies
 
             '--------------------------------------------------------------------
             'get list of movies
@@ -307,7 +307,7 @@ Public Class cls_film_search
                     f1 = set_informations(CInt(m.Groups(1).Value))
                     page_films.add(f1)
                     If Not IsNothing(f1.title) AndAlso f1.title.Length > 0 Then
-                        x.add(f1)
+                        movies.add(f1)
                     End If
                 Next
             End If
@@ -319,7 +319,7 @@ Public Class cls_film_search
             p1 = 1 : p2 = 1 : i = 0
             Do While p1 > 0 And i < page_films.Count
                 ' Showtime blocks are handed out in page order to the films listed on the page, one
-                ' block per film, so a film left out of x for want of a title still takes its block.
+                ' block per film, so a film left out of movies for want of a title still takes its block.
                 ' The search stops once every film has one or no further block is found.
                 p1 = data.IndexOf("<tr><td style=""padding: 0 5 5 5"" colspan=""2"" bgcolor=""#F4F4F4"">", p1)
                 If p1 >= 0 Then
@@ -342,8 +342,8 @@ Public Class cls_film_search
             Loop
 
             '------------------------------------------------------------------------
-            If x.Count > 0 Then h_film_cache.Add(e_cinema_code, x)
-            Return x
+            If movies.Count > 0 Then h_film_cache.Add(e_cinema_code, movies)
+            Return movies
 
         End If
 
