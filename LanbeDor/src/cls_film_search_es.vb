@@ -71,9 +71,9 @@ Public Class cls_film_search_es
     Dim l_pos As Integer = l_html.IndexOf("<dt>Reparto</dt>")
     If l_pos > -1 Then
       l_pos += 16
-      Dim l_pos_2 As Integer = l_html.IndexOf("</dd>", l_pos)
-      If l_pos_2 > -1 Then
-        l_tags.actors = l_html.Substring(l_pos, l_pos_2 - l_pos)
+      Dim l_end_pos As Integer = l_html.IndexOf("</dd>", l_pos)
+      If l_end_pos > -1 Then
+        l_tags.actors = l_html.Substring(l_pos, l_end_pos - l_pos)
         l_tags.actors = cls_http.replace_html_entities(l_tags.actors)
         l_tags.actors = cls_http.remove_html_tags(l_tags.actors)
       End If
@@ -83,9 +83,9 @@ Public Class cls_film_search_es
     l_pos = l_html.IndexOf("SINOPSIS</h3>")
     If l_pos > -1 Then
       l_pos += 14
-      Dim l_pos_2 As Integer = l_html.IndexOf("</p><h3>", l_pos)
-      If l_pos_2 > -1 Then
-        l_tags.synopsis = l_html.Substring(l_pos, l_pos_2 - l_pos)
+      Dim l_end_pos As Integer = l_html.IndexOf("</p><h3>", l_pos)
+      If l_end_pos > -1 Then
+        l_tags.synopsis = l_html.Substring(l_pos, l_end_pos - l_pos)
         l_tags.synopsis = cls_http.replace_html_entities(l_tags.synopsis)
         l_tags.synopsis = cls_http.remove_html_tags(l_tags.synopsis)
       End If
