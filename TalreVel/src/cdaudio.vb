@@ -263,7 +263,7 @@ Public Class cdaudio
     End Sub
 
     Private Function check_cd_audio_inserted() As Boolean
-        Dim t_out As Boolean = False
+        Dim has_cda_track As Boolean = False
         Dim letter As String = cls_cd_drive.cd_drive_letter
 
         ' An empty or missing drive letter gives False. So does a data disc with no .cda files.
@@ -272,13 +272,13 @@ Public Class cdaudio
             For Each filepath As String In IO.Directory.GetFiles(letter)
                 Dim str_extension As String = IO.Path.GetExtension(filepath)
                 If str_extension.ToLower() = ".cda" Then
-                    t_out = True
+                    has_cda_track = True
                     Exit For
                 End If
             Next
         End If
 
-        Return t_out
+        Return has_cda_track
     End Function
 
     Public Sub set_current_progress(ByVal e_param, ByVal e_param2)
