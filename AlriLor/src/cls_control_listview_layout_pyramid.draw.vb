@@ -25,17 +25,17 @@ Partial Public Class cls_control_listview_layout_pyramid
         t_ctrl = New ArrayList
         For l_index As Integer = first_displayed_index To Math.Min(e_data.Count - 1, e_selected_index + nb_increasing_items)
             Dim l_item As New ctrl
-            l_item.real_i = l_index
+            l_item.data_index = l_index
             l_item.area = get_slot(l_index - e_selected_index, e_area)
             If is_playing_transition Then l_item.area = compute_position_for_transition(get_slot(l_index - last_selected_index, e_area), l_item.area, transition_purcent)
             If l_index = e_selected_index And e_show_selection Then
-                l_item.i = controls_selected
+                l_item.container = controls_selected
             Else
-                l_item.i = controls_normal
+                l_item.container = controls_normal
             End If
-            l_item.i.update_my_information("", e_data.Item(l_index).t_info)
-            l_item.i.controls.set_control_position_and_size(l_item.area)
-            l_item.i.draw(e_g, l_item.area)
+            l_item.container.update_my_information("", e_data.Item(l_index).t_info)
+            l_item.container.controls.set_control_position_and_size(l_item.area)
+            l_item.container.draw(e_g, l_item.area)
             t_item_area.Add(l_item.area)
             t_ctrl.Add(l_item)
         Next
