@@ -10,7 +10,6 @@ Public Class cls_control_program_grid : Inherits cls_control
         Public picture As Image
 
         Public Function CompareTo(ByVal obj As Object) As Integer Implements System.IComparable.CompareTo
-            Dim tmp_compareTo As Integer
             If CType(obj, cls_chan).index > Me.index Then
                 Return -1
             ElseIf CType(obj, cls_chan).index < Me.index Then
@@ -19,7 +18,7 @@ Public Class cls_control_program_grid : Inherits cls_control
                 Return 0
             End If
 
-            Return tmp_compareTo
+            Return 0
         End Function
     End Class
 
