@@ -381,27 +381,19 @@ Public Class cls_control_program_grid : Inherits cls_control
             lines_color = cls_skin_tools.get_color(e_node.Attributes("lines_color").Value)
         End If
 
-        Dim tmp_chan_ctrl As cls_control_container
-        Dim tmp_hour_ctrl As cls_control_container
-        Dim tmp_selected_prog_ctrl As cls_control_container
-        Dim tmp_prog_ctrl As cls_control_container
         Dim tmp_node As XmlNode
         ' Child templates are appended to existing containers, so a repeated node adds more
         ' controls.
         For Each tmp_node In e_node.ChildNodes
             Select Case tmp_node.Name.ToLower
                 Case "normal_prog"
-                    tmp_prog_ctrl = Me.normal_controls
-                    cls_xml_to_screen.create_control_from_node(tmp_node, tmp_prog_ctrl.controls, e_xml_dir, name, Me.screen)
+                    cls_xml_to_screen.create_control_from_node(tmp_node, Me.normal_controls.controls, e_xml_dir, name, Me.screen)
                 Case "selected_prog"
-                    tmp_selected_prog_ctrl = Me.selected_controls
-                    cls_xml_to_screen.create_control_from_node(tmp_node, tmp_selected_prog_ctrl.controls, e_xml_dir, name, Me.screen)
+                    cls_xml_to_screen.create_control_from_node(tmp_node, Me.selected_controls.controls, e_xml_dir, name, Me.screen)
                 Case "channel"
-                    tmp_chan_ctrl = Me.channel_controls
-                    cls_xml_to_screen.create_control_from_node(tmp_node, tmp_chan_ctrl.controls, e_xml_dir, name, Me.screen)
+                    cls_xml_to_screen.create_control_from_node(tmp_node, Me.channel_controls.controls, e_xml_dir, name, Me.screen)
                 Case "hour"
-                    tmp_hour_ctrl = Me.hour_controls
-                    cls_xml_to_screen.create_control_from_node(tmp_node, tmp_hour_ctrl.controls, e_xml_dir, name, Me.screen)
+                    cls_xml_to_screen.create_control_from_node(tmp_node, Me.hour_controls.controls, e_xml_dir, name, Me.screen)
                 Case "display_empty"
                     cls_xml_to_screen.create_control_from_node(tmp_node, control_on_empty.controls, e_xml_dir, name, screen)
             End Select
