@@ -599,22 +599,22 @@ Public Class cls_control_program_grid : Inherits cls_control
             ' Needs channel_start + channel_count <= channel_list.Count. The ArrayList indexer
             ' throws on an index past the end rather than returning Nothing.
             If Not IsNothing(channel_list(tmp_i)) Then
-                Dim tmp_c As cls_chan = CType(channel_list(tmp_i), cls_chan)
+                Dim tmp_chan As cls_chan = CType(channel_list(tmp_i), cls_chan)
                 Dim tmp_cpt As Integer = 0
                 For Each tmp_prog As cls_listview_data In Me.program_list
                     If Not IsNothing(tmp_prog.t_info) AndAlso tmp_prog.t_info.ContainsKey("list_item_channel") Then
                         ' Channel names match exactly or with spaces removed. This match is
                         ' case-sensitive, unlike the duplicate check in update_my_information.
-                        If tmp_prog.t_info("list_item_channel").ToString = tmp_c.name Or tmp_prog.t_info("list_item_channel").ToString.Replace(" ", "") = tmp_c.name.ToString.Replace(" ", "") Then
-                            Dim tmp_ts1 As DateTime = CType(tmp_prog.t_info("list_item_start"), DateTime)
-                            Dim tmp_ts2 As DateTime = CType(tmp_prog.t_info("list_item_stop"), DateTime)
+                        If tmp_prog.t_info("list_item_channel").ToString = tmp_chan.name Or tmp_prog.t_info("list_item_channel").ToString.Replace(" ", "") = tmp_chan.name.ToString.Replace(" ", "") Then
+                            Dim tmp_prog_start As DateTime = CType(tmp_prog.t_info("list_item_start"), DateTime)
+                            Dim tmp_prog_stop As DateTime = CType(tmp_prog.t_info("list_item_stop"), DateTime)
 
                             ' A program is kept if it starts inside the window (up to hour_count +
                             ' 1 hours), ends inside it (up to hour_count hours), or starts at or
                             ' before its start and ends at or after its end.
-                            If (tmp_ts1 > hour_start And tmp_ts1 < hour_start.AddHours(hour_count + 1)) _
-                                 Or (tmp_ts2 > hour_start And tmp_ts2 < hour_start.AddHours(hour_count)) _
-                                 Or (tmp_ts1 <= hour_start And tmp_ts2 >= hour_start.AddHours(hour_count)) Then
+                            If (tmp_prog_start > hour_start And tmp_prog_start < hour_start.AddHours(hour_count + 1)) _
+                                 Or (tmp_prog_stop > hour_start And tmp_prog_stop < hour_start.AddHours(hour_count)) _
+                                 Or (tmp_prog_start <= hour_start And tmp_prog_stop >= hour_start.AddHours(hour_count)) Then
                                 displayed_programs_list.add(tmp_prog)
                             End If
 
