@@ -320,7 +320,7 @@ Public Class cls_control_program_grid : Inherits cls_control
                 ' Acts only when the pointer enters a different program. The channel lookup below
                 ' may scroll the channel window.
                 If IsNothing(current_program) OrElse tmp.t_info("list_item_num").ToString <> current_program.t_info("list_item_num").ToString Then
-                    current_program = CType(tmp_dic.Key, cls_listview_data)
+                    current_program = tmp
                     For tmp_i As Integer = 0 To channel_list.Count - 1
                         If CType(channel_list(tmp_i), cls_chan).name.Replace(" ", "") = current_program.t_info("list_item_channel").ToString.Replace(" ", "") Then
                             current_channel = tmp_i
