@@ -1175,10 +1175,8 @@ Public Class cls_control_listview
                 ' Items are removed from the end backwards so RemoveAt does not shift the
                 ' positions still to be tested.
                 For i = displayed_data.Count - 1 To 0 Step -1
-                    Dim hidden As Boolean = False
                     If filters.test_item(displayed_data.item(i).t_info) = False Then
                         displayed_data.RemoveAt(i)
-                        hidden = True
                     End If
                 Next
             End If
