@@ -69,13 +69,13 @@ Public Class cls_control_image
                 ' Both frames are scaled to the size actually drawn. Normal and stretch modes give
                 ' the full area, and zoom mode gives the fitted size. Scaled_zoom mode keeps the
                 ' picture's own size, so that draw crops each frame as it crops the picture.
-                Dim region As Point = Me.get_drawn_image_size(New Rectangle(0, 0, Me.size.Width, Me.size.Height))
+                Dim drawn_size As Point = Me.get_drawn_image_size(New Rectangle(0, 0, Me.size.Width, Me.size.Height))
 
 
-                image_1 = New Bitmap(region.X, region.Y)
-                Graphics.FromImage(image_1).DrawImage(ancienne_image, 0, 0, region.X, region.Y)
-                image_2 = New Bitmap(region.X, region.Y)
-                Graphics.FromImage(image_2).DrawImage(_image, 0, 0, region.X, region.Y)
+                image_1 = New Bitmap(drawn_size.X, drawn_size.Y)
+                Graphics.FromImage(image_1).DrawImage(ancienne_image, 0, 0, drawn_size.X, drawn_size.Y)
+                image_2 = New Bitmap(drawn_size.X, drawn_size.Y)
+                Graphics.FromImage(image_2).DrawImage(_image, 0, 0, drawn_size.X, drawn_size.Y)
 
                 obj_transition = New DomotixImageTransformer.cls_image_transition(image_1, image_2, Me.transition, 5)
 
@@ -146,10 +146,10 @@ Public Class cls_control_image
                         ' Example: a 400x400 picture in a 200x100 area uses source rows 100 to
                         ' 300.
                         Dim img_height_proportionnal As Integer = e_area.Height / (e_area.Width / image.Width)
-                        Dim dest_rectangle As New RectangleF(0, CInt((image.Height - img_height_proportionnal) / 2), image.Width, img_height_proportionnal)
+                        Dim src_rectangle As New RectangleF(0, CInt((image.Height - img_height_proportionnal) / 2), image.Width, img_height_proportionnal)
 
-                        ' dest_rectangle is passed as the source rectangle taken from the picture.
-                        e_g.DrawImage(image, New RectangleF(e_area.X, e_area.Y, e_area.Width, e_area.Height), dest_rectangle, GraphicsUnit.Pixel)
+                        ' src_rectangle is the part of the picture that is drawn into the area.
+                        e_g.DrawImage(image, New RectangleF(e_area.X, e_area.Y, e_area.Width, e_area.Height), src_rectangle, GraphicsUnit.Pixel)
                 End Select
 
 
