@@ -154,12 +154,12 @@ Public Class cls_control_button
         ' Sets only horizontal alignment, and unknown values keep center. Vertical alignment
         ' always stays center.
         If Not IsNothing(e_node.Attributes("text_align")) Then
-            Dim y As String = e_node.Attributes("text_align").Value.ToLower
-            If y = "left" Then
+            Dim l_text_align As String = e_node.Attributes("text_align").Value.ToLower
+            If l_text_align = "left" Then
                 text_align_h = cls_enumeration.enum_h_text_align.left
-            ElseIf y = "right" Then
+            ElseIf l_text_align = "right" Then
                 text_align_h = cls_enumeration.enum_h_text_align.right
-            ElseIf y = "center" Then
+            ElseIf l_text_align = "center" Then
                 text_align_h = cls_enumeration.enum_h_text_align.center
             End If
 
@@ -235,12 +235,12 @@ Public Class cls_control_button
                 ' value gives "". Example: "{temp} °C" with temp = 21.5 gives "21.5 °C".
                 ' Placeholders with no matching source stay as written.
                 Dim val_txt As String = domotix_source
-                Dim x As cls_source
-                For Each x In h_sources
-                    If Not IsNothing(x.value) Then
-                        val_txt = val_txt.Replace("{" & x.name & "}", x.value.ToString)
+                Dim l_source As cls_source
+                For Each l_source In h_sources
+                    If Not IsNothing(l_source.value) Then
+                        val_txt = val_txt.Replace("{" & l_source.name & "}", l_source.value.ToString)
                     Else
-                        val_txt = val_txt.Replace("{" & x.name & "}", "")
+                        val_txt = val_txt.Replace("{" & l_source.name & "}", "")
                     End If
                 Next
                 ' Through the text property, so a redraw is flagged only when the result differs.

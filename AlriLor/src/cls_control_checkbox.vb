@@ -169,12 +169,12 @@ Public Class cls_control_checkbox
         If Not IsNothing(domotix_source) Then
             If domotix_source.Length = 0 Then Exit Sub
             Dim val_txt As String = domotix_source
-            Dim x As cls_source
-            For Each x In h_sources
-                If Not IsNothing(x.value) Then
-                    val_txt = val_txt.Replace("{" & x.name & "}", x.value.ToString)
+            Dim l_source As cls_source
+            For Each l_source In h_sources
+                If Not IsNothing(l_source.value) Then
+                    val_txt = val_txt.Replace("{" & l_source.name & "}", l_source.value.ToString)
                 Else
-                    val_txt = val_txt.Replace("{" & x.name & "}", "")
+                    val_txt = val_txt.Replace("{" & l_source.name & "}", "")
                 End If
             Next
 
