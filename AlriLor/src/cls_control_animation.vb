@@ -30,7 +30,7 @@ Public Class cls_control_animation
 
     Public Overrides Sub draw(ByVal e_g As System.Drawing.Graphics, ByVal e_area As System.Drawing.Rectangle)
         If Me.conditions.condition_is_satisfied = False Then Exit Sub
-        Dim im As Image
+        Dim frame As Image
         ' The shrunk area only reaches MyBase.draw; the frame itself is always drawn at position
         ' and size.
         If breathe Then
@@ -38,8 +38,8 @@ Public Class cls_control_animation
             e_area.Size = New Size(e_area.Size.Width - 2 * Me.breathe_value, e_area.Size.Height - 2 * Me.breathe_value)
         End If
 
-        im = images.item(current_img_id)
-        If Not IsNothing(im) Then
+        frame = images.item(current_img_id)
+        If Not IsNothing(frame) Then
             e_g.DrawImage(images.item(current_img_id), Me.position.X, _
             Me.position.Y, Me.size.Width, Me.size.Height)
         End If
@@ -69,13 +69,13 @@ Public Class cls_control_animation
         MyBase.init_from_node(e_node, e_xml_dir)
         If Not IsNothing(e_node.Attributes("speed")) Then speed = CInt(e_node.Attributes("speed").Value)
         'init image list
-        For Each n1 As XmlNode In e_node.ChildNodes
-            If n1.Name.ToLower = "images" Then
-                For Each n2 As XmlNode In n1.ChildNodes
-                    If n2.Name.ToLower = "image_part" Then
-                        If Not IsNothing(n2.Attributes("value")) Then
-                            If IO.File.Exists(e_xml_dir + "\" + n2.Attributes("value").Value) Then
-                                images.add(Image.FromFile(e_xml_dir + "\" + n2.Attributes("value").Value))
+        For Each child_node As XmlNode In e_node.ChildNodes
+            If child_node.Name.ToLower = "images" Then
+                For Each part_node As XmlNode In child_node.ChildNodes
+                    If part_node.Name.ToLower = "image_part" Then
+                        If Not IsNothing(part_node.Attributes("value")) Then
+                            If IO.File.Exists(e_xml_dir + "\" + part_node.Attributes("value").Value) Then
+                                images.add(Image.FromFile(e_xml_dir + "\" + part_node.Attributes("value").Value))
                             Else
                                 ' A missing file still takes a slot, so frame numbering matches
                                 ' the XML; draw skips that slot and shows nothing for that step.
