@@ -520,13 +520,13 @@ Public Class cls_dialog_selector
 
                 'si chaque item du tableau de selection est identique à l'issue de la question
                 'alors, on sélection la réponse correspondante de la liste
-                Dim loc_env As Integer
-                For loc_env = 0 To e_selected_items.Count - 1
+                Dim loc_selected_index As Integer
+                For loc_selected_index = 0 To e_selected_items.Count - 1
 
 
                     ' Choices are matched by their ToString text. The loop stops at the first
                     ' match, so duplicates in e_selected_items have no further effect.
-                    If e_selected_items.Item(loc_env).ToString = e_choices.Item(loc_i).ToString Then
+                    If e_selected_items.Item(loc_selected_index).ToString = e_choices.Item(loc_i).ToString Then
                         loc_select = True
                         Exit For
                     End If
