@@ -374,7 +374,7 @@ Public Class cls_control_listview
         If Not IsNothing(e_node.Attributes("main_list_item")) AndAlso e_node.Attributes("main_list_item").Value <> "" Then main_list_item = e_node.Attributes("main_list_item").Value
 
         Dim child As XmlNode
-        Dim child_2 As XmlNode
+        Dim item_node As XmlNode
         For Each child In e_node.ChildNodes
             Select Case child.Name.ToLower
                 Case "domotix_functions"
@@ -420,14 +420,14 @@ Public Class cls_control_listview
                     Dim i As Integer = 0
                     Dim temp_data As cls_listview_data
                     Dim info_element As XmlNode
-                    For Each child_2 In child.ChildNodes
+                    For Each item_node In child.ChildNodes
                         temp_data = New cls_listview_data
                         ' Items are numbered in document order. Each info node becomes the key
                         ' "list_item_" + name, holding its text, or an image loaded from a path
                         ' relative to the XML folder.
                         temp_data.index = i
                         Dim info_value
-                        For Each info_element In child_2.ChildNodes
+                        For Each info_element In item_node.ChildNodes
                             Select Case info_element.Attributes("type").Value
                                 Case "text"
                                     info_value = info_element.Attributes("value").Value
