@@ -217,15 +217,15 @@ Public Class cls_control_textarea
                 If _first_displayed_line_index < 0 Then _first_displayed_line_index = 0
             End If
 
-            Dim l_s As New System.Text.StringBuilder
+            Dim l_displayed_text As New System.Text.StringBuilder
             ' Every line from the first displayed one to the end is added. LineLimit in draw keeps
             ' only the whole lines that fit the area.
             For i As Integer = first_displayed_line_index To t_ligne.Count - 1
                 If i < t_ligne.Count Then
-                    l_s.Append(t_ligne(i).ToString & vbCrLf)
+                    l_displayed_text.Append(t_ligne(i).ToString & vbCrLf)
                 End If
             Next
-            displayed_text = l_s.ToString
+            displayed_text = l_displayed_text.ToString
         Else
             ' Without scrolling, the raw text is drawn and DrawString does the wrapping.
             displayed_text = text
