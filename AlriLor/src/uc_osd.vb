@@ -31,7 +31,7 @@ Partial Public Class uc_osd
         End With
     End Sub
 
-    Private Sub uc_alert_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+    Private Sub uc_osd_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
         If IsNothing(screen) = False Then
             screen.on_resize(New Rectangle(0, 0, Me.Width, Me.Height))
         End If

@@ -28,7 +28,7 @@ Partial Public Class uc_sound
         End With
     End Sub
 
-    Private Sub uc_alert_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+    Private Sub uc_sound_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
         screen = cls_navigator.get_screen_by_name("dialog_sound")
         If IsNothing(screen) = False Then
             screen.on_resize(New Rectangle(0, 0, Me.Width, Me.Height))
