@@ -149,6 +149,6 @@ Partial Public Class frm_main
     End Function
 
     Private Sub frm_main_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Me.refresh_msg_id = cls_api.RegisterWindowMessage("LorvelorRefresh").ToString()
+        Me.refresh_msg_id = cls_api.RegisterWindowMessage("LorvelorRefresh")
     End Sub
 End Class
