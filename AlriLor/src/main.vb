@@ -4,7 +4,7 @@ Imports DomotixTools
 Imports ZalviVo.DomotixModules
 Imports ZalviVo.DomotixOsLink
 Module main
-    Private f As frm_main
+    Private main_form As frm_main
     Private t As Threading.Thread
     Public obj_param As cls_parameter
     Private WithEvents obj_skins As cls_skin_manager
@@ -36,7 +36,7 @@ Module main
         End If
         ' The form must exist before load_modules, which hands it to the navigator, the window
         ' module and the dialogs.
-        f = New frm_main
+        main_form = New frm_main
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         ' Chargement des modules et observes
         Try
@@ -56,16 +56,16 @@ Module main
         End Try
         v_splash.Close()
         Try
-            obj_param.set_main_form_position(f)
+            obj_param.set_main_form_position(main_form)
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             ' MainForm
             cls_log.log(cls_log.enum_log_criticity.info, "Affichage de la fenetre principale")
             ' Relies on "binder_module" having been registered in load_modules. ShowDialog below
             ' blocks until the main window closes.
             cls_binder.h_modules.get_item_by_name("binder_module").objet.raise_event("dmtx_start", "")
-            f.BringToFront()
-            f.ShowDialog()
-            obj_param.store_form_position(f)
+            main_form.BringToFront()
+            main_form.ShowDialog()
+            obj_param.store_form_position(main_form)
         Catch ex As Exception
             cls_log.log(cls_log.enum_log_criticity.error, _
             "=================================================================================" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace & vbCrLf & _
@@ -81,7 +81,7 @@ Module main
         Try
             v_end.Show()
             obj_dialog.Dispose()
-            f.stop_draw()
+            main_form.stop_draw()
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             ' Déchargement de tout
             Application.DoEvents()
@@ -110,7 +110,7 @@ Module main
     Private Sub load_modules()
         cls_log.log(cls_log.enum_log_criticity.info, "Initialisation des domotix tools")
         cls_init_tools.init_tools()
-        cls_navigator.main_form = f
+        cls_navigator.main_form = main_form
         Dim v_file As String
         v_file = Application.StartupPath & "\translation_presentation.xml"
         cls_translation.register_file("presentation", v_file)
@@ -121,7 +121,7 @@ Module main
         ' Must exist before set_current_skin, because the skin-changed handler writes into it.
         obj_param = New cls_parameter
         cls_binder.add_module("navigator", GetType(AlriLor.cls_navigator), New AlriLor.cls_navigator, True)
-        cls_binder.add_module("window", GetType(AlriLor.cls_window_module), New AlriLor.cls_window_module(f), True)
+        cls_binder.add_module("window", GetType(AlriLor.cls_window_module), New AlriLor.cls_window_module(main_form), True)
         cls_binder.add_module("parameter", GetType(AlriLor.cls_parameter), obj_param, True)
         cls_binder.add_module("skins", GetType(AlriLor.cls_skin_manager), obj_skins, True)
 
@@ -136,7 +136,7 @@ Module main
         cls_log.log(cls_log.enum_log_criticity.info, "Application des parametres")
         apply_parameters()
         cls_log.log(cls_log.enum_log_criticity.info, "Déclaration des dialogues")
-        obj_dialog = New AlriLor.cls_dialog(f)
+        obj_dialog = New AlriLor.cls_dialog(main_form)
         obj_dialog.declare_dialogs()
 
         ' Main's error handler calls close_wait through this reference.
