@@ -29,7 +29,7 @@ Public Class cls_xml_to_screen
         ' backslash makes Substring throw. Includes and function resources resolve against this
         ' directory.
         t_dir = e_xml_path.Substring(0, e_xml_path.LastIndexOf("\"))
-        Dim include, comm_include As XmlNode
+        Dim include, command_node As XmlNode
         Dim cmd As cls_command
         Dim comm As XmlNode
         Dim t_func As cls_function
@@ -39,7 +39,7 @@ Public Class cls_xml_to_screen
 
 
         Dim event_from_screen As cls_screen_event
-        Dim e_event, n_event As XmlNode
+        Dim event_node, n_event As XmlNode
         Dim n_func As cls_function
 
         ' The type attribute is required. "include" and unknown values leave screen_type as it
@@ -98,14 +98,14 @@ Public Class cls_xml_to_screen
                     create_control_from_node(t_screen_node, e_screen.controls, t_dir, e_screen.name, e_screen)
                 Case "commands"
                     'chaque node est une commande
-                    For Each comm_include In t_screen_node.ChildNodes
+                    For Each command_node In t_screen_node.ChildNodes
                         ' Commands without children are skipped, and the name attribute is
                         ' required. A name already present has its functions replaced rather than
                         ' added to.
-                        If comm_include.ChildNodes.Count > 0 Then
-                            If Not e_screen.commands.does_method_exists(comm_include.Attributes("name").Value) Then
-                                cmd = New cls_command(comm_include.Attributes("name").Value)
-                                For Each comm In comm_include.ChildNodes
+                        If command_node.ChildNodes.Count > 0 Then
+                            If Not e_screen.commands.does_method_exists(command_node.Attributes("name").Value) Then
+                                cmd = New cls_command(command_node.Attributes("name").Value)
+                                For Each comm In command_node.ChildNodes
                                     'on cree une fonction à partir de ce node
                                     t_func = cls_function.create_from_node(comm, t_dir)
                                     cmd.functions.add(t_func)
@@ -114,9 +114,9 @@ Public Class cls_xml_to_screen
                                 e_screen.commands.add(cmd)
                             Else
 
-                                cmd_from_screen = e_screen.commands.get_item_by_name(comm_include.Attributes("name").Value)
+                                cmd_from_screen = e_screen.commands.get_item_by_name(command_node.Attributes("name").Value)
                                 cmd_from_screen.functions.Clear()
-                                For Each fct In comm_include.ChildNodes
+                                For Each fct In command_node.ChildNodes
                                     new_func = cls_function.create_from_node(fct, t_dir)
                                     cmd_from_screen.functions.add(new_func)
                                 Next
@@ -125,19 +125,19 @@ Public Class cls_xml_to_screen
                     Next
 
                 Case "events"
-                    For Each e_event In t_screen_node.ChildNodes
+                    For Each event_node In t_screen_node.ChildNodes
                         ' The event name comes from the first attribute, whatever it is called. An
                         ' existing event keeps its param unless one is given, and new functions
                         ' are appended to its list.
-                        event_from_screen = e_screen.events.get_item_by_name(e_event.Attributes(0).Value)
+                        event_from_screen = e_screen.events.get_item_by_name(event_node.Attributes(0).Value)
                         If IsNothing(event_from_screen) Then
                             event_from_screen = New cls_screen_event
                         End If
-                        event_from_screen.name = e_event.Attributes(0).Value
-                        If Not IsNothing(e_event.Attributes("param")) Then
-                            event_from_screen.param = e_event.Attributes("param").Value
+                        event_from_screen.name = event_node.Attributes(0).Value
+                        If Not IsNothing(event_node.Attributes("param")) Then
+                            event_from_screen.param = event_node.Attributes("param").Value
                         End If
-                        For Each n_event In e_event.ChildNodes
+                        For Each n_event In event_node.ChildNodes
                             n_func = cls_function.create_from_node(n_event, t_dir)
                             event_from_screen.functions.add(n_func)
                         Next
