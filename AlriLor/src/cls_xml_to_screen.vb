@@ -103,7 +103,7 @@ Public Class cls_xml_to_screen
                         ' required. A name already present has its functions replaced rather than
                         ' added to.
                         If command_node.ChildNodes.Count > 0 Then
-                            If Not e_screen.commands.does_method_exists(command_node.Attributes("name").Value) Then
+                            If Not e_screen.commands.does_command_exists(command_node.Attributes("name").Value) Then
                                 cmd = New cls_command(command_node.Attributes("name").Value)
                                 For Each comm In command_node.ChildNodes
                                     'on cree une fonction à partir de ce node

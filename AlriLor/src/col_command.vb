@@ -28,7 +28,7 @@ Public Class col_command
         Next
         Return Nothing
     End Function
-    Public Function does_method_exists(ByVal e_command_name As String) As Boolean
+    Public Function does_command_exists(ByVal e_command_name As String) As Boolean
         Dim i As Integer
         For i = 0 To Me.InnerList.Count - 1
             If item(i).name = e_command_name Then
