@@ -428,23 +428,23 @@ Partial Public Class cls_navigator
                 ' name without a dot gets an empty module and is skipped.
                 If (e_ctrl.h_sources.item(i).name.IndexOf(".") > -1) Then source_module = e_ctrl.h_sources.item(i).name.Substring(0, e_ctrl.h_sources.item(i).name.IndexOf("."))
                 If (source_module = "screen") Then
-                    Dim s, s2, s3 As String
-                    ' Example: "screen.home.btn1.text" gives s = "home", s3 = "btn1" and s2 =
-                    ' "text". Everything after the control name is passed to bind as the property,
-                    ' dots included.
-                    s2 = e_ctrl.h_sources.item(i).name.Substring(e_ctrl.h_sources.item(i).name.IndexOf(".") + 1)
-                    's2 doit contenir <screen_name>.<control_name>.property
-                    s = s2.Substring(0, s2.IndexOf("."))
+                    Dim screen_name, remainder, control_name As String
+                    ' Example: "screen.home.btn1.text" gives screen_name = "home", control_name = "btn1"
+                    ' and remainder = "text". Everything after the control name is passed to bind as the
+                    ' property, dots included.
+                    remainder = e_ctrl.h_sources.item(i).name.Substring(e_ctrl.h_sources.item(i).name.IndexOf(".") + 1)
+                    'remainder doit contenir <screen_name>.<control_name>.property
+                    screen_name = remainder.Substring(0, remainder.IndexOf("."))
                     ' The screen is looked up without loading it, so only controls that already
                     ' exist can be found.
-                    Dim screen As cls_screen = screens.get_item_by_name(s)
+                    Dim screen As cls_screen = screens.get_item_by_name(screen_name)
                     If Not IsNothing(screen) Then
-                        s2 = s2.Substring(s2.IndexOf(".") + 1)
-                        s3 = s2.Substring(0, s2.IndexOf("."))
-                        Dim ctrl As cls_control = screen.controls.get_control_by_name(s3)
+                        remainder = remainder.Substring(remainder.IndexOf(".") + 1)
+                        control_name = remainder.Substring(0, remainder.IndexOf("."))
+                        Dim ctrl As cls_control = screen.controls.get_control_by_name(control_name)
                         If Not IsNothing(ctrl) Then
-                            s2 = s2.Substring(s2.IndexOf(".") + 1)
-                            ctrl.bind(s2, e_ctrl)
+                            remainder = remainder.Substring(remainder.IndexOf(".") + 1)
+                            ctrl.bind(remainder, e_ctrl)
                         End If
                     End If
                 End If
@@ -464,11 +464,11 @@ Partial Public Class cls_navigator
         'parameters(0) contient screen, parameters(1) contient le nom du screen, parameters(2) contient le nom du control, 
         'parameters(3) contient le nom de la fonction
         Dim s As cls_screen
-        Dim sc As String
+        Dim screen_name As String
         Dim ctrl As cls_control
         Dim ctrl_name As String
-        sc = parameters(1)
-        s = screens.get_item_by_name(sc)
+        screen_name = parameters(1)
+        s = screens.get_item_by_name(screen_name)
         If IsNothing(s) Then
             cls_log.log(cls_log.enum_log_criticity.info, "Erreur: impossible de trouver le screen opur la fonction: " & e_function)
             Exit Sub
