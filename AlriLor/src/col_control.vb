@@ -346,8 +346,8 @@ Public Class col_control
             l_current_index = Active_Control.index
         End If
 
-        Dim l_next_index As Integer = get_previous_index(l_current_index)
-        active_control = get_control_by_index(l_next_index)
+        Dim l_previous_index As Integer = get_previous_index(l_current_index)
+        active_control = get_control_by_index(l_previous_index)
     End Sub
 
     ''' <summary>
@@ -377,18 +377,18 @@ Public Class col_control
     ''' </summary>
     Public Function get_previous_index(ByVal current_index As Integer) As Integer
         Dim l_control As cls_control
-        Dim l_next_index As Integer = Integer.MinValue
+        Dim l_previous_index As Integer = Integer.MinValue
         For Each l_control In InnerList
-            If l_control.can_focus And l_control.index < current_index And l_control.index > l_next_index And l_control.conditions.condition_is_satisfied Then
-                l_next_index = l_control.index
+            If l_control.can_focus And l_control.index < current_index And l_control.index > l_previous_index And l_control.conditions.condition_is_satisfied Then
+                l_previous_index = l_control.index
             End If
         Next
 
         'On revient à la fin si on a fait tout le tour
-        If l_next_index = current_index Or l_next_index = Integer.MinValue Then
+        If l_previous_index = current_index Or l_previous_index = Integer.MinValue Then
             get_previous_index = Me.bigger_index
         Else
-            get_previous_index = l_next_index
+            get_previous_index = l_previous_index
         End If
     End Function
 
