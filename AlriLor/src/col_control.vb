@@ -542,9 +542,7 @@ Public Class col_control
 
     Private Function compute_distance(ByVal p1 As Point, ByVal p2 As Point) As Integer
         ' Euclidean distance rounded to Integer by CType, using banker's rounding.
-        Dim l_distance As Integer = CType(Math.Sqrt(Math.Pow(CType(Math.Abs(p1.X - p2.X), Double), 2) + Math.Pow(CType(Math.Abs(p1.Y - p2.Y), Double), 2)), Integer)
-
-        Return l_distance
+        Return CType(Math.Sqrt(Math.Pow(Math.Abs(p1.X - p2.X), 2) + Math.Pow(Math.Abs(p1.Y - p2.Y), 2)), Integer)
     End Function
 
 #End Region
