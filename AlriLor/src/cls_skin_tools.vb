@@ -22,7 +22,7 @@ Public Class cls_skin_tools
         Dim font_name As String = "arial"
         Dim font_size As String = "24"
         Dim font_style As Drawing.FontStyle = Drawing.FontStyle.Regular
-        Dim t As Drawing.Font
+        Dim font As Drawing.Font
         If Not IsNothing(e_node.Attributes("face")) Then
             font_name = e_node.Attributes("face").Value
         End If
@@ -44,10 +44,10 @@ Public Class cls_skin_tools
         If font_name = "" Then font_name = "arial"
         If font_size = "" Then font_size = "12"
         If Not cls_skin_manager.t_fonts.ContainsKey(font_name.ToLower) Then
-            t = New Drawing.Font(font_name, CSng(font_size), font_style, Drawing.GraphicsUnit.Point, CType(0, Byte))
+            font = New Drawing.Font(font_name, CSng(font_size), font_style, Drawing.GraphicsUnit.Point, CType(0, Byte))
         Else
-            t = New Drawing.Font(CType(cls_skin_manager.t_fonts(font_name.ToLower), System.Drawing.FontFamily), CSng(font_size), font_style, Drawing.GraphicsUnit.Point, CType(0, Byte))
+            font = New Drawing.Font(CType(cls_skin_manager.t_fonts(font_name.ToLower), System.Drawing.FontFamily), CSng(font_size), font_style, Drawing.GraphicsUnit.Point, CType(0, Byte))
         End If
-        Return t
+        Return font
     End Function
 End Class
