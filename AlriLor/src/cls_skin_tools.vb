@@ -9,7 +9,7 @@ Public Class cls_skin_tools
         If e_txt.ToLower = "transparent" Then Return Drawing.Color.Transparent
         Dim t_tab() As String = e_txt.Split(";"c)
         If t_tab.Length = 3 Then
-            Return Drawing.Color.FromArgb(CInt(CByte(t_tab(0))), CInt(CByte(t_tab(1))), CInt(CByte(t_tab(2))))
+            Return Drawing.Color.FromArgb(CByte(t_tab(0)), CByte(t_tab(1)), CByte(t_tab(2)))
         Else
             Return Drawing.Color.Black
         End If
