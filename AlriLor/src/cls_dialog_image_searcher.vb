@@ -27,15 +27,11 @@ Public Class cls_dialog_image_searcher
     End Sub
 
     Public Overrides Sub declare_methods(ByRef e_methods As col_methods)
-        Dim m As cls_method.dlg_method
-
         MyBase.declare_methods(e_methods)
 
         list_image_searcher.declare_methods(e_methods)
-        m = New cls_method.dlg_method(AddressOf validate)
-        e_methods.add("validate", m, "valider", "Aucun")
-        m = New cls_method.dlg_method(AddressOf cancel)
-        e_methods.add("cancel", m, "annuler", "Aucun")
+        e_methods.add("validate", New cls_method.dlg_method(AddressOf validate), "valider", "Aucun")
+        e_methods.add("cancel", New cls_method.dlg_method(AddressOf cancel), "annuler", "Aucun")
     End Sub
 
     Private Sub validate(ByVal e_param As Object, ByVal e_param2 As Object)
