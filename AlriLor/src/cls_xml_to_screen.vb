@@ -32,15 +32,12 @@ Public Class cls_xml_to_screen
         Dim include, command_node As XmlNode
         Dim cmd As cls_command
         Dim comm As XmlNode
-        Dim t_func As cls_function
         Dim cmd_from_screen As cls_command
         Dim fct As XmlNode
-        Dim new_func As cls_function
 
 
         Dim event_from_screen As cls_screen_event
         Dim event_node, n_event As XmlNode
-        Dim n_func As cls_function
 
         ' The type attribute is required. "include" and unknown values leave screen_type as it
         ' was.
@@ -107,8 +104,7 @@ Public Class cls_xml_to_screen
                                 cmd = New cls_command(command_node.Attributes("name").Value)
                                 For Each comm In command_node.ChildNodes
                                     'on cree une fonction à partir de ce node
-                                    t_func = cls_function.create_from_node(comm, t_dir)
-                                    cmd.functions.add(t_func)
+                                    cmd.functions.add(cls_function.create_from_node(comm, t_dir))
                                 Next
 
                                 e_screen.commands.add(cmd)
@@ -117,8 +113,7 @@ Public Class cls_xml_to_screen
                                 cmd_from_screen = e_screen.commands.get_item_by_name(command_node.Attributes("name").Value)
                                 cmd_from_screen.functions.Clear()
                                 For Each fct In command_node.ChildNodes
-                                    new_func = cls_function.create_from_node(fct, t_dir)
-                                    cmd_from_screen.functions.add(new_func)
+                                    cmd_from_screen.functions.add(cls_function.create_from_node(fct, t_dir))
                                 Next
                             End If
                         End If
@@ -138,8 +133,7 @@ Public Class cls_xml_to_screen
                             event_from_screen.param = event_node.Attributes("param").Value
                         End If
                         For Each n_event In event_node.ChildNodes
-                            n_func = cls_function.create_from_node(n_event, t_dir)
-                            event_from_screen.functions.add(n_func)
+                            event_from_screen.functions.add(cls_function.create_from_node(n_event, t_dir))
                         Next
                         ' Events with no functions are not added.
                         If event_from_screen.functions.Count > 0 Then
