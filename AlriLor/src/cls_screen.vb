@@ -130,32 +130,32 @@ Public Class cls_screen
             e_area.Y = position.Y
         End If
         Dim x As Integer
-        Dim n_rect As New Region
-        n_rect.MakeEmpty()
+        Dim clip_region As New Region
+        clip_region.MakeEmpty()
         If Not IsNothing(e_invalidate_rect) Then
-            n_rect.Union(e_invalidate_rect)
+            clip_region.Union(e_invalidate_rect)
         End If
-        Dim lst As New ArrayList
+        Dim changed_areas As New ArrayList
         For Each ctrl In controls
             If ctrl.has_changes Then
-                lst.Add(ctrl.get_control_area)
-                ' The area just added is the last entry of lst.
-                n_rect.Union(CType(lst(lst.Count - 1), Rectangle))
+                changed_areas.Add(ctrl.get_control_area)
+                ' The area just added is the last entry of changed_areas.
+                clip_region.Union(CType(changed_areas(changed_areas.Count - 1), Rectangle))
             Else
                 If (e_invalidate_rect.IntersectsWith(ctrl.get_control_area)) Then
                     ctrl.has_changes = True
-                    lst.Add(ctrl.get_control_area)
-                    n_rect.Union(CType(lst(lst.Count - 1), Rectangle))
+                    changed_areas.Add(ctrl.get_control_area)
+                    clip_region.Union(CType(changed_areas(changed_areas.Count - 1), Rectangle))
 
                 End If
             End If
         Next
         ' The clip must be set before drawing so pixels outside the changed areas are left
         ' untouched.
-        e_g.Clip = n_rect
+        e_g.Clip = clip_region
         For Each ctrl In controls
-            For x = 0 To lst.Count - 1
-                If ctrl.get_control_area.IntersectsWith(CType(lst(x), Rectangle)) Then
+            For x = 0 To changed_areas.Count - 1
+                If ctrl.get_control_area.IntersectsWith(CType(changed_areas(x), Rectangle)) Then
                     ctrl.has_changes = True
                 End If
             Next
