@@ -712,21 +712,21 @@ Partial Public Class cls_navigator
     End Sub
 
     Public Sub execute_param(ByVal e_function As Object, ByVal e_param2 As Object)
-        Dim nom As String = e_function.ToString()
+        Dim function_list As String = e_function.ToString()
         Dim i As Integer
         Dim split_char() As Char = {"|"c}
         ' The format is "name@param|name@param". For example, "a.b@1|c.d" runs a.b with formula
         ' "1" and then c.d with an empty formula. An entry with more than one "@" also gets an
         ' empty formula.
-        Dim t() As String = nom.Split(split_char)
-        For i = 0 To t.Length - 1
-            Dim s As String = t(i)
+        Dim entries() As String = function_list.Split(split_char)
+        For i = 0 To entries.Length - 1
+            Dim entry As String = entries(i)
             Dim split_func() As Char = {"@"c}
-            Dim p() As String = s.Split(split_func)
+            Dim parts() As String = entry.Split(split_func)
             Dim f As New cls_function()
-            f.name = p(0)
-            If p.Length = 2 Then
-                f.param_formule = p(1)
+            f.name = parts(0)
+            If parts.Length = 2 Then
+                f.param_formule = parts(1)
             Else
                 f.param_formule = ""
             End If
