@@ -117,17 +117,17 @@ Public Class cls_skin
                 xdoc.Load(template_path)
 
                 'retrieve data from xml document
-                Dim xnode_root As XmlNode, xnode_templates_root As XmlNode = Nothing, xnode_templates As XmlNode
+                Dim xnode_root As XmlNode, xnode_templates_root As XmlNode = Nothing, xnode_template As XmlNode
 
                 'retrieve <controls> node
                 For Each xnode_root In xdoc.DocumentElement.ChildNodes
                     If xnode_root.Name.ToLower = "controls" Then xnode_templates_root = xnode_root
                 Next
 
-                For Each xnode_templates In xnode_templates_root.ChildNodes
+                For Each xnode_template In xnode_templates_root.ChildNodes
                     Dim objTemplate As New cls_template()
-                    objTemplate.name = xnode_templates.Attributes("name").Value
-                    objTemplate.node = xnode_templates
+                    objTemplate.name = xnode_template.Attributes("name").Value
+                    objTemplate.node = xnode_template
                     Me._templates.add(objTemplate)
                 Next
             End If
