@@ -141,6 +141,6 @@ Public Class frm_gdi_base
     Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
         MyBase.OnKeyPress(e)
         ' Backspace is passed on too: the keyboard and numeric dialogs read char 8 as a delete.
-        If Not Char.IsControl(e.KeyChar) OrElse e.KeyChar = ChrW(8) Then cls_main_remote.char_typed(e.KeyChar)
+        If Not Char.IsControl(e.KeyChar) OrElse e.KeyChar = ControlChars.Back Then cls_main_remote.char_typed(e.KeyChar)
     End Sub
 End Class
