@@ -306,7 +306,7 @@ Public Class cls_dialog_numeric
     Private Sub increase_value(ByVal e_param As Object, ByVal e_param2 As Object)
         ' The step is applied only while value is still below max.
         If value.value < max.value Then
-            value.value += [step].value
+            value.value = Math.Min(value.value + [step].value, max.value)
 
         End If
 
@@ -319,7 +319,7 @@ Public Class cls_dialog_numeric
     Private Sub decrease_value(ByVal e_param As Object, ByVal e_param2 As Object)
         ' The step is applied only while value is still above min.
         If value.value > min.value Then
-            value.value -= [step].value
+            value.value = Math.Max(value.value - [step].value, min.value)
 
         End If
 
@@ -349,9 +349,9 @@ Public Class cls_dialog_numeric
             loc_nb = loc_nb & e_param.ToString
         End If
 
-        ' The new text is kept only if it still parses as a number. Otherwise the value is left
-        ' unchanged.
-        If IsNumeric(loc_nb) = True Then
+        ' The new text is kept only if it still parses as a number that fits an Integer. Otherwise
+        ' the value is left unchanged.
+        If IsNumeric(loc_nb) = True AndAlso Math.Abs(CDbl(loc_nb)) <= Integer.MaxValue Then
             value.value = loc_nb
         End If
 

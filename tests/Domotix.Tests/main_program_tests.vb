@@ -100,6 +100,8 @@ Public Class main_program_tests
         Assert.True(answer(Function() l_dialog.show_yes_no("?"), "dialog_yes_no", calls("dialog_yes_no.do_yes|")))
         Assert.Equal(2, answer(Function() l_dialog.show_choice("?", New ArrayList({"a", "b", "c"})), "dialog_choice", calls("dialog_choice.validate|2")))
         Assert.Equal(57, answer(Function() l_dialog.show_numeric("?", 0, 100, 5, "%", 1), "dialog_numeric", calls("dialog_numeric.add_number|7", "dialog_numeric.add_number|8", "navigator.execute_param|navigator.select_control_by_name@delete|navigator.current_control_validate", "dialog_numeric.validate|")))
+        ' A step past the maximum stops at the maximum.
+        Assert.Equal(100, answer(Function() l_dialog.show_numeric("?", 0, 100, 95, "%", 10), "dialog_numeric", calls("dialog_numeric.increase_value|", "dialog_numeric.validate|")))
         Assert.Equal("ab", answer(Function() l_dialog.show_keyboard("?", "a"), "dialog_keyboard", calls("dialog_keyboard.add_char|b", "dialog_keyboard.validate|")))
         ' A key pressed again at once after its letter was deleted starts a new letter.
         Assert.Equal("a", answer(Function() l_dialog.show_keyboard("?", ""), "dialog_keyboard", calls("dialog_keyboard.do_number|2", "dialog_keyboard.delete|", "dialog_keyboard.do_number|2", "dialog_keyboard.validate|")))
