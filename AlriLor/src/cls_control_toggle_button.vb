@@ -118,9 +118,9 @@ Public Class cls_control_toggle_button
         MyBase.update_my_information(e_name, e_value)
 
         If Not IsNothing(e_value) And Not IsNothing(domotix_source) Then
-            ' IndexOf matches any source whose name appears anywhere in domotix_source. Values
+            ' Only an update for a {key} of the source changes the state. Values
             ' that are not Boolean leave the state unchanged.
-            If TypeOf e_value Is Boolean And Me.domotix_source.IndexOf(e_name) > -1 Then
+            If TypeOf e_value Is Boolean And Me.domotix_source.IndexOf("{" & e_name & "}") > -1 Then
                 enabled = CBool(e_value)
             End If
         End If
