@@ -237,7 +237,11 @@ Public Class cls_control_video
         video_data.duration = dur
 
         ' For example, 150400 / 600000 * 100 = 25.07, stored as 25.
-        progress_purcents.value = (ctrl_video.CurrentTime / ctrl_video.TotalTime) * 100
+        If ctrl_video.TotalTime <> 0 Then
+            progress_purcents.value = (ctrl_video.CurrentTime / ctrl_video.TotalTime) * 100
+        Else
+            progress_purcents.value = 0
+        End If
     End Sub
 
     Public Overrides Sub init_from_node(ByVal e_node As System.Xml.XmlNode, ByVal e_xml_dir As String)
