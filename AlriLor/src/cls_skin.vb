@@ -77,14 +77,16 @@ Public Class cls_skin
         col_fonts = New Drawing.Text.PrivateFontCollection()
         Dim fonts_directory As String = Me.path & "fonts"
         If Directory.Exists(fonts_directory) Then
-            Dim intI As Integer = 0
             For Each font_file As String In Directory.GetFiles(fonts_directory)
                 Try
                     Dim temp_font_file As String = e_font_directory & System.IO.Path.GetFileName(font_file)
                     System.IO.File.Copy(font_file, temp_font_file)
                     col_fonts.AddFontFile(temp_font_file)
-                    t_fonts.Add(col_fonts.Families(intI).Name.ToLower, col_fonts.Families(intI))
-                    intI += 1
+                    For Each font_family As Drawing.FontFamily In col_fonts.Families
+                        If t_fonts.ContainsKey(font_family.Name.ToLower) = False Then
+                            t_fonts.Add(font_family.Name.ToLower, font_family)
+                        End If
+                    Next font_family
                 Catch ex As Exception
                     cls_log.log(cls_log.enum_log_criticity.error, "Erreur lors du chargement de la police " & font_file & " : " & ex.Message)
                 End Try
