@@ -10,15 +10,16 @@ Public Class cls_xml_validation
 	Public Shared error_text As String
 
 	Public Shared Function validate_document(ByVal e_document_path As String) As Boolean
+		Dim reader As XmlTextReader = Nothing
 		Try
 			If Not IO.File.Exists(e_document_path) Then
-				' Returns without resetting error_text, so it still holds the previous call's
-				' messages.
+				' Clears error_text so it holds no messages from the previous call.
+				error_text = ""
 				Return False
 			End If
 
 
-			Dim reader As XmlTextReader = New XmlTextReader(e_document_path)
+			reader = New XmlTextReader(e_document_path)
 			Dim objXMLReader As XmlValidatingReader = New XmlValidatingReader(reader)
 
 
@@ -31,8 +32,10 @@ Public Class cls_xml_validation
 			End While
 			objXMLReader.Close()
 		Catch ex As Exception
-			' An exception gives False, but its message is not added to error_text.
+			' An exception gives False, and its message is added to error_text.
 			is_valid = False
+			error_text = error_text & ex.Message & vbCrLf
+			If reader IsNot Nothing Then reader.Close()
 		End Try
 
 		Return is_valid
