@@ -86,7 +86,9 @@ Partial Public Class frm_main
         If IsNothing(cls_navigator.current_screen) = False Then
             cls_navigator.current_screen.on_resize(New Rectangle(0, 0, Me.ClientSize.Width, Me.ClientSize.Height))
         End If
-        Me.OnPaint(New PaintEventArgs(Me.CreateGraphics(), New Rectangle(0, 0, Me.ClientSize.Width, Me.ClientSize.Height)))
+        Using g As System.Drawing.Graphics = Me.CreateGraphics()
+            Me.OnPaint(New PaintEventArgs(g, New Rectangle(0, 0, Me.ClientSize.Width, Me.ClientSize.Height)))
+        End Using
         cls_taskbar.show_taskbar()
     End Sub
 
