@@ -16,13 +16,18 @@ Partial Public Class uc_alert
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
+        If IsNothing(double_buffer) = False Then double_buffer.Dispose()
         double_buffer = New Bitmap(Me.ClientSize.Width, Me.ClientSize.Height)
         'draw screen
         If IsNothing(screen) = False Then
-            screen.draw(Graphics.FromImage(double_buffer), e.ClipRectangle, e.ClipRectangle)
+            Using buffer_graphics As Graphics = Graphics.FromImage(double_buffer)
+                screen.draw(buffer_graphics, e.ClipRectangle, e.ClipRectangle)
+            End Using
         End If
         'paste
-        Me.CreateGraphics.DrawImage(double_buffer, 0, 0)
+        Using control_graphics As Graphics = Me.CreateGraphics
+            control_graphics.DrawImage(double_buffer, 0, 0)
+        End Using
         'clear double buffer
         GC.Collect()
     End Sub
