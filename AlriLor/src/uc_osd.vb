@@ -20,12 +20,19 @@ Partial Public Class uc_osd
         If IsNothing(screen) Then
             Return
         End If
+        If IsNothing(double_buffer) = False Then
+            double_buffer.Dispose()
+        End If
         double_buffer = New Bitmap(Me.ClientSize.Width, Me.ClientSize.Height)
         'draw screen
         With screen
-            .draw(Graphics.FromImage(double_buffer), e.ClipRectangle, e.ClipRectangle)
+            Using buffer_graphics As Graphics = Graphics.FromImage(double_buffer)
+                .draw(buffer_graphics, e.ClipRectangle, e.ClipRectangle)
+            End Using
             'paste
-            Me.CreateGraphics.DrawImage(double_buffer, 0, 0)
+            Using screen_graphics As Graphics = Me.CreateGraphics
+                screen_graphics.DrawImage(double_buffer, 0, 0)
+            End Using
             'clear double buffer
             GC.Collect()
         End With
