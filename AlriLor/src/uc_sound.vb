@@ -17,13 +17,22 @@ Partial Public Class uc_sound
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
+        If IsNothing(screen) Then
+            Return
+        End If
         double_buffer = New Bitmap(Me.ClientSize.Width, Me.ClientSize.Height)
         'draw screen
         With screen
-            .draw(Graphics.FromImage(double_buffer), New Rectangle(0, 0, Me.Width, Me.Height), New Rectangle(0, 0, Me.Width, Me.Height))
+            Using g As Graphics = Graphics.FromImage(double_buffer)
+                .draw(g, New Rectangle(0, 0, Me.Width, Me.Height), New Rectangle(0, 0, Me.Width, Me.Height))
+            End Using
             'paste
-            Me.CreateGraphics.DrawImage(double_buffer, 0, 0)
+            Using g As Graphics = Me.CreateGraphics
+                g.DrawImage(double_buffer, 0, 0)
+            End Using
             'clear double buffer
+            double_buffer.Dispose()
+            double_buffer = Nothing
             GC.Collect()
         End With
     End Sub
