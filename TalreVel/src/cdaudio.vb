@@ -230,7 +230,11 @@ Public Class cdaudio
         audio_player.Dispose()
         ' The detection instance is a shared singleton, and it is disposed here along with this
         ' module.
-        If Not IsNothing(cls_cd_detection.instance) Then cls_cd_detection.instance.Dispose()
+        If Not IsNothing(cls_cd_detection.instance) Then
+            RemoveHandler cls_cd_detection.instance.cd_inserted, AddressOf handler_cd_event
+            RemoveHandler cls_cd_detection.instance.cd_removed, AddressOf handler_cd_event
+            cls_cd_detection.instance.Dispose()
+        End If
     End Sub
     Private Sub audio_player_evt_playing_state_change(ByVal e_state As WellaVik.cls_audio_player.enum_play_state) Handles audio_player.evt_playing_state_change
         ' The state flags are only touched once is_pause exists. Each known state leaves exactly
@@ -423,6 +427,7 @@ Public Class cls_cddb
         End If
 
         If Not Me.IsCDReady() Then
+            Me.Close()
             Return False
         End If
 
