@@ -16,7 +16,7 @@ Public Class cls_cover
 
             'On tente chez fnac
 
-            url_search = "http://www3.fnac.com/search/quick.do?text=" & e_artist & " " & e_album & "+&category=audio"
+            url_search = "http://www3.fnac.com/search/quick.do?text=" & Uri.EscapeDataString(If(e_artist, "")) & " " & Uri.EscapeDataString(If(e_album, "")) & "+&category=audio"
 
             html = DomotixTools.cls_http.instance.get_url(url_search)
 
@@ -45,7 +45,7 @@ Public Class cls_cover
 
                 'Sinon on tente google
                 If e_artist <> "" Or e_album <> "" Then
-                    url_search = "http://images.google.fr/images?q=" & e_artist & "+" & e_album & "&svnum=10&hl=fr&lr=&sa=G&imgsz=large|xlarge"
+                    url_search = "http://images.google.fr/images?q=" & Uri.EscapeDataString(If(e_artist, "")) & "+" & Uri.EscapeDataString(If(e_album, "")) & "&svnum=10&hl=fr&lr=&sa=G&imgsz=large|xlarge"
                 Else
                     Dim clean_track_title As String = e_title
 
@@ -53,7 +53,7 @@ Public Class cls_cover
                     ' leading dot or no dot keeps the whole title.
                     If clean_track_title.IndexOf(".") > 0 Then clean_track_title = clean_track_title.Substring(0, clean_track_title.IndexOf("."))
 
-                    url_search = "http://images.google.fr/images?q=cd " + clean_track_title + "&svnum=10&hl=fr&lr=&sa=G&imgsz=large|xlarge"
+                    url_search = "http://images.google.fr/images?q=cd " + Uri.EscapeDataString(clean_track_title) + "&svnum=10&hl=fr&lr=&sa=G&imgsz=large|xlarge"
                 End If
 
                 html = DomotixTools.cls_http.instance.get_url(url_search)
@@ -71,7 +71,7 @@ Public Class cls_cover
 
 
                     img_url = m.Groups(0).Value
-                    last_point = img_url.IndexOf(".jpg") + 4
+                    last_point = img_url.IndexOf(".jpg", StringComparison.OrdinalIgnoreCase) + 4
                     img_url = img_url.Substring(0, last_point)
 
                     get_cover = DomotixTools.cls_http.instance.get_picture(img_url, False)
