@@ -59,6 +59,7 @@ Public Class cls_mp3_writer
         ' The file must already exist. Open and I/O errors are not caught here and reach the
         ' caller.
         inputStream = New FileStream(path, FileMode.Open)
+        Try
 
         'Check whether this file already ends with a tag
         _hasID3Tag = False
@@ -82,7 +83,9 @@ Public Class cls_mp3_writer
         ' Exactly 128 bytes are written, either over the old tag or appended after the audio
         ' data.
         inputStream.Write(mp3tag, 0, 128)
-        inputStream.Close()
+        Finally
+            inputStream.Close()
+        End Try
 
         _hasID3Tag = True
     End Sub
