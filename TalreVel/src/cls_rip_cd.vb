@@ -67,6 +67,8 @@ Public Class cls_rip_cd
 
         End If
 
+        Try
+
         l_cdr.Refresh()
 
         If e_obj_cddb.track_nb <= 0 Then
@@ -151,6 +153,7 @@ Public Class cls_rip_cd
             End If
 
             is_running = True
+            Try
             RaiseEvent evt_progress_change(cls_translation.get_translation("music", "preparing_rip"))
             ' The trailing backslash lets MP3 file names be appended directly. CreateDirectory
             ' does nothing if the folder exists.
@@ -168,16 +171,18 @@ Public Class cls_rip_cd
                 l_file_stream = New FileStream(l_file_name_wav, FileMode.Create, FileAccess.Write)
                 m_writer = New WaveWriter(l_file_stream, l_wave_format)
 
-                ' A read of zero or less only shows a message. The file is still closed and
-                ' encoded.
-                If l_cdr.ReadTrack(l_track, _
-                    New CdDataReadEventHandler(AddressOf WriteWaveData), Nothing) <= 0 Then
-                    cls_binder.dialog_manager.show_info(cls_translation.get_translation("music", "error_track_cant_be_rip", l_track.ToString))
-                End If
-
-                ' The writer is closed before the stream it writes to.
-                m_writer.Close()
-                l_file_stream.Close()
+                Try
+                    ' A read of zero or less only shows a message. The file is still closed and
+                    ' encoded.
+                    If l_cdr.ReadTrack(l_track, _
+                        New CdDataReadEventHandler(AddressOf WriteWaveData), Nothing) <= 0 Then
+                        cls_binder.dialog_manager.show_info(cls_translation.get_translation("music", "error_track_cant_be_rip", l_track.ToString))
+                    End If
+                Finally
+                    ' The writer is closed before the stream it writes to.
+                    m_writer.Close()
+                    l_file_stream.Close()
+                End Try
 
                 If Not l_has_cddb Then
 
@@ -229,12 +234,18 @@ Public Class cls_rip_cd
 
             Next
 
-            l_cdr.UnLockCD()
             end_folder = l_album_path
             RaiseEvent evt_progress_change(cls_translation.get_translation("music", "cd_rip_successfully"))
+            Finally
+            l_cdr.UnLockCD()
             is_running = False
+            End Try
 
         End If
+
+        Finally
+        l_cdr.Close()
+        End Try
 
     End Sub
 
