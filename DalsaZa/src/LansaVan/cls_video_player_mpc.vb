@@ -25,6 +25,7 @@ Namespace LansaVan
         ''' </summary>
         Private coef As Int32 = -1
         Private t As Threading.Thread
+        Private mpc_parent As Control
 
 
         Public Overrides ReadOnly Property CurrentTime() As Long
@@ -259,6 +260,11 @@ Namespace LansaVan
         End Sub
 
         Private Sub ctrl_ParentChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ParentChanged
+
+            If Not IsNothing(mpc_parent) Then
+                RemoveHandler mpc_parent.Move, AddressOf ctrl_Move
+            End If
+            mpc_parent = Me.Parent
 
             If Not IsNothing(Me.Parent) Then
 
