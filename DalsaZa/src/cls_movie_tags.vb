@@ -74,7 +74,7 @@ Public Class cls_movie_tags
     graphic.FillRectangle(Brushes.White, 2, 2, cls_movie_tags.cover_width - 4, cls_movie_tags.cover_height - 4)
 
     'get image on internet
-    Dim url As String = "http://images.google.fr/images?q=" & Me.title & "&svnum=10&hl=fr&lr=&sa=G&imgsz=large|xlarge"
+    Dim url As String = "http://images.google.fr/images?q=" & Uri.EscapeDataString(Me.title) & "&svnum=10&hl=fr&lr=&sa=G&imgsz=large|xlarge"
     Dim text As String = cls_http.instance.get_url(url)
     Dim regex_expression As String = "http([^""]*).jpg"
     Dim regex As New System.Text.RegularExpressions.Regex(regex_expression, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
@@ -85,27 +85,35 @@ Public Class cls_movie_tags
       Dim url_pic As String = match.Groups(0).Value()
       ' The greedy pattern can run across several addresses up to the last jpg before a quote,
       ' so cutting after the first ".jpg" keeps only the first address.
-      Dim index As Integer = url_pic.IndexOf(".jpg") + 4
+      Dim index As Integer = url_pic.IndexOf(".jpg", StringComparison.OrdinalIgnoreCase) + 4
       url_pic = url_pic.Substring(0, index)
       pic_cover = cls_http.instance.get_picture(url_pic, False)
     End If
 
     'get default image
+    Dim str As System.IO.Stream = Nothing
     If IsNothing(pic_cover) Then
       ' Used when nothing matched or the download gave Nothing.
-      Dim str As System.IO.Stream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("DalsaZa.clap_cinema.png")
+      str = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("DalsaZa.clap_cinema.png")
       pic_cover = Image.FromStream(str)
     End If
 
     'draw pic
     graphic.DrawImage(pic_cover, 4, 4, cls_movie_tags.cover_width - 8, cls_movie_tags.cover_width - 13)
+    If Not IsNothing(str) Then
+      pic_cover.Dispose()
+      str.Dispose()
+    End If
 
     'draw title
     Dim format As New StringFormat()
     format.Alignment = StringAlignment.Center
     ' The title box spans x 5 to 195 and y 195 to 260, just under the picture, which ends at y
     ' 191.
-    graphic.DrawString(title, New Font("Arial", 18, FontStyle.Bold), Brushes.Black, New RectangleF(5, cls_movie_tags.cover_width - 5, cls_movie_tags.cover_width - 10, cls_movie_tags.cover_height - 195), format)
+    Dim title_font As New Font("Arial", 18, FontStyle.Bold)
+    graphic.DrawString(title, title_font, Brushes.Black, New RectangleF(5, cls_movie_tags.cover_width - 5, cls_movie_tags.cover_width - 10, cls_movie_tags.cover_height - 195), format)
+    title_font.Dispose()
+    graphic.Dispose()
   End Sub
 
 #End Region
