@@ -176,7 +176,10 @@ Public Class webtv
         'On la recup pour avoir son nom
         Dim webtv As cls_webtv = obj_explorer.get_webtv_by_num(num)
 
-        ' num must name an existing channel, since its name is read for the confirmation.
+        'Si la webtv n'est pas référencée
+        If IsNothing(webtv) Then Exit Sub
+
+        ' num names an existing channel here, since its name is read for the confirmation.
         If cls_binder.dialog_manager.show_yes_no("Souhaitez vous supprimer la Webtv <" & webtv.name & ">") = False Then Exit Sub
 
         obj_explorer.delete_webtv(num)
