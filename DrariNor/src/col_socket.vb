@@ -43,16 +43,20 @@ Public Class col_socket : Inherits CollectionBase
         Dim my_cls_socket As cls_socket
         my_cls_socket = get_item_by_remote_ip(e_ip)
 
-        ' If shutdown or disconnect throws, the entry stays in the list.
+        ' If shutdown or disconnect throws, the socket is still closed and the entry removed.
         If Not IsNothing(my_cls_socket) Then
             Try
                 my_cls_socket.socket.Shutdown(SocketShutdown.Both)
                 my_cls_socket.socket.Disconnect(False)
+            Catch ex As Exception
+
+            Finally
+                If Not IsNothing(my_cls_socket.socket) Then
+                    my_cls_socket.socket.Close()
+                End If
                 my_cls_socket.socket = Nothing
 
                 Me.InnerList.Remove(my_cls_socket)
-            Catch ex As Exception
-
             End Try
         End If
         
