@@ -9,6 +9,7 @@ Public Class cls_rss
     Private WithEvents obj_rss As RssReader.RssReader
     Public feeds As col_feed
     Private tim As Threading.Timer
+    Private ReadOnly feeds_lock As New Object
     Public index As String
 
     Public Event evt_new_item(ByVal e_sender As String, ByVal obj As col_feed)
@@ -56,18 +57,20 @@ Public Class cls_rss
 
         ' The same col_feed instance is reused, so handlers that kept it see it emptied and
         ' refilled.
-        feeds.Clear()
-        If IsNothing(rss.Items) = False Then
-            For Each item In rss.Items
+        SyncLock feeds_lock
+            feeds.Clear()
+            If IsNothing(rss.Items) = False Then
+                For Each item In rss.Items
 
-                new_id = create_id(item)
+                    new_id = create_id(item)
 
-                new_feed = feeds.add(item, new_id)
-            Next
-        End If
+                    new_feed = feeds.add(item, new_id)
+                Next
+            End If
 
-        ' Raised on the worker thread. Windows Forms handlers must marshal to the UI thread.
-        RaiseEvent evt_new_item(index, feeds)
+            ' Raised on the worker thread. Windows Forms handlers must marshal to the UI thread.
+            RaiseEvent evt_new_item(index, feeds)
+        End SyncLock
     End Sub
 
     ''' <summary>
