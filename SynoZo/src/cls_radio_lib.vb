@@ -84,7 +84,7 @@ Public Class cls_radio_lib
 			If IsNothing(ds) = True Then
 				Return ret
 			End If
-			If IsNothing(ds) = True Then
+			If ds.Tables.Count = 0 Then
 				Return ret
 			End If
 			Dim t_webradio As New cls_explorer_item
