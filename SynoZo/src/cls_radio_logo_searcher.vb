@@ -7,7 +7,7 @@ Public Class cls_radio_logo_searcher
 	''' file. With no match the file is left untouched.
 	''' </summary>
 	Public Shared Sub create_radio_logo(ByVal e_path As String, ByVal e_name As String)
-		Dim url As String = "http://images.google.fr/images?q=radio+" & e_name & "&svnum=10&hl=fr&lr=&sa=G&imgsz=small"
+		Dim url As String = "http://images.google.fr/images?q=radio+" & Uri.EscapeDataString(e_name) & "&svnum=10&hl=fr&lr=&sa=G&imgsz=small"
 		Dim result As String = cls_http.instance.get_url(url)
 		Dim patt As String = "http([^""]*).jpg"
 		Dim rgxp As New Regex(patt, RegexOptions.IgnoreCase)
@@ -17,7 +17,7 @@ Public Class cls_radio_logo_searcher
 		Dim t_index As Integer
 		If match.Success = True Then
 			logo_url = match.Groups(0).Value
-			t_index = logo_url.IndexOf(".jpg") + 4
+			t_index = logo_url.IndexOf(".jpg", StringComparison.OrdinalIgnoreCase) + 4
 			logo_url = logo_url.Substring(0, t_index)
 			Try
 				If IO.File.Exists(e_path) = True Then
