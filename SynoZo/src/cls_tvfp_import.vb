@@ -6,7 +6,7 @@ Public Class cls_tvfp_import
 	''' </summary>
 	Public Shared Sub import()
     	Dim t_path As String = "c:\Radios2.txt"
-		Dim sr As New StreamReader(t_path)
+		Using sr As New StreamReader(t_path)
 		Dim line As String
 		Dim ds As New xsd_tvfreeplayer
 		Dim t_row As xsd_tvfreeplayer.tbl_radioRow
@@ -29,6 +29,7 @@ Public Class cls_tvfp_import
     	ds.WriteXml("c:\radio_db.xml")
 
     	sr.Close()
+		End Using
 	End Sub
 
 End Class
