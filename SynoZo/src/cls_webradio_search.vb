@@ -38,7 +38,7 @@ Public Class cls_webradio_search
 	''' order and count.
 	''' </summary>
 	Public Sub search_shoutcast(ByVal e_keyword As String, ByRef e_col_radio As col_radio)
-		Dim html_content As String = cls_http.instance.get_url("http://www.shoutcast.com/directory/?sgenre=&maxbitrate=999&numresult=100&s=" & e_keyword)
+		Dim html_content As String = cls_http.instance.get_url("http://www.shoutcast.com/directory/?sgenre=&maxbitrate=999&numresult=100&s=" & Uri.EscapeDataString(e_keyword))
 
 		Dim patt As String
 
