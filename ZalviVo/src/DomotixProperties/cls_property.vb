@@ -63,7 +63,7 @@ Namespace DomotixProperties
         If Not IsNothing(t_info) Then
             'on enlève toutes les références
             Try
-                For Each my_object In t_info
+                For Each my_object In t_info.Values
                     If (TypeOf my_object Is IDisposable) Then
                         CType(my_object, IDisposable).Dispose()
                     End If
