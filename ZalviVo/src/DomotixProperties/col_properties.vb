@@ -116,7 +116,7 @@ Public Class col_properties
                     Return
                 End If
 
-                If TypeOf (obj_property) Is cls_property_hashtable Then
+                If TypeOf (obj_property) Is cls_property_hashtable AndAlso e_property_name.IndexOf("[") > 0 Then
                     ' For "current_item[title]" the key is "title". The last character is dropped
                     ' on the assumption that it is the closing bracket.
                     Dim key_name As String = e_property_name.Substring(e_property_name.IndexOf("[") + 1)
