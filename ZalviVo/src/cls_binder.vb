@@ -270,7 +270,7 @@ Public Class cls_binder
 
     For Each l_module As ZalviVo.DomotixModules.cls_module_referer In h_modules
       ' Referers without an instance are skipped.
-      If Not IsNothing(l_module.objet) AndAlso Not IsNothing(l_module.objet.methods) Then
+      If Not IsNothing(l_module.objet) AndAlso Not IsNothing(l_module.objet.events) Then
         For Each l_event As ZalviVo.DomotixEvent.cls_event In l_module.objet.events
           Dim dr_event As ds_domotix_event.tbl_domotix_eventRow = ds.tbl_domotix_event.Newtbl_domotix_eventRow
 
