@@ -166,6 +166,9 @@ Public Class cls_current_playing
         elapsed_time.value = ""
         remaining_time.value = ""
         total_time.value = ""
+        is_playing.value = False
+        is_paused.value = False
+        is_stopped.value = True
         'si une source est spéficiée, on abonne et on rempli les proprités
         If Not IsNothing(current_source) Then
             AddHandler current_source.current_title.evt_value_has_changed, AddressOf handler_update_title
