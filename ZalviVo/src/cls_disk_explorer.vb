@@ -273,7 +273,7 @@ Public Class cls_disk_explorer
                 lecteur.path = path
 
                 Try
-                    text = "                                                                                                                                   "
+                    text = Space(512)
                     ' Left(path, 2) passes "X:" without the backslash. For a remote name such as
                     ' "\\nas\music", splitting on "\" gives "", "", "nas", "music", so the label
                     ' becomes "music sur nas". Any failure falls back to the drive letter.
