@@ -43,10 +43,14 @@ Public Class cls_log
 
             Dim log_line As String = Now.ToString & " - " & e_criticity.ToString & " : " & e_txt
             Diagnostics.Trace.WriteLine(log_line)
-            txt.AppendLine(log_line)
+            Dim log_snapshot As String
+            SyncLock txt
+                txt.AppendLine(log_line)
+                log_snapshot = txt.ToString
+            End SyncLock
             ' Listeners get the whole buffer so far, not just the new line, so each event carries
             ' every line logged since start.
-            RaiseEvent evt_log_has_change(txt.ToString)
+            RaiseEvent evt_log_has_change(log_snapshot)
             Select Case e_criticity
                 Case enum_log_criticity.error
                     If show_errors Then
