@@ -182,7 +182,7 @@ Public Class cls_cuisineaz
             Dim str_url As String
             If i = 1 Then
                 str_url = "http://www.cuisineaz.com/Includes/Recettes/Recherche/Resultat.aspx?" + _
-                   "Action=Recherche&Texte=" + e_keyword
+                   "Action=Recherche&Texte=" + Uri.EscapeDataString(e_keyword)
             Else
                 str_url = "http://www.cuisineaz.com/Includes/Recettes/Recherche/Resultat.aspx?" + _
                     "Action=ChangePage&NoPage=" & i
@@ -348,6 +348,8 @@ Public Class cls_cuisineaz
             recette.image = New Bitmap(img_temp.Width - 40, img_temp.Height)
             Dim graph As Graphics = Graphics.FromImage(recette.image)
             graph.DrawImage(img_temp, New PointF(-40, 0))
+            graph.Dispose()
+            img_temp.Dispose()
         End If
 
         ' A page with no recognizable title yields Nothing rather than a partial recipe, so
