@@ -40,7 +40,7 @@ Public Class recette
     Public Overrides Sub Dispose()
         ' Stops any load still running before the recipe library is disposed below, so find_urls
         ' does not query a disposed library.
-        If Not IsNothing(t_urls) Then t_urls.Abort() : t_urls = Nothing
+        If Not IsNothing(t_urls) Then t_urls.Abort() : t_urls.Join() : t_urls = Nothing
         obj_receipt_lib.Dispose()
         MyBase.Dispose()
     End Sub
@@ -75,7 +75,7 @@ Public Class recette
 
         find_url_param = l_keyword
         ' Only one load runs at a time. Starting a new search aborts the previous one.
-        If Not IsNothing(t_urls) Then t_urls.Abort() : t_urls = Nothing
+        If Not IsNothing(t_urls) Then t_urls.Abort() : t_urls.Join() : t_urls = Nothing
         t_urls = New Thread(AddressOf find_urls)
         t_urls.Name = "thread_category_recette"
         t_urls.IsBackground = True
@@ -87,7 +87,7 @@ Public Class recette
     Public Sub show_favorites(ByVal e_param As Object, ByVal e_param2 As Object)
         ' find_url_param is left unchanged because the favourites query does not read it.
         find_url_mode = "favorites"
-        If Not IsNothing(t_urls) Then t_urls.Abort() : t_urls = Nothing
+        If Not IsNothing(t_urls) Then t_urls.Abort() : t_urls.Join() : t_urls = Nothing
         t_urls = New Thread(AddressOf find_urls)
         t_urls.Name = "thread_category_recette"
         t_urls.IsBackground = True
@@ -99,7 +99,7 @@ Public Class recette
         find_url_mode = "browse"
         ' e_param must not be Nothing here.
         find_url_param = e_param.ToString
-        If Not IsNothing(t_urls) Then t_urls.Abort() : t_urls = Nothing
+        If Not IsNothing(t_urls) Then t_urls.Abort() : t_urls.Join() : t_urls = Nothing
         t_urls = New Thread(AddressOf find_urls)
         t_urls.Name = "thread_category_recette"
         t_urls.IsBackground = True
