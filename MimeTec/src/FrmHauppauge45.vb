@@ -71,7 +71,7 @@ Public Class FrmHauppauge45
                     ' A different key always passes. The same key passes only after more than
                     ' min_interval ms: presses at 1000 and 1080 give one event, at 1000 and 1150
                     ' two.
-                    If last_command <> iKeyCode OrElse Environment.TickCount - last_command_time > min_interval Then
+                    If last_command <> iKeyCode OrElse ((CLng(Environment.TickCount) - last_command_time) And &HFFFFFFFFL) > min_interval Then
                         RaiseEvent evt_cmd_received(iKeyCode)
                         last_command_time = Environment.TickCount
                         last_command = iKeyCode
