@@ -38,6 +38,7 @@ Public Class cls_neuf_tv
         Dim line As String
         Dim chan As cls_neuf_channel
         Dim file As New System.IO.StreamReader(neuftv_path & "\playlist.m3u")
+        Try
         Do
             line = file.ReadLine
             If IsNothing(line) = False Then
@@ -53,14 +54,16 @@ Public Class cls_neuf_tv
                 End If
                 ' Only the URL line adds the channel, so an #EXTINF without a following http
                 ' line never reaches the list.
-                If line.StartsWith("http") Then
+                If line.StartsWith("http") AndAlso IsNothing(chan) = False Then
                     chan.url = line
                     t_channels.Add(chan)
                 End If
             End If
         Loop Until line Is Nothing
 
-        file.Close()
+        Finally
+            file.Close()
+        End Try
     End Sub
 
     ''' <summary>
