@@ -50,12 +50,12 @@ Public Class internet
         ' Récupération du texte à rechercher
         Dim val_t As String = cls_binder.dialog_manager.show_keyboard(cls_translation.get_translation("internet", "type_your_search"), "")
 
-        ' A cancelled or blank entry navigates nowhere. Only spaces are turned into "+"; other
-        ' characters reach the query unchanged.
+        ' A cancelled or blank entry navigates nowhere. The text is escaped for the query, with
+        ' spaces turned into "+".
         If val_t = "" Then Exit Sub
 
         ' Suppression des espaces
-        val_t = val_t.Replace(" ", "+")
+        val_t = System.Uri.EscapeDataString(val_t).Replace("%20", "+")
 
         ' Construction de l'url à ouvrir
         Dim val_url As String = "http://www.google.fr/search?sourceid=navclient&hl=fr&ie=UTF-8&rls=GGLG,GGLG:2006-21,GGLG:fr&q=" & val_t

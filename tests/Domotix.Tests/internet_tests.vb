@@ -59,6 +59,9 @@ Public Class internet_tests
         Assert.Equal("rosiers radis - Recherche", web.title.value)
         Assert.Contains("jardin.html", browser.Document.html)
         Assert.DoesNotContain("annonces", browser.Document.html)
+        ' An ampersand is searched for, not taken as the end of the query.
+        run("search", "rosiers & radis")
+        Assert.Equal("rosiers & radis - Recherche", web.title.value)
     End Sub
 
     <Fact>
