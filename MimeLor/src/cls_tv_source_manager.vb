@@ -58,6 +58,7 @@ Public Class cls_tv_source_manager
                         End If
                     Next
                 Catch e As Exception
+                    cls_log.log(cls_log.enum_log_criticity.error, "Impossible de charger les sources TV de " & asm_path & ": " & e.Message)
                 End Try
             End If
         Next
