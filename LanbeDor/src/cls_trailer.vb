@@ -52,6 +52,7 @@ Public Class cls_trailer
       ' Items are read from the first child of the root element only.
       For Each l_node In l_xml.DocumentElement.ChildNodes(0).ChildNodes
         If l_node.Name = "item" Then
+          Try
           Dim l_result As New cls_result
           l_result.title = l_node.SelectSingleNode("title").InnerText
 
@@ -75,18 +76,23 @@ Public Class cls_trailer
               l_success = True
             End If
           Next
+          Catch l_ex As Exception
+            cls_log.log(cls_log.enum_log_criticity.debug, "Erreur lors de la récupération des vidéos:" & l_ex.Message)
+          End Try
 
         End If
       Next
     Catch ex As Exception
       cls_log.log(cls_log.enum_log_criticity.debug, "Erreur lors de la récupération des vidéos:" & ex.Message)
+    Finally
+      If IO.File.Exists(l_filename) Then IO.File.Delete(l_filename)
     End Try
     Return l_success
   End Function
 
   Public Sub search()
 
-    Dim l_url As String = "http://www.dailymotion.com/rss/relevance/search/""" & Me.search_argument & """"
+    Dim l_url As String = "http://www.dailymotion.com/rss/relevance/search/""" & Uri.EscapeDataString(Me.search_argument) & """"
 
     If Not Me.get_videos(l_url) Then
       RaiseEvent evt_no_result()

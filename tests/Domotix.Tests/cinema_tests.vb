@@ -95,11 +95,14 @@ Public Class cinema_tests
 
     <Fact>
     Public Sub the_trailers_of_a_film_are_found_and_listed()
+        Dim l_temp_files As Integer = Directory.GetFiles(Path.GetTempPath, "trailer_*.xml").Length
         cls_binder.execute("cinema.get_trailers", "Le Grand Voyage", Nothing)
         Dim l_trailers As col_listview_data = list("list_trailers")
         Assert.Equal({"Le Grand Voyage - bande-annonce", "Le Grand Voyage - teaser"}, column(l_trailers, "list_item_title"))
         Assert.Equal("02:22", l_trailers(0).get_info("list_item_duration"))
         Assert.Equal("http://www.video-viewer.example/tools/daily_motion_visualization.php?url=http://www.dailymotion.com/swf/x1a14", l_trailers(0).get_info("list_item_url"))
+        ' The search page kept in the temporary folder is removed once read.
+        Assert.Equal(l_temp_files, Directory.GetFiles(Path.GetTempPath, "trailer_*.xml").Length)
 
         cls_binder.execute("cinema.get_trailers", "Film inconnu", Nothing)
         Assert.Empty(list("list_trailers"))
