@@ -33,6 +33,7 @@ Public Class cls_free_tv
         Dim channel As cls_free_channel
         Dim stream_reader As IO.StreamReader
         stream_reader = New IO.StreamReader(freetv_path & "\playlist.m3u")
+        Try
         Do
             line = stream_reader.ReadLine()
             If Not IsNothing(line) Then
@@ -54,7 +55,9 @@ Public Class cls_free_tv
                 End If
             End If
         Loop While Not line Is Nothing
+        Finally
         stream_reader.Close()
+        End Try
     End Sub
     Public Function get_channel_from_url(ByVal e_channel_url As String) As cls_free_channel
         Dim i As Integer
