@@ -51,11 +51,11 @@ Public Class cls_favorites
 
             ' Quotes are doubled to keep the URL a valid filter literal. Only the first
             ' matching row is deleted. When none matches, indexing (0) throws and the
-            ' exception is swallowed, so nothing happens.
+            ' exception is passed on to the caller, as are errors writing the file.
             ds.tbl_favorites.Select("fav_url='" & Replace(e_result.url, "'", "''") & "'")(0).Delete()
             ds.WriteXml(Me.xml_path)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
