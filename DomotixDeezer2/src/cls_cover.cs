@@ -30,8 +30,8 @@ namespace DomotixDeezer2
             string t_title = null;
             try
             {
-                // Artist and album go into the query unencoded, joined by a literal space.
-                t_url = "http://www3.fnac.com/search/quick.do?text=" + e_artist + " " + e_album + "+&category=audio";
+                // Artist and album are escaped for the query, joined by a literal space.
+                t_url = "http://www3.fnac.com/search/quick.do?text=" + Uri.EscapeDataString(e_artist ?? "") + " " + Uri.EscapeDataString(e_album ?? "") + "+&category=audio";
                 t_html = DomotixTools.cls_http.get_url(t_url);
                 //'rechercher la premiere image
                 t_regex = "http://multimedia.fnac.com/multimedia/images_produits/([^/]*)/(\\d)/(\\d)/(\\d)/(\\d\\d\\d\\d\\d\\d\\d\\d\\d\\d\\d\\d\\d)....";
@@ -56,7 +56,7 @@ namespace DomotixDeezer2
                     // enough to search by artist and album.
                     if (!string.IsNullOrEmpty(e_artist) | !string.IsNullOrEmpty(e_album))
                     {
-                        t_url = "http://images.google.fr/images?q=" + e_artist + "+" + e_album + "&svnum=10&hl=fr&lr=&sa=G&imgsz=large|xlarge";
+                        t_url = "http://images.google.fr/images?q=" + Uri.EscapeDataString(e_artist ?? "") + "+" + Uri.EscapeDataString(e_album ?? "") + "&svnum=10&hl=fr&lr=&sa=G&imgsz=large|xlarge";
                     }
                     else
                     {
@@ -68,7 +68,7 @@ namespace DomotixDeezer2
                         {
                             t_title = t_title.Substring(0, t_title.IndexOf("."));
                         }
-                        t_url = "http://images.google.fr/images?q=cd " + t_title + "&svnum=10&hl=fr&lr=&sa=G&imgsz=large|xlarge";
+                        t_url = "http://images.google.fr/images?q=cd " + Uri.EscapeDataString(t_title) + "&svnum=10&hl=fr&lr=&sa=G&imgsz=large|xlarge";
                     }
                     t_html = DomotixTools.cls_http.get_url(t_url);
 
@@ -81,7 +81,7 @@ namespace DomotixDeezer2
                         t_tag = o_match.Groups[0].Value;
                         // The regex matches lazily only by luck of [^"]; cutting at the first
                         // ".jpg" plus 4 characters drops anything after the extension.
-                        i_fin = t_tag.IndexOf(".jpg") + 4;
+                        i_fin = t_tag.IndexOf(".jpg", StringComparison.OrdinalIgnoreCase) + 4;
                         t_tag = t_tag.Substring(0, i_fin);
                         o_image = DomotixTools.cls_http.get_picture(t_tag, false);
                     }
