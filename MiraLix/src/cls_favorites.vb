@@ -47,16 +47,11 @@ Public Class cls_favorites
     End Sub
 
     Public Sub delete_favorite(ByVal e_result As cls_result)
-        Try
-
-            ' Quotes are doubled to keep the URL a valid filter literal. Only the first
-            ' matching row is deleted. When none matches, indexing (0) throws and the
-            ' exception is passed on to the caller, as are errors writing the file.
-            ds.tbl_favorites.Select("fav_url='" & Replace(e_result.url, "'", "''") & "'")(0).Delete()
-            ds.WriteXml(Me.xml_path)
-        Catch ex As Exception
-            Throw
-        End Try
+        ' Quotes are doubled to keep the URL a valid filter literal. Only the first
+        ' matching row is deleted. When none matches, indexing (0) throws and the
+        ' exception is passed on to the caller, as are errors writing the file.
+        ds.tbl_favorites.Select("fav_url='" & Replace(e_result.url, "'", "''") & "'")(0).Delete()
+        ds.WriteXml(Me.xml_path)
     End Sub
 
     Public Function get_list() As col_result
